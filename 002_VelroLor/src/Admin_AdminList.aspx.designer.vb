@@ -1,0 +1,69 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class Admin_AdminList
+
+    '''<summary>
+    '''Form1 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''Permissions 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents Permissions As Global.System.Web.UI.WebControls.HiddenField
+
+    '''<summary>
+    '''AdminCityPath 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents AdminCityPath As Global.System.Web.UI.WebControls.HiddenField
+
+    '''<summary>
+    '''CityID 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents CityID As Global.System.Web.UI.WebControls.HiddenField
+
+    '''<summary>
+    '''Key 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents Key As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''Admin_List_Repeater 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents Admin_List_Repeater As Global.System.Web.UI.WebControls.Repeater
+
+    '''<summary>
+    '''YTPage 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents YTPage As Global.Wuqi.Webdiyer.AspNetPager
+End Class

@@ -1,0 +1,11 @@
+Partial Public Class _UserCenter_UserAuthEmail
+
+    '''<summary>
+    '''YTForm 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents YTForm As Global.System.Web.UI.HtmlControls.HtmlForm
+End Class

@@ -1,0 +1,2 @@
+Partial Public Class _UserCenter_UserEditPass
+End Class
