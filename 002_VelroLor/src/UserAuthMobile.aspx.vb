@@ -306,7 +306,7 @@ Partial Public Class _UserCenter_UserAuthMobile
         Dim webResp As System.Net.HttpWebResponse
         Dim re As String = ""
         Try
-            webReq = CType(WebRequest.Create("http://http.c123.com/tx/"), System.Net.HttpWebRequest)
+            webReq = CType(WebRequest.Create(If(ConfigurationManager.AppSettings("SmsGateway"), "http://http.c123.com/tx/")), System.Net.HttpWebRequest)
 
             ' 5000 ms, covering both the request stream and the response.
             webReq.Timeout = 5000
