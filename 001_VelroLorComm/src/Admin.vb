@@ -136,7 +136,7 @@ Public Class Admin
         End If
     End Sub
 
-    Public Shared Function CheckPermissions(ByVal P) As Boolean
+    Public Shared Function CheckPermissions(Optional ByVal P = "") As Boolean
         If HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_Permissions") & "" = ",0," Then Return True
 
         If P <> "" Then

@@ -3,7 +3,7 @@ Imports VelroLor.Comm.YTGlobal
 Imports VelroLor.Data
 Imports System.Configuration
 
-Partial Class _ALIPAYNOTIFY
+Partial Public Class _ALIPAYNOTIFY
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

@@ -6,7 +6,7 @@ Partial Class Admin_Admin
     Inherits System.Web.UI.Page
     Private ThisID As Integer
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin(0, ",0,")
+        Comm.Admin.CheckLogin(0, ",0,")
         ThisID = Strint(Request.QueryString("ID"))
         If ThisID > 0 Then
             If CheckPermissions("7") = False Then

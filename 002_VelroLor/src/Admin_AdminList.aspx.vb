@@ -9,7 +9,7 @@ Partial Class Admin_AdminList
         Dim CityPath As String = "" : Dim CityPID As String = ""
         Dim CityID As Integer = Strint(Request.QueryString("CID"))
         CheckCID(CityID, CityPath, Nothing, CityPID, Nothing)
-        CheckLogin(CityID, CityPath)
+        Comm.Admin.CheckLogin(CityID, CityPath)
         If CheckPermissions("7|8") = False Then
             Response.Write("您无权管理管理员！") : Response.End()
         End If

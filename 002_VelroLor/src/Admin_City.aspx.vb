@@ -56,7 +56,7 @@ Partial Public Class Admin_City : Inherits System.Web.UI.Page
             Path = Nothing
         End If
         Navigation.Text = NavStr
-        Dim DT As New DataTable, Row As DataRow, HXNode As Xml.XmlNode
+        Dim DT As New DataTable, Row As DataRow, HXNode As System.Xml.XmlNode
         DT.Columns.Add("C_ID")
         DT.Columns.Add("C_Name")
         DT.Columns.Add("C_Mark")

@@ -21,8 +21,8 @@ Partial Public Class Admin_ComEdit
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim T1 As Integer
-        CheckLogin()
-        If CheckPermissions("4") = False Then
+        Admin.CheckLogin()
+        If Admin.CheckPermissions("4") = False Then
             Response.Write("您无权编辑会员！")
             Response.End()
         End If
@@ -52,7 +52,7 @@ Partial Public Class Admin_ComEdit
             Next
             Dt.Dispose() : Dt = Nothing
             Me.Response.Write(Head(t))
-            Me.Response.Write(t.ShowTemplate(, Temp))
+            Me.Response.Write(t.ShowTemplate("", Temp))
             t = Nothing
         End If
 

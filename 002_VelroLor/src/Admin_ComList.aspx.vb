@@ -21,8 +21,8 @@ Partial Public Class Admin_ComList
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         CID = Strint(Request.QueryString("CID"))
         YTGlobal.CheckCID(CID, CPath, CPID, CName, CRootID)
-        CheckLogin(CID, CPath)
-        If CheckPermissions("50|51") = False Then
+        Admin.CheckLogin(CID, CPath)
+        If Admin.CheckPermissions("50|51") = False Then
             Response.Write("您无权管理商铺！")
             Response.End()
         End If
@@ -86,7 +86,7 @@ Partial Public Class Admin_ComList
     Sub Del()
         Dim ID, IDArray() As String
         Dim T1 As Integer
-        If CheckPermissions("51") = False Then
+        If Admin.CheckPermissions("51") = False Then
             Response.Write("您无权删除商铺！")
             Exit Sub
         End If

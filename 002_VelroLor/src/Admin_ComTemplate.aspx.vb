@@ -12,7 +12,7 @@ Partial Public Class Admin_ComTemplate
     Dim Node As XmlNode
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim i As Integer = 0
-        CheckLogin(i, ",0,")
+        Comm.Admin.CheckLogin(i, ",0,")
         If CheckPermissions("") = False Then Response.Write("您无权管理模板！") : Response.End()
         ThisID = Strint(ComTemplate.Text)
         If ThisID = 0 Then ThisID = Strint(Request.QueryString("ID"))

@@ -7,7 +7,7 @@ Partial Class Admin_ComViewProductOrder
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin()
+        Comm.Admin.CheckLogin()
         ' Response.End stops the request here, so nothing below runs for an admin without this
         ' permission.
         If CheckPermissions("50|51") = False Then

@@ -4,7 +4,7 @@ Imports System.Configuration
 Imports VelroLor.Comm
 Imports VelroLor.Data
 
-Class Admin_DmAd
+Public Class Admin_DmAd
     Inherits System.Web.UI.Page
     Dim CID As Integer
     Dim CPID As Integer

@@ -11,7 +11,7 @@ Partial Class Admin_EditMessage
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim AdminPermissions As Integer = 0 : Dim AdminPath As String = ",0,"
-        CheckLogin(AdminPermissions, AdminPath)
+        Admin.CheckLogin(AdminPermissions, AdminPath)
 
         If CheckPermissions("43") = False Then
             Response.Write("您无权编辑短信！")

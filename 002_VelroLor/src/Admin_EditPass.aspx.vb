@@ -9,7 +9,7 @@ Partial Public Class Admin_EditPass
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim AdminPermissions As Integer = 0 : Dim AdminPath As String = ",0,"
-        CheckLogin(AdminPermissions, AdminPath)
+        Admin.CheckLogin(AdminPermissions, AdminPath)
         If Not IsPostBack Then
             UserName.Text = Request.Cookies(ConfigurationManager.AppSettings("CacheName") & "Admin").Values("AdminName")
         End If

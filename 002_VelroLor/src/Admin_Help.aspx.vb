@@ -12,7 +12,7 @@ Partial Public Class Admin_Help
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim AdminPermissions As Integer = 0 : Dim AdminPath As String = ",0,"
-        CheckLogin(AdminPermissions, AdminPath)
+        Admin.CheckLogin(AdminPermissions, AdminPath)
 
         ThisID = Strint(Request.QueryString("ID"))
 

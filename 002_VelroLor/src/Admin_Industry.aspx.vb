@@ -19,7 +19,7 @@ Partial Class Admin_Industry
     Dim ThisID, IID As Integer, IPath As String = "", IPID As Integer, IName As String = "", IRootID As Integer
 
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        CheckLogin(0, ",0,")
+        Comm.Admin.CheckLogin(0, ",0,")
         If Not CheckPermissions("") Then
             Response.Write("您无权管理行业分类！")
             Exit Sub

@@ -18,19 +18,19 @@ Partial Public Class Admin_Piclink
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         CID = Strint(Request.QueryString("CID"))
         CheckCID(CID, CPath, CPID, CName, CRootID)
-        CheckLogin(CID, CPath)
-        If CheckPermissions("9|10|11") = False Then Response.Write("您无权管理友情链接！"): Response.End() : Exit Sub
+        Admin.CheckLogin(CID, CPath)
+        If Admin.CheckPermissions("9|10|11") = False Then Response.Write("您无权管理友情链接！"): Response.End() : Exit Sub
 
         Dim act As String = ReplaceTitle(Request.QueryString("act")).ToLower()
         If act <> "" Then
             Select Case act
                 Case "del"
-                    If CheckPermissions("11") = False Then Response.Write("您无权删除友情链接！") : Exit Sub
+                    If Admin.CheckPermissions("11") = False Then Response.Write("您无权删除友情链接！") : Exit Sub
                     Del()
                 Case "save"
                     Save()
                 Case "edit"
-                    If CheckPermissions("10") = False Then Response.Write("您无权编辑友情链接！") : Exit Sub
+                    If Admin.CheckPermissions("10") = False Then Response.Write("您无权编辑友情链接！") : Exit Sub
                     Edit()
             End Select
             Response.End()
@@ -58,9 +58,9 @@ Partial Public Class Admin_Piclink
     Sub Save()
         Dim L_ID As Integer = Strint(Request.Form("L_ID"))
         If L_ID > 0 Then
-            If CheckPermissions("10") = False Then Response.Write("您无权编辑友情链接！") : Exit Sub
+            If Admin.CheckPermissions("10") = False Then Response.Write("您无权编辑友情链接！") : Exit Sub
         Else
-            If CheckPermissions("9") = False Then Response.Write("您无权添加友情链接！") : Exit Sub
+            If Admin.CheckPermissions("9") = False Then Response.Write("您无权添加友情链接！") : Exit Sub
         End If
         If InStr(CPath, HttpContext.Current.Session(AppSettings("CacheName") & "Admin_CityPath")) = 0 Then Exit Sub
         Dim L_RanNum As String = ReplaceTitle(Request.Form("L_RanNum")), L_Pic As String = ReplaceTitle(Request.Form("L_Pic")), L_Url As String = ReplaceTitle(Request.Form("L_Url")), L_Name As String = ReplaceTitle(Request.Form("L_Name"))

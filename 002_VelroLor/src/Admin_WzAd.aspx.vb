@@ -13,7 +13,7 @@ Public Class Admin_WzAd
     Dim CPath As String = "", CName As String = ""
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         GetCID(CID, CPath, CPID, CName, CRootID)
-        CheckLogin(CID, CPath)
+        Admin.CheckLogin(CID, CPath)
 
         If Not CheckPermissions("15|16|17") Then
             Response.Write("您无权管理文字广告！")

@@ -2,7 +2,7 @@ Imports VelroLor.Data
 Imports VelroLor.Comm.YTGlobal
 Imports System.Configuration
 
-Partial Class _CNCARDNOTIFY
+Partial Public Class _CNCARDNOTIFY
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

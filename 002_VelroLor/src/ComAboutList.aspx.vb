@@ -18,7 +18,7 @@ Partial Class Admin_ComAboutList
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim AdminFlag As Integer = 0
         Dim AdminPopedom As String = ",0,"
-        CheckLogin(AdminFlag, AdminPopedom)
+        Comm.Admin.CheckLogin(AdminFlag, AdminPopedom)
         If Not CheckPermissions("50|51") Then
             Response.Write("您无权管理商铺！")
             Response.End()

@@ -5,7 +5,7 @@ Imports System.Configuration
 Imports System.Text
 Imports System.Xml
 
-Partial Class _ComCouponsList
+Partial Public Class _ComCouponsList
     Inherits System.Web.UI.Page
     Private CID As Integer
     Private CPath As String = ""

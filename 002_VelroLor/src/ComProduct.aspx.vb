@@ -4,7 +4,7 @@ Imports System.Web.UI.Page
 Imports System.Web.HttpContext
 Imports System.Configuration
 
-Class _ComProduct
+Public Class _ComProduct
     Inherits System.Web.UI.Page
     Dim CID As Integer
     Dim CPath As String = ""

@@ -4,7 +4,7 @@ Imports System.Web.HttpContext
 Imports System.Drawing.Imaging
 Imports System.Configuration
 
-Class _Company_ProductOrder
+Public Class _Company_ProductOrder
     Inherits System.Web.UI.Page
     Dim Dt As DataTable
     Dim UserDt As DataTable

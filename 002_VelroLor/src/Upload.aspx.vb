@@ -30,7 +30,7 @@ Public Class Upload
         If InStr(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER").ToLower(), "upload.aspx") > 0 Then
             Response.Write("<script>parent.UpReturn('" & sErr & "','" & sMsg & "'," & T & ",'" & JsString(ReturnID) & "');location='" & JsString(LinkQuery) & "';</script>")
         Else
-            Response.Write("{'err':'" & sErr & "','msg':'" & Configuration.ConfigurationManager.AppSettings("WebPath") & sMsg & "'}")
+            Response.Write("{'err':'" & sErr & "','msg':'" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & sMsg & "'}")
         End If
     End Sub
     Private Shared Function JsString(ByVal s As String) As String
@@ -47,7 +47,7 @@ Public Class Upload
         Return sb.ToString()
     End Function
     Public Sub Up()
-        Dim UpFolder As String = Configuration.ConfigurationManager.AppSettings("UpFolder") & Year(Today) & "-" & Month(Today)
+        Dim UpFolder As String = System.Configuration.ConfigurationManager.AppSettings("UpFolder") & Year(Today) & "-" & Month(Today)
         Dim FullFolder As String = Server.MapPath(UpFolder)
         If Not Directory.Exists(FullFolder) Then
             Directory.CreateDirectory(FullFolder)
@@ -70,7 +70,7 @@ Public Class Upload
                 If sFileType = "image/bmp" OrElse sFileType = "image/pjpeg" Then
                     If Val(YTGlobal.GetCache("upset")(0)) > 0 AndAlso Val(YTGlobal.GetCache("upset")(1)) > 0 Then
                         Dim objImg As System.Drawing.Image = System.Drawing.Image.FromFile(FullFolder & "\" & sNewFilename)
-                        Dim objWat As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath(Configuration.ConfigurationManager.AppSettings("WebPath") & YTGlobal.GetCache("upset")(2)))
+                        Dim objWat As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath(System.Configuration.ConfigurationManager.AppSettings("WebPath") & YTGlobal.GetCache("upset")(2)))
                         If objImg.Width >= Val(YTGlobal.GetCache("upset")(0)) AndAlso objImg.Height >= Val(YTGlobal.GetCache("upset")(1)) Then
                             Select Case YTGlobal.GetCache("upset")(3)
                                 Case "1"
@@ -101,7 +101,7 @@ Public Class Upload
                     End If
                 End If
                 sMsg = UpFolder & "/" & sNewFilename
-                DbHelper.ExecuteNonQuery("Insert Into [" & Configuration.ConfigurationManager.AppSettings("TablePrefix") & "UpFile] (F_FileName,F_IP,F_RanNum) values ('" & sMsg & "','" & Replace(YTGlobal.getIP(), "'", "''") & "','" & RanNum & "')")
+                DbHelper.ExecuteNonQuery("Insert Into [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "UpFile] (F_FileName,F_IP,F_RanNum) values ('" & sMsg & "','" & Replace(YTGlobal.getIP(), "'", "''") & "','" & RanNum & "')")
             Catch ex As Exception
                 sErr = "错误: " + ex.Message.ToString
             End Try

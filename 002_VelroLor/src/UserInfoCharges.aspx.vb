@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports VelroLor.Comm
 Imports VelroLor.Data
 
-Partial Class _UserCenter_UserInfoCharges
+Partial Public Class _UserCenter_UserInfoCharges
     Inherits System.Web.UI.Page
 
     Public ThisID, UserID, Virtual, Bidding As Integer

@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Imports System.Configuration
 Imports System.Web.HttpContext
 
-Partial Class _UserCenter_UserReg
+Partial Public Class _UserCenter_UserReg
     Inherits System.Web.UI.Page
     Public Class Other
         Public Rannum As String
