@@ -137,8 +137,8 @@ Public Module YTGlobal
                 Case "comreg" : Column = "S_ComReg"
                 Case "upset" : Column = "S_UpSet"
             End Select
-            If Column <> "" Then Column = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select " & Column & " From [" & ConfigurationManager.AppSettings("TablePrefix") & "Setup]"))
-            Arr = PadArray(Split(Column, "|"), 59)
+            If Column = "" Then Return PadArray(New String() {}, 59)
+            Arr = PadArray(Split(Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select " & Column & " From [" & ConfigurationManager.AppSettings("TablePrefix") & "Setup]")), "|"), 59)
             HttpRuntime.Cache.Insert(Key, Arr)
         End If
         Return Arr.Clone
@@ -183,12 +183,12 @@ Public Module YTGlobal
         Dim Doc As XmlDocument = HttpRuntime.Cache(Key)
         If Doc Is Nothing Then
             Dim Sql As String = Nothing
-            If CacheLists.TryGetValue(Name, Sql) Then
-                Doc = BuildXml(String.Format(Sql, ConfigurationManager.AppSettings("TablePrefix")), Name, Name & "List")
-            Else
+            If Not CacheLists.TryGetValue(Name, Sql) Then
                 Doc = New XmlDocument
                 Doc.LoadXml("<List />")
+                Return Doc
             End If
+            Doc = BuildXml(String.Format(Sql, ConfigurationManager.AppSettings("TablePrefix")), Name, Name & "List")
             HttpRuntime.Cache.Insert(Key, Doc)
         End If
         Return Doc
