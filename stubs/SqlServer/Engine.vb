@@ -40,15 +40,18 @@ End Class
 Public Module Catalog
     Public Spelt As New Dictionary(Of String, String)
     Public Decls As New Dictionary(Of String, List(Of String()))
+    Public Nullable As New HashSet(Of String)
     Public ReadOnly Procs As New Concurrent.ConcurrentDictionary(Of String, ProcDef)
     Private ReadOnly Batches As New Concurrent.ConcurrentDictionary(Of String, List(Of Stmt))
 
     Public Sub Load(conn As NpgsqlConnection)
         Dim sp As New Dictionary(Of String, String)
         Dim dc As New Dictionary(Of String, List(Of String()))
-        Using cmd As New NpgsqlCommand("SELECT tbl, col, spelt, decl FROM tds.columns ORDER BY tbl, col", conn), rd = cmd.ExecuteReader()
+        Dim nl As New HashSet(Of String)
+        Using cmd As New NpgsqlCommand("SELECT tbl, col, spelt, decl, nullable FROM tds.columns ORDER BY tbl, col", conn), rd = cmd.ExecuteReader()
             While rd.Read()
                 Dim col = rd.GetString(1)
+                If rd.GetBoolean(4) Then nl.Add(col)
                 If Not sp.ContainsKey(col) Then sp(col) = rd.GetString(2)
                 If Not dc.ContainsKey(col) Then dc(col) = New List(Of String())
                 dc(col).Add({rd.GetString(0), rd.GetString(3)})
@@ -56,13 +59,19 @@ Public Module Catalog
         End Using
         Spelt = sp
         Decls = dc
+        Nullable = nl
     End Sub
+
+    ' 排序时 NULL 的位置要照 SQL Server(升序在前); 声明为 NOT NULL 的列不必写
+    Public Function MayBeNull(col As String) As Boolean
+        Return Nullable.Contains(col) OrElse Not Spelt.ContainsKey(col)
+    End Function
 
     Public Function Parse(sql As String) As List(Of Stmt)
         Dim r As List(Of Stmt) = Nothing
         If Batches.TryGetValue(sql, r) Then Return r
         r = ParseBatch(sql)
-        If Batches.Count > 20000 Then Batches.Clear()
+        If Batches.Count > 5000 Then Batches.Clear()
         Batches(sql) = r
         Return r
     End Function
@@ -160,6 +169,11 @@ Public Class Session
     Public Sub Reset()
         NoCount = False
         RowCount = 0
+        Log("reset")
+    End Sub
+
+    Public Sub Log(s As String)
+        If Trace Then Console.WriteLine("[" & Spid & "] " & If(s.Length > 500, s.Substring(0, 500) & "...", s))
     End Sub
 
     Private Sub EnsureOpen()
@@ -174,7 +188,7 @@ Public Class Session
         Depth = 0
         Try
             EnsureOpen()
-            If Trace Then Console.WriteLine("[" & Spid & "] batch: " & sql)
+            Log("batch: " & sql)
             ExecList(Catalog.Parse(sql), New Ctx)
             Return Nothing
         Catch ex As Exception
@@ -186,7 +200,7 @@ Public Class Session
         Depth = 0
         Try
             EnsureOpen()
-            If Trace Then Console.WriteLine("[" & Spid & "] rpc " & name & ": " & String.Join(", ", ps.Select(Function(p) p.Name & "=" & If(p.Value Is Nothing, "NULL", p.Value.ToString()))))
+            Log("rpc " & name & ": " & String.Join(", ", ps.Select(Function(p) p.Name & "=" & If(p.Value Is Nothing, "NULL", p.Value.ToString()))))
             If Catalog.ProcKey(name) = "sp_executesql" Then
                 Depth = 1
                 Dim stmt = If(ps.Count > 0, CStr(ps(0).Value), "")
@@ -302,7 +316,7 @@ Public Class Session
             Case "CREATETABLE", "ADDCOLUMNS"
                 If pg.Action = "CREATETABLE" Then Sys("DELETE FROM tds.columns WHERE tbl = $1", pg.Table)
                 For Each col In pg.Columns
-                    Sys("INSERT INTO tds.columns (tbl, col, spelt, decl) VALUES ($1, $2, $3, $4) ON CONFLICT (tbl, col) DO UPDATE SET spelt = EXCLUDED.spelt, decl = EXCLUDED.decl", col)
+                    Sys("INSERT INTO tds.columns (tbl, col, spelt, decl, nullable) VALUES ($1, $2, $3, $4, $5::boolean) ON CONFLICT (tbl, col) DO UPDATE SET spelt = EXCLUDED.spelt, decl = EXCLUDED.decl, nullable = EXCLUDED.nullable", col)
                 Next
                 Catalog.Load(Conn)
             Case "DROPTABLE"
@@ -498,7 +512,7 @@ Public Class Session
 
     ' 执行一条译好的语句; 参数类型推断不出时改用 text 再试一次
     Private Function Query(pg As PgStmt, c As Ctx, f As Func(Of NpgsqlDataReader, Object)) As Object
-        If Trace Then Console.WriteLine("[" & Spid & "]   pg: " & pg.Sql)
+        Log("  pg: " & pg.Sql)
         Using cmd As New NpgsqlCommand(pg.Sql, Conn)
             cmd.CommandTimeout = 0
             For Each name In pg.Vars
@@ -509,7 +523,7 @@ Public Class Session
                 Using rd = cmd.ExecuteReader()
                     Return f(rd)
                 End Using
-            Catch ex As PostgresException When (ex.SqlState = "42P18" OrElse ex.SqlState = "42725" OrElse ex.SqlState = "42883") AndAlso cmd.Parameters.Any(Function(p) p.NpgsqlDbType = NpgsqlDbType.Unknown)
+            Catch ex As PostgresException When (ex.SqlState = "42P18" OrElse ex.SqlState = "42P08" OrElse ex.SqlState = "42725" OrElse ex.SqlState = "42883") AndAlso cmd.Parameters.Any(Function(p) p.NpgsqlDbType = NpgsqlDbType.Unknown)
                 For Each p As NpgsqlParameter In cmd.Parameters
                     If p.NpgsqlDbType = NpgsqlDbType.Unknown Then p.NpgsqlDbType = NpgsqlDbType.Text
                 Next
@@ -526,7 +540,7 @@ Public Class Session
             Dim e = Close(toks, 0)
             Dim pg As PgStmt = Nothing
             Dim sql = CStr(Coerce(Eval(pg, toks.GetRange(1, e - 1), c), "nvarchar"))
-            If Trace Then Console.WriteLine("[" & Spid & "]   exec: " & sql)
+            Log("  exec: " & sql)
             ExecList(Catalog.Parse(If(sql, "")), New Ctx)
             Return
         End If
@@ -583,7 +597,7 @@ Public Class Session
                 c.Vars(a.Name) = New VarBox(a.Type, a.Value)
             End If
         Next
-        If Trace Then Console.WriteLine("[" & Spid & "]   sql: " & sql)
+        Log("  sql: " & sql)
         ExecList(Catalog.Parse(If(sql, "")), c)
     End Sub
 
@@ -620,11 +634,14 @@ Public Class Session
             End If
             c.Vars(d.Name) = New VarBox(d.Type, Coerce(v, d.Type))
         Next
+        ' 过程里的 SET NOCOUNT 随过程结束而还原
+        Dim nc = NoCount
         Depth += 1
         Try
             ExecList(p.Body, c)
         Finally
             Depth -= 1
+            NoCount = nc
         End Try
         Out.ReturnStatus(c.ReturnValue)
         Out.Done(DONEPROC, MORE, 0, 0)

@@ -401,14 +401,13 @@ Public Module Lexer
         e = StmtEnd(toks, i, True)
         s.Toks = toks.GetRange(i, e - i)
         i = e
-        If s.Toks.Count > 2 AndAlso t.IsWord("SELECT") AndAlso s.Toks(1).Kind = TK.Var AndAlso s.Toks(2).IsOp("=") Then SelectAssign(s)
+        If t.IsWord("SELECT") Then SelectAssign(s)
         Return s
     End Function
 
-    ' SELECT @a = x, @b = y FROM ...: 去掉赋值部分, 记下变量
+    ' SELECT [TOP n] @a = x, @b = y FROM ...: 去掉赋值部分, 记下变量
     Private Sub SelectAssign(s As Stmt)
-        s.Kind = "SELECTSET"
-        s.Assign = New List(Of String)
+        Dim assign As New List(Of String)
         Dim l As New List(Of Tok)
         Dim depth = 0
         Dim k = 0
@@ -416,14 +415,18 @@ Public Module Lexer
             Dim t = s.Toks(k)
             If t.IsOp("(") Then depth += 1
             If t.IsOp(")") Then depth -= 1
-            If depth = 0 AndAlso t.Kind = TK.Var AndAlso k + 1 < s.Toks.Count AndAlso s.Toks(k + 1).IsOp("=") AndAlso (s.Toks(k - 1).IsWord("SELECT") OrElse s.Toks(k - 1).IsOp(",")) Then
-                s.Assign.Add(t.Up)
+            Dim prev = s.Toks(Math.Max(k - 1, 0))
+            If depth = 0 AndAlso t.Kind = TK.Var AndAlso k + 1 < s.Toks.Count AndAlso s.Toks(k + 1).IsOp("=") AndAlso (prev.IsWord("SELECT") OrElse prev.IsOp(",") OrElse (k > 1 AndAlso s.Toks(k - 2).IsWord("TOP"))) Then
+                assign.Add(t.Up)
                 k += 2
             Else
                 l.Add(t)
                 k += 1
             End If
         End While
+        If assign.Count = 0 Then Return
+        s.Kind = "SELECTSET"
+        s.Assign = assign
         s.Toks = l
     End Sub
 End Module

@@ -9,6 +9,7 @@ Module Program
         "CREATE EXTENSION IF NOT EXISTS citext",
         "CREATE SCHEMA IF NOT EXISTS tds",
         "CREATE TABLE IF NOT EXISTS tds.columns (tbl text NOT NULL, col text NOT NULL, spelt text NOT NULL, decl text NOT NULL, PRIMARY KEY (tbl, col))",
+        "ALTER TABLE tds.columns ADD COLUMN IF NOT EXISTS nullable boolean NOT NULL DEFAULT true",
         "CREATE TABLE IF NOT EXISTS tds.procs (name text PRIMARY KEY, body text NOT NULL)",
         "CREATE OR REPLACE FUNCTION tds.datediff(u text, a timestamp, b timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS $$ SELECT CASE " &
             "WHEN u IN ('year','yy','yyyy') THEN (extract(year FROM b) - extract(year FROM a))::int " &

@@ -271,6 +271,7 @@ Public Class TdsConnection
                     Case &H10 : Login(data)
                     Case &H1, &H3 : Request(type, status, data)
                     Case &H6
+                        If Sess IsNot Nothing Then Sess.Log("attention")
                         Dim o As New TdsOut
                         o.Done(Session.DONE, &H20, 0, 0)
                         Send(o)
