@@ -106,12 +106,7 @@ Public Module Catalog
         Dim i = 1
         If toks(i).IsWord("OR") Then i += 2
         i += 1
-        p.Name = toks(i).Text
-        i += 1
-        While i + 1 < toks.Count AndAlso toks(i).IsOp(".")
-            p.Name = toks(i + 1).Text
-            i += 2
-        End While
+        p.Name = ReadName(toks, i)
         Dim paren = toks(i).IsOp("(")
         If paren Then i += 1
         While i < toks.Count AndAlso toks(i).Kind = TK.Var
@@ -452,61 +447,34 @@ Public Class Session
         Return v
     End Function
 
+    Private Shared ReadOnly NullTypes As New Dictionary(Of String, NpgsqlDbType) From {
+        {"int", NpgsqlDbType.Integer}, {"integer", NpgsqlDbType.Integer}, {"bigint", NpgsqlDbType.Bigint}, {"smallint", NpgsqlDbType.Smallint},
+        {"tinyint", NpgsqlDbType.Smallint}, {"bit", NpgsqlDbType.Smallint}, {"decimal", NpgsqlDbType.Numeric}, {"numeric", NpgsqlDbType.Numeric},
+        {"money", NpgsqlDbType.Numeric}, {"smallmoney", NpgsqlDbType.Numeric}, {"float", NpgsqlDbType.Double}, {"real", NpgsqlDbType.Real},
+        {"datetime", NpgsqlDbType.Timestamp}, {"smalldatetime", NpgsqlDbType.Timestamp}, {"datetime2", NpgsqlDbType.Timestamp}, {"date", NpgsqlDbType.Timestamp},
+        {"uniqueidentifier", NpgsqlDbType.Uuid}, {"varbinary", NpgsqlDbType.Bytea}, {"binary", NpgsqlDbType.Bytea}, {"image", NpgsqlDbType.Bytea}}
+    Private Shared ReadOnly NetTypes As New Dictionary(Of Type, NpgsqlDbType) From {
+        {GetType(Integer), NpgsqlDbType.Integer}, {GetType(Long), NpgsqlDbType.Bigint}, {GetType(Decimal), NpgsqlDbType.Numeric},
+        {GetType(Double), NpgsqlDbType.Double}, {GetType(Single), NpgsqlDbType.Real}, {GetType(Guid), NpgsqlDbType.Uuid}, {GetType(Byte()), NpgsqlDbType.Bytea}}
+
     ' 字符串参数不带类型(unknown), 由 PostgreSQL 按上下文推断, 如 SQL Server 的隐式转换
     Private Shared Function MakeParam(v As Object, typ As String, asText As Boolean) As NpgsqlParameter
-        Dim p As New NpgsqlParameter
-        Dim str = If(asText, NpgsqlDbType.Text, NpgsqlDbType.Unknown)
+        Dim p As New NpgsqlParameter With {.Value = v}
+        Dim t = If(asText, NpgsqlDbType.Text, NpgsqlDbType.Unknown)
         If v Is Nothing OrElse v Is DBNull.Value Then
             p.Value = DBNull.Value
-            Select Case typ
-                Case "int", "integer" : p.NpgsqlDbType = NpgsqlDbType.Integer
-                Case "bigint" : p.NpgsqlDbType = NpgsqlDbType.Bigint
-                Case "smallint", "tinyint", "bit" : p.NpgsqlDbType = NpgsqlDbType.Smallint
-                Case "decimal", "numeric", "money", "smallmoney" : p.NpgsqlDbType = NpgsqlDbType.Numeric
-                Case "float" : p.NpgsqlDbType = NpgsqlDbType.Double
-                Case "real" : p.NpgsqlDbType = NpgsqlDbType.Real
-                Case "datetime", "smalldatetime", "datetime2", "date" : p.NpgsqlDbType = NpgsqlDbType.Timestamp
-                Case "uniqueidentifier" : p.NpgsqlDbType = NpgsqlDbType.Uuid
-                Case "varbinary", "binary", "image" : p.NpgsqlDbType = NpgsqlDbType.Bytea
-                Case Else : p.NpgsqlDbType = str
-            End Select
-        ElseIf TypeOf v Is String Then
-            p.NpgsqlDbType = str
-            p.Value = v
-        ElseIf TypeOf v Is Boolean Then
-            p.NpgsqlDbType = NpgsqlDbType.Smallint
-            p.Value = CShort(If(CBool(v), 1, 0))
-        ElseIf TypeOf v Is Byte OrElse TypeOf v Is Short Then
-            p.NpgsqlDbType = NpgsqlDbType.Smallint
-            p.Value = CShort(v)
-        ElseIf TypeOf v Is Integer Then
-            p.NpgsqlDbType = NpgsqlDbType.Integer
-            p.Value = v
-        ElseIf TypeOf v Is Long Then
-            p.NpgsqlDbType = NpgsqlDbType.Bigint
-            p.Value = v
-        ElseIf TypeOf v Is Decimal Then
-            p.NpgsqlDbType = NpgsqlDbType.Numeric
-            p.Value = v
-        ElseIf TypeOf v Is Double Then
-            p.NpgsqlDbType = NpgsqlDbType.Double
-            p.Value = v
-        ElseIf TypeOf v Is Single Then
-            p.NpgsqlDbType = NpgsqlDbType.Real
-            p.Value = v
+            If Not NullTypes.TryGetValue(If(typ, ""), t) Then t = If(asText, NpgsqlDbType.Text, NpgsqlDbType.Unknown)
+        ElseIf TypeOf v Is Boolean OrElse TypeOf v Is Byte OrElse TypeOf v Is Short Then
+            t = NpgsqlDbType.Smallint
+            p.Value = CShort(If(TypeOf v Is Boolean, If(CBool(v), 1, 0), v))
         ElseIf TypeOf v Is DateTime Then
-            p.NpgsqlDbType = NpgsqlDbType.Timestamp
+            t = NpgsqlDbType.Timestamp
             p.Value = DateTime.SpecifyKind(CDate(v), DateTimeKind.Unspecified)
-        ElseIf TypeOf v Is Guid Then
-            p.NpgsqlDbType = NpgsqlDbType.Uuid
-            p.Value = v
-        ElseIf TypeOf v Is Byte() Then
-            p.NpgsqlDbType = NpgsqlDbType.Bytea
-            p.Value = v
-        Else
-            p.NpgsqlDbType = str
+        ElseIf Not NetTypes.TryGetValue(v.GetType(), t) Then
+            t = If(asText, NpgsqlDbType.Text, NpgsqlDbType.Unknown)
             p.Value = v.ToString()
         End If
+        p.NpgsqlDbType = t
         Return p
     End Function
 
@@ -550,12 +518,7 @@ Public Class Session
             retVar = toks(0).Up
             i = 2
         End If
-        Dim name = toks(i).Text
-        i += 1
-        While i + 1 < toks.Count AndAlso toks(i).IsOp(".")
-            name = toks(i + 1).Text
-            i += 2
-        End While
+        Dim name = ReadName(toks, i)
         Dim args As New List(Of RpcParam)
         For Each a In Split(toks, i, toks.Count)
             If a.Count = 0 Then Continue For

@@ -111,44 +111,9 @@ Public Module Lexer
                 Loop
             ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso nx = "'"c) Then
                 If c <> "'"c Then i += 1
-                i += 1
-                Dim sb As New StringBuilder
-                Do
-                    If i >= n Then Throw New TsqlException("Unclosed quotation mark after the character string '" & sb.ToString() & "'.", 105)
-                    If sql(i) = "'"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = "'"c Then
-                            sb.Append("'"c)
-                            i += 2
-                        Else
-                            i += 1
-                            Exit Do
-                        End If
-                    Else
-                        sb.Append(sql(i))
-                        i += 1
-                    End If
-                Loop
-                r.Add(New Tok(TK.Str, sb.ToString(), st))
+                r.Add(New Tok(TK.Str, Quoted(sql, i, "'"c, "character string"), st))
             ElseIf c = "["c OrElse c = """"c Then
-                Dim close = If(c = "["c, "]"c, """"c)
-                i += 1
-                Dim sb As New StringBuilder
-                Do
-                    If i >= n Then Throw New TsqlException("Unclosed quotation mark after the identifier '" & sb.ToString() & "'.", 105)
-                    If sql(i) = close Then
-                        If i + 1 < n AndAlso sql(i + 1) = close Then
-                            sb.Append(close)
-                            i += 2
-                        Else
-                            i += 1
-                            Exit Do
-                        End If
-                    Else
-                        sb.Append(sql(i))
-                        i += 1
-                    End If
-                Loop
-                r.Add(New Tok(TK.QIdent, sb.ToString(), st))
+                r.Add(New Tok(TK.QIdent, Quoted(sql, i, If(c = "["c, "]"c, """"c), "identifier"), st))
             ElseIf c = "@"c Then
                 i += 1
                 If i < n AndAlso sql(i) = "@"c Then i += 1
@@ -184,6 +149,27 @@ Public Module Lexer
             End If
         End While
         Return r
+    End Function
+
+    ' 引号或方括号里的文字; 收尾字符成对写表示它本身
+    Private Function Quoted(sql As String, ByRef i As Integer, close As Char, what As String) As String
+        Dim sb As New StringBuilder
+        i += 1
+        Do
+            If i >= sql.Length Then Throw New TsqlException("Unclosed quotation mark after the " & what & " '" & sb.ToString() & "'.", 105)
+            If sql(i) = close Then
+                If i + 1 < sql.Length AndAlso sql(i + 1) = close Then
+                    sb.Append(close)
+                    i += 2
+                Else
+                    i += 1
+                    Return sb.ToString()
+                End If
+            Else
+                sb.Append(sql(i))
+                i += 1
+            End If
+        Loop
     End Function
 
     Private Function IsNameChar(c As Char) As Boolean

@@ -291,7 +291,7 @@ Public Module Translator
     End Function
 
     ' 名称可带架构: [dbo].[x] → x
-    Private Function ReadName(l As List(Of Tok), ByRef i As Integer) As String
+    Public Function ReadName(l As List(Of Tok), ByRef i As Integer) As String
         Dim name = l(i).Text
         i += 1
         While i + 1 < l.Count AndAlso l(i).IsOp(".")
