@@ -42,7 +42,7 @@ if [ ! -f "$RUN/pgdata/PG_VERSION" ]; then
 fi
 [ "$(id -u)" = 0 ] && chown postgres "$RUN"
 asuser "$(pgbin pg_ctl)" -D "$RUN/pgdata" -l "$RUN/postgres.log" -w \
-  -o "-p $PGPORT -k $RUN -c listen_addresses=127.0.0.1" start >/dev/null
+  -o "-p $PGPORT -k $RUN -c listen_addresses=127.0.0.1 -c max_connections=300" start >/dev/null
 SQLSERVER="$ROOT/stubs/SqlServer/bin/SqlServer.dll"
 if [ -f "$SQLSERVER" ]; then
   if ! "$(pgbin psql)" -h 127.0.0.1 -p $PGPORT -U postgres -Atc "select 1 from pg_database where datname='velrolor'" postgres | grep -q 1; then
