@@ -24,7 +24,7 @@ Partial Public Class _ALIPAYNOTIFY
             Dim sign As String = Request.Form("sign")
             '打印log
             Dim log_text As String = "responseTxt=" + responseTxt + vbLf + " notify_url_log:sign=" + Request.Form("sign") + "&mysign=" + aliapynotify.Mysign + vbLf + " notify回来的参数：" + AlipayFunction.Create_linkstring(array_notify)
-            AlipayFunction.log_result(Server.MapPath("log/" & DateTime.Now.ToString().Replace(":", "")) & ".txt", log_text)
+            AlipayFunction.log_result(Server.MapPath("log/" & DateTime.Now.ToString("yyyyMMddHHmmss")) & ".txt", log_text)
             ' Both checks must pass: the gateway's verification reply must be exactly "true" and
             ' the locally computed signature must equal the posted sign. Otherwise the reply is
             ' "fail".

@@ -242,7 +242,7 @@ Public Class _notify_url
                     Call YTGlobal.WriteFile(ID & "-5.txt", ls & TradeStatus)
                     Response.Write("success")
                 End If
-                Call YTGlobal.WriteFile(ID & "-" & DateTime.Now.ToString.Replace(":", "") & ".txt", ls & TradeStatus & "|" & trade_status)
+                Call YTGlobal.WriteFile(ID & "-" & DateTime.Now.ToString("yyyyMMddHHmmss") & ".txt", ls & TradeStatus & "|" & trade_status)
                 If trade_status <> "" Then
                     DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder] Set O_TradeStatus='" & trade_status & "',O_trade_no='" & Replace(trade_no, "'", "''") & "' Where O_ID=" & ID)
                 End If
