@@ -123,7 +123,7 @@ Partial Public Class Admin_ComCategory
             End If
             Reader.Close()
         Next
-        Errstr = "<script>alert('删除成功!');location='Admin_ComCategory.aspx?ComID=" & ComID & "&TID=" & TPID & "';</script>"
+        Errstr = "<script>alert('删除成功!');location='Admin_ComCategory.aspx?ComID=" & ComID & "&T=" & T & "&TID=" & TPID & "';</script>"
     End Sub
 
     Sub Add()

@@ -16,7 +16,7 @@ Partial Class Admin_ComViewProductOrder
         End If
         Dim rdt As DataTable
         Dim ID As Integer = Strint(Request.QueryString("ID"))
-        rdt = ExecuteDataset("SELECT U_ID,U_ComName,P_ID,P_Name,O_StartDate,O_Quantity,O_RealName,O_Tel,O_Mobile,O_add,O_Text,O_Zip,O_Price,O_Count,O_LogisticsType FROM [" & ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder] INNER JOIN [" & ConfigurationManager.AppSettings("TablePrefix") & "User] ON O_ComID = U_ID INNER JOIN [" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct] ON U_ID = P_ComID Where O_ID=" & ID).Tables(0)
+        rdt = ExecuteDataset("SELECT U_ID,U_ComName,P_ID,P_Name,O_StartDate,O_Quantity,O_RealName,O_Tel,O_Mobile,O_add,O_Text,O_Zip,O_Price,O_Count,O_LogisticsType FROM [" & ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder] INNER JOIN [" & ConfigurationManager.AppSettings("TablePrefix") & "User] ON O_ComID = U_ID INNER JOIN [" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct] ON O_PID = P_ID Where O_ID=" & ID).Tables(0)
         ' When no order row matches the ID, a parameter error is shown instead.
         If rdt.Rows.Count > 0 Then
             Navigation.Text = "<a href=""Admin_ComProductOrder.aspx?ComID=" & Server.UrlEncode(rdt.Rows(0)("U_ID").ToString) & """>" & Server.HtmlEncode(rdt.Rows(0)("U_ComName").ToString) & "</a> &gt; <a href=""Admin_ComProductOrder.aspx?PID=" & Server.UrlEncode(rdt.Rows(0)("P_ID").ToString) & """>" & Server.HtmlEncode(rdt.Rows(0)("P_Name").ToString) & "</a>"
