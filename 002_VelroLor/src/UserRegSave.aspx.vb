@@ -51,7 +51,7 @@ Public Class _UserCenter_UserRegSave
                 errmsg = errmsg & "系统不接受全数字的用户名注册.<br />"
             End If
             If errmsg = "" Then
-                If Convert.ToInt32(DbHelper.ExecuteNonQuery("Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_UserName='" & UserName & "'")) > 0 Then
+                If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_UserName='" & UserName & "'")) > 0 Then
                     errmsg = errmsg & "用户名已被占用.<br />"
                 End If
             End If
@@ -73,7 +73,7 @@ Public Class _UserCenter_UserRegSave
                 If Not YTGlobal.ReTest(Email, "email") Then
                     errmsg = errmsg & "Email不合法.<br />"
                 Else
-                    If Convert.ToInt32(DbHelper.ExecuteNonQuery("Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_Email='" & Email & "'")) > 0 Then
+                    If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_Email='" & Email & "'")) > 0 Then
                         errmsg = errmsg & "Email已被占用.<br />"
                     End If
                 End If
