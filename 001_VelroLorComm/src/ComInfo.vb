@@ -295,7 +295,7 @@ Public Class ComInfo
         End If
         If Temp(3) <> "" Then Temp(3) = Regex.Replace(Temp(3), "[^\w,|]", "")
         If Temp(3) = "" Then
-            Temp(3) = "N_ID,N_Name"
+            Temp(3) = "N_ID,N_Title"
         Else
             Temp(3) = "N_" & Replace(Temp(3).Replace(",", "|"), "|", ",N_")
         End If

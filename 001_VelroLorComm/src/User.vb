@@ -47,7 +47,7 @@ Public Class User
             End If
         End If
         If rs.Rows(0)("U_Mark") = 1 Then
-            isError = "jslogin.aspx?act=logo&un=" & rs.Rows(0)("U_UserName") & "&up=" & uPass & "&u=" & YTGlobal.MD5(rs.Rows(0)("U_UserName") & UserPass & ConfigurationManager.AppSettings("CacheName"), 32)
+            isError = "jslogin.aspx?act=logo&un=" & rs.Rows(0)("U_UserName") & "&up=" & uPass & "&u=" & YTGlobal.MD5(rs.Rows(0)("U_UserName") & uPass & ConfigurationManager.AppSettings("CacheName"), 32)
             HttpContext.Current.Response.Cookies(ConfigurationManager.AppSettings("CacheName"))("LoginIp") = rs.Rows(0)("U_LoginIp").ToString
             HttpContext.Current.Response.Cookies(ConfigurationManager.AppSettings("CacheName"))("LoginDate") = rs.Rows(0)("U_LoginDate").ToString
             HttpContext.Current.Response.Cookies(ConfigurationManager.AppSettings("CacheName"))("UserName") = HttpContext.Current.Server.UrlEncode(rs.Rows(0)("U_UserName").ToString)

@@ -182,7 +182,7 @@ Public Class _Company_NewsList
         Dim SortField As String
         ATemplate(5) = LCase(ATemplate(5))
         If ATemplate(5) = "" OrElse ATemplate(5) = "*" Then
-            ATemplate(5) = "id,name"
+            ATemplate(5) = "id,title"
         ElseIf InStr("," & ATemplate(5) & ",", ",id,") = 0 Then
             ATemplate(5) += ",id"
         End If

@@ -15,9 +15,9 @@ Public Class Upload
         '在此处放置初始化页的用户代码
         RanNum = YTGlobal.ReplaceTitle(Request.QueryString("r"))
         ReturnID = Request.QueryString("ID")
-        Dim LinkQuery As String = "?r=" & Server.UrlEncode(RanNum) & "&t=" & T & "&ID=" & Server.UrlEncode(ReturnID)
         T = YTGlobal.Strint(Request.QueryString("t"))
         If T <> 0 Then T = 1
+        Dim LinkQuery As String = "?r=" & Server.UrlEncode(RanNum) & "&t=" & T & "&ID=" & Server.UrlEncode(ReturnID)
         If Not (RanNum.Length >= 14 AndAlso RanNum.Length <= 18 AndAlso IsDate(Left(RanNum, 4) & "-" & Mid(RanNum, 5, 2) & "-" & Mid(RanNum, 7, 2))) Then
             Response.Write("随机码错误！")
             Response.End()

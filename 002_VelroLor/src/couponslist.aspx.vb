@@ -36,10 +36,10 @@ Public Class _Company_CouponsList
             YTGlobal.ShowErr("模板文件错误！")
         End If
         TemplateArr(5) = LCase(TemplateArr(5))
-        ' An empty field list or "*" becomes id,name. Otherwise id is added if missing, and the
+        ' An empty field list or "*" becomes id,title. Otherwise id is added if missing, and the
         ' commas around the list stop "pid" from counting as "id".
         If TemplateArr(5) = "" OrElse TemplateArr(5) = "*" Then
-            TemplateArr(5) = "id,name"
+            TemplateArr(5) = "id,title"
         Else
             If InStr("," & TemplateArr(5) & ",", ",id,") = 0 Then
                 TemplateArr(5) = TemplateArr(5) & ",id"
