@@ -56,7 +56,7 @@ Partial Class _UserCenter_UserAuthEmail
 		Response.End()
 		End If
 
-		CheckLogin("<script>location='" & AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserAuthEmail.aspx") & "'</script>")
+		CheckLogin("<script>location='" & AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserCenter/UserAuthEmail.aspx") & "'</script>")
 
 
 		UserID = Strint(Session(AppSettings("CacheName") & "_UserID"))

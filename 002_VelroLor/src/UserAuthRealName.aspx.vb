@@ -23,7 +23,7 @@ Public Class _UserCenter_UserAuthRealName
         Dim Act As String = LCase(ReplaceTitle(Request.QueryString("act")))
         Dim field As String
         Dim dt As DataTable
-        CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserAuthRealName.aspx") & "'</script>")
+        CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserCenter/UserAuthRealName.aspx") & "'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim UserSet As Array = GetCache("userset")
         ' Slot 17 of the cached user settings switches this page; "0" stops it before any database

@@ -9,7 +9,7 @@ Public Class _UserCenter_UserComments
     Public ShowUrl, DelUrl As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & YTGlobal.PageLink("UserComments.aspx") & "'</script>")
+        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & YTGlobal.PageLink("UserCenter/UserComments.aspx") & "'</script>")
         Dim UserID As Integer = YTGlobal.Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID")), AdType As Integer = YTGlobal.Strint(Request.QueryString("T"))
         ' Any nonzero T becomes 1, so there are only two modes: 0 for Info and 1 for News.
         If AdType <> 0 Then AdType = 1

@@ -14,7 +14,7 @@ Partial Public Class _UserCenter_UserEditPass
 
     '修改密码
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & YTGlobal.PageLink("UserEditPass.aspx") & "'</script>")
+        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & YTGlobal.PageLink("UserCenter/UserEditPass.aspx") & "'</script>")
         Dim UserID As Integer
         Dim Pass, NPass As String
         UserID = YTGlobal.Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))

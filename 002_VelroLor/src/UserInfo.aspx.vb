@@ -14,7 +14,7 @@ Partial Class _UserCenter_UserInfo
     Public TID As Integer, TPID As Integer, TRootID As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserInfo.aspx'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserInfo.aspx'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Key = ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
         T = Strint(Request.QueryString("T"))

@@ -12,7 +12,7 @@ Partial Public Class _UserCenter_UserInfoCharges
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ThisID = YTGlobal.Strint(Request.QueryString("ID"))
-        YTGlobal.CheckLogin("<script>alert('请先登陆！');location='" & YTGlobal.PageLink("login.aspx?Page=UserInfoCharges.aspx?ID=" & ThisID) & "'</script>")
+        YTGlobal.CheckLogin("<script>alert('请先登陆！');location='" & YTGlobal.PageLink(ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserInfoCharges.aspx?ID=" & ThisID) & "'</script>")
         UserID = YTGlobal.Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
 
         DName = YTGlobal.GetCache("VirSet")(1) & YTGlobal.GetCache("VirSet")(0)

@@ -17,7 +17,7 @@ Public Class _UserCenter_UserInfoEdit
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '在此处放置用户代码以初始化页面
         Dim ID As Integer = Comm.YTGlobal.Strint(Request.QueryString("ID"))
-        Comm.YTGlobal.CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & Comm.YTGlobal.PageLink("UserInfoEdit.aspx?ID=" & ID) & "'</script>")
+        Comm.YTGlobal.CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & Comm.YTGlobal.PageLink("UserCenter/UserInfoEdit.aspx?ID=" & ID) & "'</script>")
         Dim UserID As Integer = Comm.YTGlobal.Strint(Session(System.Configuration.ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim Dt As DataTable
         Dim Optional1arr() As String

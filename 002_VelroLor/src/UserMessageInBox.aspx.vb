@@ -11,7 +11,7 @@ Partial Class _UserCenter_UserMessageInBox
     Public ShowUrl As String
     Public DelUrl As String
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserMessageInBox.aspx") & "'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserCenter/UserMessageInBox.aspx") & "'</script>")
         UserID = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim intCounts As Integer
         Dim UserStatus As String = ""

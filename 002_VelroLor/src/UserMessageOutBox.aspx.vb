@@ -6,7 +6,7 @@ Partial Class _UserCenter_UserMessageOutBox
     Inherits System.Web.UI.Page
     Dim UserID As Integer
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserMessageOutBox.aspx'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserMessageOutBox.aspx'</script>")
         UserID = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         ' User is joined on the receiver, so U_UserName is the recipient. Messages whose receiver
         ' has no User row are not counted.

@@ -4,7 +4,7 @@ Imports VelroLor.Data
 Partial Class _UserCenter_UserMessageSend
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>alert('请先登陆！');location='login.aspx?Page=UserMessageSend.aspx'</script>")
+        CheckLogin("<script>alert('请先登陆！');location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserMessageSend.aspx'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         ' Only act=save posts a message. Any other request just renders the page.
         If LCase(ReplaceTitle(Request.QueryString("act"))) = "save" Then

@@ -9,7 +9,7 @@ Partial Class _UserCenter_UserMessageShow
     Public M_Title As String
     Public M_Text As String
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserMessageShow.aspx'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserMessageShow.aspx'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim ID As Integer = Strint(Request.QueryString("ID"))
         ' A message is readable if it is addressed to this user or to receiver 1. A missing or

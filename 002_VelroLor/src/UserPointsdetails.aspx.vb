@@ -7,7 +7,7 @@ Partial Class _UserCenter_UserPointsdetails
     Public T As Integer
     Dim UserID As Integer
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserPointsDetails.aspx'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserPointsDetails.aspx'</script>")
         UserID = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         T = Strint(Request.QueryString("T"))
         ' Any nonzero T becomes 1, so only C_Type 0 or 1 is ever queried.

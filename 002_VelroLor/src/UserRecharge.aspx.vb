@@ -15,7 +15,7 @@ Public Class _UserCenter_UserRecharge
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The login check must run first, because UserID comes from the session.
-        Call YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserRecharge.aspx'</script>")
+        Call YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserRecharge.aspx'</script>")
         Dim RechargeID, Proportion As Integer
         Dim UserID As Integer = YTGlobal.Strint(Session.Item(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         T = YTGlobal.Strint(Request.QueryString("T"))

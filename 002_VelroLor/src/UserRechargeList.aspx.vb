@@ -11,7 +11,7 @@ Partial Class _UserCenter_UserRechargeList
     Dim UserID As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserRechargeList.aspx'</script>")
+        YTGlobal.CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserRechargeList.aspx'</script>")
         UserID = YTGlobal.Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         ' Only R_Mark=1 rows of this member are counted. The pager needs this total before
         ' bindData runs, and it is passed back as @Counts.
