@@ -9,7 +9,7 @@ Partial Class _UserCenter_UserFavorites
     Public ShowUrl As String, DelUrl As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserFavorites.aspx'</script>")
+        CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserFavorites.aspx'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim Id() As String, DelID As String
         DelID = ""
@@ -32,7 +32,7 @@ Partial Class _UserCenter_UserFavorites
             Response.End()
         End If
         ShowUrl = PageLink(ConfigurationManager.AppSettings("WebPath") & "info.aspx?id=0000").Replace("0000", "{0}")
-        DelUrl = PageLink("UserComments.aspx?id={0}&act=del")
+        DelUrl = PageLink("UserFavorites.aspx?id={0}&act=del")
         TblName = "[" & ConfigurationManager.AppSettings("TablePrefix") & "Favorites],[" & ConfigurationManager.AppSettings("TablePrefix") & "Info]"
         ' F_ADID=I_ID joins each favourite to its ad, and only ads with I_Mark=1 are listed.
         Where = "I_Mark=1 And F_ADID=I_ID And F_UserID=" & UserID
