@@ -28,7 +28,7 @@ Partial Public Class _UserCenter_UserAuthMobile
         Dim Field As String
         Dim i As Integer
         Dim dt As DataTable
-        CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserAuthMobile.aspx") & "'</script>")
+        CheckLogin("<script>location='" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=" & PageLink("UserCenter/UserAuthMobile.aspx") & "'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
         Dim t As Integer = Strint(Request.QueryString("t"))
         Dim UserSet As Array = GetCache("userset")
@@ -108,6 +108,7 @@ Partial Public Class _UserCenter_UserAuthMobile
             Dim tpl As Template = New Template
             SmsContent = tpl.ShowTemplate("", SmsContent)
             tpl = Nothing
+            Dim TelField As String = Field & "U_Tel=@Tel,"
             Field = SendSms(IsTel, SmsContent, SmsID, VelroLor.Comm.YTGlobal.MD5(SmsPass, 32))
             ' "100" is the only reply treated as success. Known codes map to messages, and any
             ' other text, including exception text from SendSms, is shown as is.
@@ -148,7 +149,7 @@ Partial Public Class _UserCenter_UserAuthMobile
             ' The code is stored only after the gateway accepted the message, so a failed send
             ' keeps the earlier code valid. Code holds digits only, which is why it goes into the
             ' statement unquoted.
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Set U_Activation1=" & Code & " Where U_ID=" & UserID)
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Set " & TelField & "U_Activation1=" & Code & " Where U_ID=" & UserID, New SqlClient.SqlParameter("@Tel", IsTel))
             Response.Write("<script>alert('短信已发送，请注意查收！');location='" & PageLink("UserAuthMobile.aspx?t=2") & "';</script>")
             Response.End()
         ElseIf Act = "auth" Then
