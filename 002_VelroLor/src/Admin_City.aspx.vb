@@ -108,7 +108,7 @@ Partial Public Class Admin_City : Inherits System.Web.UI.Page
         XMLDoc = Nothing
     End Sub
     Sub Add()
-        Dim Name As String = YTGlobal.ReplaceTitle(Request.Form("C_Name")).Replace("&nbsp;", ""), oID As Integer = YTGlobal.Strint(Request.Form("C_OrderID")), Path As String = "", Templates As Integer = YTGlobal.Strint(Request.Form("C_Template")), IndexTemplates As Integer = YTGlobal.Strint(Request.Form("C_IndexTemplate")), Color As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Color"))), Marks As Integer = YTGlobal.Strint(Request.Form("C_Mark")), Hots As Integer = YTGlobal.Strint(Request.Form("C_Hot")), Domain As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Domain"))), ZPath As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Zm")))
+        Dim Name As String = YTGlobal.ReplaceTitle(Request.Form("C_Name")).Replace("&nbsp;", ""), oID As Integer = YTGlobal.Strint(Request.Form("C_OrderID")), Path As String = "", Templates As Integer = YTGlobal.Strint(Request.Form("C_Template_0")), IndexTemplates As Integer = YTGlobal.Strint(Request.Form("C_IndexTemplate_0")), Color As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Color"))), Marks As Integer = YTGlobal.Strint(Request.Form("C_Mark")), Hots As Integer = YTGlobal.Strint(Request.Form("C_Hot")), Domain As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Domain"))), ZPath As String = LCase(YTGlobal.ReplaceTitle(Request.Form("C_Zm")))
         If Name = "" Then
             Response.Write("<script>alert('非法提交');history.go(-1);</script>")
             Exit Sub
