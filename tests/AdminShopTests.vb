@@ -23,6 +23,38 @@ Public Class AdminShopTests
         Assert.Equal(0, P.ExitCode)
     End Sub
 
+    ' The first group of every match of Pattern in Html.
+    Private Shared Function Found(ByVal Html As String, ByVal Pattern As String) As String()
+        Return Regex.Matches(Html, Pattern).Select(Function(m) m.Groups(1).Value).ToArray
+    End Function
+
+    ' Fills a form page (fields by control ID; "{pic}" uploads a picture for the page's item) and presses its Button1.
+    Private Shared Function Fill(ByVal B As Browser, ByVal Url As String, ByVal ParamArray F() As String) As String
+        Dim Html As String = B.GetPage(Url), R As String = Regex.Match(Html, "RanNum""[^>]*value=""(\d+)""").Groups(1).Value
+        Dim Pairs As New List(Of String) From {Field(Html, "Button1"), "保存"}
+        For i As Integer = 0 To F.Length - 2 Step 2
+            Pairs.Add(Field(Html, F(i)))
+            Pairs.Add(If(F(i + 1) = "{pic}", Regex.Match(B.Upload("upload.aspx?r=" & R & "&t=0", "upload", "a.gif", Browser.Gb.GetBytes("GIF89a")), "UpFile/[^']+").Value, F(i + 1)))
+        Next
+        Return B.Submit(Url, Html, Pairs.ToArray)
+    End Function
+
+    ' Adds one of the shop's own categories (T: 0 product, 1 news, 3 photo) through the admin and gives its ID.
+    Private Shared Function Category(ByVal A As Browser, ByVal ComID As Integer, ByVal T As Integer) As String
+        Dim Url As String = "Admin/Admin_ComCategory.aspx?ComID=" & ComID & "&T=" & T
+        A.GetPage(Url)
+        A.Post(Url & "&TID=0&Act=add", "T_Name", "Cat" & T, "T_OrderID", "0")
+        Return Regex.Match(A.GetPage(Url), "T_Name_(\d+)"" value=""Cat" & T & """").Groups(1).Value
+    End Function
+
+    ' Two products made in the member centre; their IDs as the admin lists them, newest first.
+    Private Shared Function Products(ByVal M As Browser, ByVal A As Browser, ByVal ComID As Integer) As String()
+        For Each P As String In {"Kettle", "Teapot"}
+            Assert.Contains("添加成功", Fill(M, "UserCenter/ComProduct.aspx", "P_Name", P, "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel."))
+        Next
+        Return Found(A.GetPage("Admin/Admin_ComProductList.aspx?ComID=" & ComID), "Admin_ComProduct.aspx\?ID=(\d+)")
+    End Function
+
     <Fact>
     Public Sub ListFindsAShopByNameAndState()
         Dim ID As Integer, Name As String = ""
@@ -107,7 +139,7 @@ Public Class AdminShopTests
         A.Post(Url & "add", "O_Name", "Support", "O_Uin", "sup@example.com", "O_Type", "2")
         Dim Html As String = A.GetPage("Admin/Admin_ComOnline.aspx?ComID=" & ID)
         Assert.DoesNotContain("Service", Html)
-        Dim Ids = Regex.Matches(Html, "name=""O_ID"" value=""(\d+)""").Select(Function(m) m.Groups(1).Value).ToArray
+        Dim Ids = Found(Html, "name=""O_ID"" value=""(\d+)""")
         Assert.Equal(2, Ids.Length)
         Assert.Contains("非法提交", A.Submit(Url & "edit", Html, "O_Name_" & Ids(0), ""))
         Assert.Contains("修改成功", A.Submit(Url & "edit", Html, "O_Uin_" & Ids(0), "654321"))
@@ -126,7 +158,7 @@ Public Class AdminShopTests
         A.Post(Url & "add", "T_Name", "Company news", "T_OrderID", "1")
         A.Post(Url & "add", "T_Name", "Trade news", "T_OrderID", "2")
         Dim Html As String = A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1")
-        Dim Ids = Regex.Matches(Html, "name=""T_ID"" value=""(\d+)""").Select(Function(m) m.Groups(1).Value).ToArray
+        Dim Ids = Found(Html, "name=""T_ID"" value=""(\d+)""")
         Assert.Equal(2, Ids.Length)
         Assert.DoesNotContain("Trade news", A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID))
         Assert.Contains("重复", A.Submit(Url & "edit", Html, "T_Name_" & Ids(1), "Company news"))
@@ -145,14 +177,13 @@ Public Class AdminShopTests
         A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID)
         A.Post(Url & "add", "A_Title", "Who we are", "A_OrderID", "1")
         A.Post(Url & "add", "A_Title", "Where we are", "A_OrderID", "2")
-        Dim Ids = Regex.Matches(A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID), "Admin_ComAbout.aspx\?ID=(\d+)").Select(Function(m) m.Groups(1).Value).ToArray
+        Dim Ids = Found(A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID), "Admin_ComAbout.aspx\?ID=(\d+)")
         Assert.Equal(2, Ids.Length)
-        Dim Html As String = A.GetPage("Admin/Admin_ComAbout.aspx?ID=" & Ids(0))
-        Assert.Contains("请填写商铺介绍标题", A.Submit("Admin/Admin_ComAbout.aspx?ID=" & Ids(0), Html, "A_Title", "", "Button1", "保存"))
-        Assert.Contains("修改成功", A.Submit("Admin/Admin_ComAbout.aspx?ID=" & Ids(0), Html, "A_Title", "About us", "A_Text", "Founded in 1999.", "Button1", "保存"))
+        Assert.Contains("请填写商铺介绍标题", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", ""))
+        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", "About us", "A_Text", "Founded in 1999."))
         Assert.Contains("Founded in 1999.", A.GetPage("Admin/Admin_ComAbout.aspx?ID=" & Ids(0)))
         Assert.Contains("删除成功", A.GetPage(Url & "del&A_ID=" & Ids(1)))
-        Html = A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID)
+        Dim Html As String = A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID)
         Assert.Contains("About us", Html)
         Assert.DoesNotContain("Where we are", Html)
     End Sub
@@ -164,7 +195,7 @@ Public Class AdminShopTests
         Seed("Insert Into YT_ComMessage (M_Message,M_Contact,M_ComID) Values ('Do you deliver?','tel 1'," & ID & "),('Open on Sunday?','tel 2'," & ID & ");")
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComMessage.aspx?ComID=" & ID
         Dim Html As String = A.GetPage(Url)
-        Dim Ids = Regex.Matches(Html, "name=""ID"" value=""(\d+)""").Select(Function(m) m.Groups(1).Value).ToArray
+        Dim Ids = Found(Html, "name=""ID"" value=""(\d+)""")
         Assert.Equal(2, Ids.Length)
         Assert.Contains("非法提交", A.Submit(Url, Html, "M_ID", Ids(0), "M_Reply", "", "Button1", "回复"))
         A.Submit(Url, Html, "M_ID", Ids(0), "M_Reply", "Yes, we do.", "Button1", "回复")
@@ -172,5 +203,136 @@ Public Class AdminShopTests
         Html = A.GetPage(Url)
         Assert.Contains("Yes, we do.", Html)
         Assert.DoesNotContain("Do you deliver?", Html)
+    End Sub
+
+    <Fact>
+    Public Sub ProductsFilterEditDelete()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
+        Dim P() As String = Products(M, A, ID), List As String = "Admin/Admin_ComProductList.aspx?ComID=" & ID
+        Assert.Equal(2, P.Length)
+        Dim Url As String = "Admin/Admin_ComProduct.aspx?ID=" & P(1)
+        Assert.Contains("请填写产品名称", Fill(A, Url, "P_Name", ""))
+        Assert.Contains("请填写价格", Fill(A, Url, "P_Price", "0"))
+        Assert.Contains("修改成功", Fill(A, Url, "P_Name", "Steel kettle", "P_Tj", "on", "P_Type", "1"))
+        Dim Html As String = A.GetPage(List & "&Tj=1")
+        Assert.Contains("Steel kettle", Html)
+        Assert.DoesNotContain("Teapot", Html)
+        Assert.DoesNotContain("Steel kettle", A.GetPage(List & "&key=Teapot"))
+        A.GetPage(List & "&act=del&ID=" & P(0))
+        Assert.DoesNotContain("Teapot", A.GetPage(List))
+    End Sub
+
+    <Fact>
+    Public Sub OrdersListViewAndPurge()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
+        Dim P() As String = Products(M, A, ID)
+        ' Orders of the second product as the shop front writes them (site-wide ordering is off in the seed); one is a year old.
+        Seed("Insert Into YT_ProductOrder (O_UserID,O_PID,O_ComID,O_Quantity,O_RealName,O_Tel,O_Mobile,O_Add,O_Zip,O_Text,O_Price,O_Count,O_LogisticsType,O_TradeStatus,O_StartDate) Values " &
+             "(1," & P(0) & "," & ID & ",2,'Wang','010-12345678','13800000000','Main Street 2','100000','Ring first',30,70,'EMS','1',now())," &
+             "(1," & P(0) & "," & ID & ",1,'Zhao','010-12345678','13800000000','Main Street 3','100000','',30,30,'EMS','1',now() - interval '1 year');")
+        Dim O() As String = Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)")
+        Assert.Equal(2, O.Length)
+        Dim Html As String = A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=" & O(1))
+        Assert.Contains(">Teapot<", Html)
+        Assert.Contains("Wang", Html)
+        Assert.Contains("EMS：10元", Html)
+        Assert.DoesNotContain("Kettle", Html)
+        Assert.Empty(Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?PID=" & P(1)), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
+        Assert.Contains("参数错误", A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=0"))
+        A.GetPage("Admin/Admin_ComProductOrder.aspx?act=del")
+        Assert.Equal({O(1)}, Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
+    End Sub
+
+    <Fact>
+    Public Sub NewsSearchEditDelete()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
+        Dim Cat As String = Category(A, ID, 1), List As String = "Admin/Admin_ComNewsList.aspx?ComID=" & ID
+        For Each T As String In {"Opening day", "New branch"}
+            Assert.Contains("添加成功", Fill(M, "UserCenter/ComNews.aspx", "N_Title", T, "N_ComCategoryID", Cat, "N_Text", "Come and see."))
+        Next
+        Dim N() As String = Found(A.GetPage(List), "Admin_ComNews.aspx\?ID=(\d+)")
+        Assert.Equal(2, N.Length)
+        Assert.DoesNotContain("Opening day", A.GetPage(List & "&key=branch"))
+        Assert.Contains("请填写新闻标题", Fill(A, "Admin/Admin_ComNews.aspx?ID=" & N(1), "N_Title", ""))
+        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComNews.aspx?ID=" & N(1), "N_Title", "Grand opening", "N_Tj", "on"))
+        A.GetPage(List & "&act=del&ID=" & N(0))
+        Dim Html As String = A.GetPage(List)
+        Assert.Contains("Grand opening", Html)
+        Assert.DoesNotContain("New branch", Html)
+    End Sub
+
+    <Fact>
+    Public Sub CouponsFilterEditDelete()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComCouponsList.aspx?ComID=" & ID
+        For Each T As String In {"Ten off", "Free tea"}
+            Assert.Contains("添加成功", Fill(M, "UserCenter/ComCoupons.aspx", "C_Title", T, "C_Text", "At the till.", "C_StopDate", "2030-1-1", "C_PreviewPic", "{pic}", "C_Pic", "{pic}"))
+        Next
+        Dim C() As String = Found(A.GetPage(List), "Admin_ComCoupons.aspx\?ID=(\d+)")
+        Assert.Equal(2, C.Length)
+        Assert.Contains("请选择有效期", Fill(A, "Admin/Admin_ComCoupons.aspx?ID=" & C(1), "C_StopDate", "soon"))
+        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComCoupons.aspx?ID=" & C(1), "C_Title", "Ten percent off", "C_Tj", "on"))
+        Dim Html As String = A.GetPage(List & "&Tj=1")
+        Assert.Contains("Ten percent off", Html)
+        Assert.DoesNotContain("Free tea", Html)
+        A.GetPage(List & "&act=del&ID=" & C(0))
+        Assert.DoesNotContain("Free tea", A.GetPage(List))
+    End Sub
+
+    <Fact>
+    Public Sub PhotosSearchEditDelete()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
+        Dim Cat As String = Category(A, ID, 3), List As String = "Admin/Admin_ComPhotosList.aspx?ComID=" & ID
+        For Each T As String In {"Front door", "Counter"}
+            Assert.Contains("添加成功", Fill(M, "UserCenter/ComPhotos.aspx", "P_Title", T, "P_ComCategoryID", Cat, "P_Pic", "{pic}", "P_Text", "Our shop."))
+        Next
+        Dim P() As String = Found(A.GetPage(List), "Admin_ComPhotos.aspx\?ID=(\d+)")
+        Assert.Equal(2, P.Length)
+        Assert.DoesNotContain("Front door", A.GetPage(List & "&key=Counter"))
+        Assert.Contains("请填写新闻标题", Fill(A, "Admin/Admin_ComPhotos.aspx?ID=" & P(1), "P_Title", ""))
+        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComPhotos.aspx?ID=" & P(1), "P_Title", "Front window"))
+        A.GetPage(List & "&act=del&ID=" & P(0))
+        Dim Html As String = A.GetPage(List)
+        Assert.Contains("Front window", Html)
+        Assert.DoesNotContain("Counter", Html)
+    End Sub
+
+    <Fact>
+    Public Sub AdsEditDelete()
+        Dim ID As Integer, Name As String = ""
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComAdList.aspx?ComID=" & ID
+        For Each T As String In {"Spring sale", "Tea week"}
+            Assert.Contains("添加成功", Fill(M, "UserCenter/ComAd.aspx", "A_Title", T, "A_Url", "http://example.com/", "A_Pic", "{pic}"))
+        Next
+        Dim Ad() As String = Found(A.GetPage(List), "Admin_ComAd.aspx\?ID=(\d+)")
+        Assert.Equal(2, Ad.Length)
+        Assert.Contains("请填写广告链接", Fill(A, "Admin/Admin_ComAd.aspx?ID=" & Ad(1), "A_Url", ""))
+        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComAd.aspx?ID=" & Ad(1), "A_Title", "Summer sale"))
+        A.GetPage(List & "&act=del&ID=" & Ad(0))
+        Dim Html As String = A.GetPage(List)
+        Assert.Contains("Summer sale", Html)
+        Assert.DoesNotContain("Tea week", Html)
+    End Sub
+
+    <Fact>
+    Public Sub DeletingAReviewRecomputesTheRatings()
+        Dim ID As Integer, Name As String = ""
+        Shop(ID, Name)
+        ' Two reviews as the shop front saves them (it asks for a captcha): one of 5 points, one of 1.
+        Seed("Insert Into YT_ComComments (C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3,C_ComID,C_Text,C_UserID,C_Score) Values (5,5,5,5," & ID & ",'Great tea',1,5),(1,1,1,1," & ID & ",'Too slow',1,1);" &
+             "Update YT_User Set U_ComScore_5=U_ComScore_5+1,U_ComScore_1=U_ComScore_1+1,U_ComScoreCount=U_ComScoreCount+2,U_ComHaoScoreRate=50 Where U_ID=" & ID & ";")
+        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComComments.aspx?ComID=" & ID
+        Assert.Contains("共 2 条，好评率 50%", A.GetPage("Admin/Admin_ComEdit.aspx?ID=" & ID))
+        Dim C() As String = Found(A.GetPage(Url), "name=""ID"" value=""(\d+)""")
+        Assert.Equal(2, C.Length)
+        A.GetPage(Url & "&act=del&ID=" & C(0))
+        Dim Html As String = A.GetPage(Url)
+        Assert.Contains("Great tea", Html)
+        Assert.DoesNotContain("Too slow", Html)
+        Assert.Contains("共 1 条，好评率 100%", A.GetPage("Admin/Admin_ComEdit.aspx?ID=" & ID))
     End Sub
 End Class

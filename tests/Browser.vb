@@ -92,7 +92,10 @@ Public Class Browser
         For i As Integer = 0 To Fields.Length - 2 Step 2
             Content.Add(New ByteArrayContent(Gb.GetBytes(Fields(i + 1))), Fields(i))
         Next
-        Content.Add(New ByteArrayContent(Data), FieldName, FileName)
+        ' a browser sends the file's type with it (the site reads it)
+        Dim Part As New ByteArrayContent(Data)
+        Part.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/octet-stream")
+        Content.Add(Part, FieldName, FileName)
         Dim Req As New HttpRequestMessage(HttpMethod.Post, Url(Path))
         Req.Content = Content
         Return Read(Send(Req))
