@@ -37,7 +37,7 @@ Partial Class Admin_NewsRecycler
         Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Convert.ToString(Request.QueryString("Key"))))
         F_Tj = YTGlobal.Strint(Request.QueryString("Tj"))
         F_Hdp = YTGlobal.Strint(Request.QueryString("Hdp"))
-        Url = "?N_Tj=" & F_Tj & "&N_Hdp=" & F_Hdp & "&CID=" & CID & "&NID=" & C_ID & "&Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))
+        Url = "?Tj=" & F_Tj & "&Hdp=" & F_Hdp & "&CID=" & CID & "&NID=" & C_ID & "&Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))
 
         If YTGlobal.ReplaceTitle(Request.QueryString("act")) = "del" Then Del() : Return
         If YTGlobal.ReplaceTitle(Request.QueryString("act")) = "restore" Then Restore() : Return

@@ -35,7 +35,7 @@ Public Class Admin_NewsList
         End If
         N_Tj = YTGlobal.Strint(Request.QueryString("Tj"))
         N_Hdp = YTGlobal.Strint(Request.QueryString("Hdp"))
-        Url = "?N_Tj=" & N_Tj & "&N_Hdp=" & N_Hdp & "&CID=" & CID & "&NID=" & NID & "&Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))
+        Url = "?Tj=" & N_Tj & "&Hdp=" & N_Hdp & "&CID=" & CID & "&NID=" & NID & "&Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))
         If YTGlobal.ReplaceTitle(Request.QueryString("act")) = "del" Then
             Del()
         End If
