@@ -17,5 +17,6 @@ function CreateSelect(Box, Input, ID, Root, Text, Fn, Url) {
             B.append(S);
         });
     }
+    $.ajaxSetup({ mimeType: 'text/html; charset=gb2312' }); //回复为gb2312
     $.get(Url + '.aspx', { P: ID > 0 ? 2 : 0, ID: ID, r: Math.random() }, Add);
 }
