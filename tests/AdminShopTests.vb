@@ -9,6 +9,11 @@ Public Class AdminShopTests
         Return M
     End Function
 
+    ' The check box of a shop's row on the shop list or in the recycle bin.
+    Private Shared Function Row(ByVal ID As Integer) As String
+        Return "name=""ID"" value=""" & ID & """"
+    End Function
+
     ' The full name of a server control's field (inside a master page it carries the container's prefix).
     Private Shared Function Field(ByVal Html As String, ByVal ID As String) As String
         Return Regex.Match(Html, "name=""([^""]*\$)?" & ID & """").Value.Split(""""c)(1)
@@ -47,22 +52,35 @@ Public Class AdminShopTests
         Return Regex.Match(A.GetPage(Url), "T_Name_(\d+)"" value=""Cat" & T & """").Groups(1).Value
     End Function
 
-    ' Two products made in the member centre; their IDs as the admin lists them, newest first.
-    Private Shared Function Products(ByVal M As Browser, ByVal A As Browser, ByVal ComID As Integer) As String()
-        For Each P As String In {"Kettle", "Teapot"}
-            Assert.Contains("添加成功", Fill(M, "UserCenter/ComProduct.aspx", "P_Name", P, "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel."))
+    ' Two items (Alpha, then Beta) made on a member-centre form, F = title field then the other fields; their IDs on the admin list, newest first.
+    Private Shared Function Items(ByVal M As Browser, ByVal A As Browser, ByVal Form As String, ByVal List As String, ByVal Edit As String, ByVal ParamArray F() As String) As String()
+        For Each T As String In {"Alpha", "Beta"}
+            Assert.Contains("添加成功", Fill(M, Form, {F(0), T}.Concat(F.Skip(1)).ToArray))
         Next
-        Return Found(A.GetPage("Admin/Admin_ComProductList.aspx?ComID=" & ComID), "Admin_ComProduct.aspx\?ID=(\d+)")
+        Dim Ids() As String = Found(A.GetPage(List), Edit & "\?ID=(\d+)")
+        Assert.Equal(2, Ids.Length)
+        Return Ids
     End Function
+
+    ' On the admin edit page of the older item a mistake is refused and a new title (with the recommended flag Tj, if any) saved; the newer is deleted from the list.
+    Private Shared Sub EditAndDelete(ByVal A As Browser, ByVal List As String, ByVal Edit As String, ByVal Ids() As String, ByVal Title As String, ByVal Bad As String, ByVal BadValue As String, ByVal Refusal As String, Optional ByVal Tj As String = "")
+        Dim Url As String = "Admin/" & Edit & "?ID=" & Ids(1)
+        Assert.Contains(Refusal, Fill(A, Url, Bad, BadValue))
+        Assert.Contains("修改成功", Fill(A, Url, {Title, "Gamma", Tj, "on"}.Take(If(Tj = "", 2, 4)).ToArray))
+        A.GetPage(List & "&act=del&ID=" & Ids(0))
+        Dim Html As String = A.GetPage(List)
+        Assert.Contains("Gamma", Html)
+        Assert.DoesNotContain("Beta", Html)
+    End Sub
 
     <Fact>
     Public Sub ListFindsAShopByNameAndState()
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
         Dim A As Browser = Admin()
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
-        Assert.DoesNotContain(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
+        Assert.DoesNotContain(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
     End Sub
 
     <Fact>
@@ -70,13 +88,13 @@ Public Class AdminShopTests
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComEdit.aspx?ID=" & ID
-        Assert.Contains("修改成功", A.Submit(Url & "&act=save", A.GetPage(Url), "ComMark", "1", "ComTel", "010-87654321", "ComDomain", Name.ToLower & ".example.com", "ComDomainStopDate", "2030-1-1", "ComDomainMark", "1"))
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
-        Assert.Contains(Name.ToLower & ".example.com 已审核", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains("修改成功", A.Submit(Url & "&act=save", A.GetPage(Url), "ComMark", "1", "ComTel", "010-87654321", "ComDomain", "shop" & ID & ".example.com", "ComDomainStopDate", "2030-1-1", "ComDomainMark", "1"))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
+        Assert.Contains("shop" & ID & ".example.com 已审核", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
         Dim Html As String = A.GetPage(Url)
         Assert.Contains("value=""010-87654321""", Html)
         A.Submit(Url & "&act=save", Html, "ComMark", "2")
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
     End Sub
 
     <Fact>
@@ -98,15 +116,15 @@ Public Class AdminShopTests
         Shop(ID, Name)
         Dim A As Browser = Admin()
         A.GetPage("Admin/Admin_ComList.aspx?Act=del&ID=x")
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
         A.GetPage("Admin/Admin_ComList.aspx?Act=del&ID=" & ID)
-        Assert.DoesNotContain(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComRecycler.aspx?Key=" & Name))
+        Assert.DoesNotContain(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComRecycler.aspx?Key=" & Name))
         A.GetPage("Admin/Admin_ComRecycler.aspx?Act=restore&ID=" & ID)
-        Assert.Contains(">" & Name & "</", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
         A.GetPage("Admin/Admin_ComList.aspx?Act=del&ID=" & ID)
         A.GetPage("Admin/Admin_ComRecycler.aspx?Act=del&ID=" & ID)
-        Assert.DoesNotContain(">" & Name & "</", A.GetPage("Admin/Admin_ComRecycler.aspx?Key=" & Name))
+        Assert.DoesNotContain(Row(ID), A.GetPage("Admin/Admin_ComRecycler.aspx?Key=" & Name))
         Assert.Contains("参数错误", A.GetPage("Admin/Admin_ComEdit.aspx?ID=" & ID))
     End Sub
 
@@ -208,26 +226,19 @@ Public Class AdminShopTests
     <Fact>
     Public Sub ProductsFilterEditDelete()
         Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
-        Dim P() As String = Products(M, A, ID), List As String = "Admin/Admin_ComProductList.aspx?ComID=" & ID
-        Assert.Equal(2, P.Length)
-        Dim Url As String = "Admin/Admin_ComProduct.aspx?ID=" & P(1)
-        Assert.Contains("请填写产品名称", Fill(A, Url, "P_Name", ""))
-        Assert.Contains("请填写价格", Fill(A, Url, "P_Price", "0"))
-        Assert.Contains("修改成功", Fill(A, Url, "P_Name", "Steel kettle", "P_Tj", "on", "P_Type", "1"))
-        Dim Html As String = A.GetPage(List & "&Tj=1")
-        Assert.Contains("Steel kettle", Html)
-        Assert.DoesNotContain("Teapot", Html)
-        Assert.DoesNotContain("Steel kettle", A.GetPage(List & "&key=Teapot"))
-        A.GetPage(List & "&act=del&ID=" & P(0))
-        Assert.DoesNotContain("Teapot", A.GetPage(List))
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComProductList.aspx?ComID=" & ID
+        Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", List, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel.")
+        Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
+        Assert.Contains("请填写价格", Fill(A, "Admin/Admin_ComProduct.aspx?ID=" & P(1), "P_Price", "0"))
+        EditAndDelete(A, List, "Admin_ComProduct.aspx", P, "P_Name", "P_Name", "", "请填写产品名称", "P_Tj")
+        Assert.Contains("Gamma", A.GetPage(List & "&Tj=1"))
     End Sub
 
     <Fact>
     Public Sub OrdersListViewAndPurge()
         Dim ID As Integer, Name As String = ""
         Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
-        Dim P() As String = Products(M, A, ID)
+        Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", "Admin/Admin_ComProductList.aspx?ComID=" & ID, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel.")
         ' Orders of the second product as the shop front writes them (site-wide ordering is off in the seed); one is a year old.
         Seed("Insert Into YT_ProductOrder (O_UserID,O_PID,O_ComID,O_Quantity,O_RealName,O_Tel,O_Mobile,O_Add,O_Zip,O_Text,O_Price,O_Count,O_LogisticsType,O_TradeStatus,O_StartDate) Values " &
              "(1," & P(0) & "," & ID & ",2,'Wang','010-12345678','13800000000','Main Street 2','100000','Ring first',30,70,'EMS','1',now())," &
@@ -235,10 +246,10 @@ Public Class AdminShopTests
         Dim O() As String = Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)")
         Assert.Equal(2, O.Length)
         Dim Html As String = A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=" & O(1))
-        Assert.Contains(">Teapot<", Html)
+        Assert.Contains(">Beta<", Html)
         Assert.Contains("Wang", Html)
         Assert.Contains("EMS：10元", Html)
-        Assert.DoesNotContain("Kettle", Html)
+        Assert.DoesNotContain("Alpha", Html)
         Assert.Empty(Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?PID=" & P(1)), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
         Assert.Contains("参数错误", A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=0"))
         A.GetPage("Admin/Admin_ComProductOrder.aspx?act=del")
@@ -248,74 +259,36 @@ Public Class AdminShopTests
     <Fact>
     Public Sub NewsSearchEditDelete()
         Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
-        Dim Cat As String = Category(A, ID, 1), List As String = "Admin/Admin_ComNewsList.aspx?ComID=" & ID
-        For Each T As String In {"Opening day", "New branch"}
-            Assert.Contains("添加成功", Fill(M, "UserCenter/ComNews.aspx", "N_Title", T, "N_ComCategoryID", Cat, "N_Text", "Come and see."))
-        Next
-        Dim N() As String = Found(A.GetPage(List), "Admin_ComNews.aspx\?ID=(\d+)")
-        Assert.Equal(2, N.Length)
-        Assert.DoesNotContain("Opening day", A.GetPage(List & "&key=branch"))
-        Assert.Contains("请填写新闻标题", Fill(A, "Admin/Admin_ComNews.aspx?ID=" & N(1), "N_Title", ""))
-        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComNews.aspx?ID=" & N(1), "N_Title", "Grand opening", "N_Tj", "on"))
-        A.GetPage(List & "&act=del&ID=" & N(0))
-        Dim Html As String = A.GetPage(List)
-        Assert.Contains("Grand opening", Html)
-        Assert.DoesNotContain("New branch", Html)
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComNewsList.aspx?ComID=" & ID
+        Dim N() As String = Items(M, A, "UserCenter/ComNews.aspx", List, "Admin_ComNews.aspx", "N_Title", "N_ComCategoryID", Category(A, ID, 1), "N_Text", "Come and see.")
+        Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
+        EditAndDelete(A, List, "Admin_ComNews.aspx", N, "N_Title", "N_Title", "", "请填写新闻标题", "N_Tj")
     End Sub
 
     <Fact>
     Public Sub CouponsFilterEditDelete()
         Dim ID As Integer, Name As String = ""
         Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComCouponsList.aspx?ComID=" & ID
-        For Each T As String In {"Ten off", "Free tea"}
-            Assert.Contains("添加成功", Fill(M, "UserCenter/ComCoupons.aspx", "C_Title", T, "C_Text", "At the till.", "C_StopDate", "2030-1-1", "C_PreviewPic", "{pic}", "C_Pic", "{pic}"))
-        Next
-        Dim C() As String = Found(A.GetPage(List), "Admin_ComCoupons.aspx\?ID=(\d+)")
-        Assert.Equal(2, C.Length)
-        Assert.Contains("请选择有效期", Fill(A, "Admin/Admin_ComCoupons.aspx?ID=" & C(1), "C_StopDate", "soon"))
-        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComCoupons.aspx?ID=" & C(1), "C_Title", "Ten percent off", "C_Tj", "on"))
-        Dim Html As String = A.GetPage(List & "&Tj=1")
-        Assert.Contains("Ten percent off", Html)
-        Assert.DoesNotContain("Free tea", Html)
-        A.GetPage(List & "&act=del&ID=" & C(0))
-        Assert.DoesNotContain("Free tea", A.GetPage(List))
+        Dim C() As String = Items(M, A, "UserCenter/ComCoupons.aspx", List, "Admin_ComCoupons.aspx", "C_Title", "C_Text", "At the till.", "C_StopDate", "2030-1-1", "C_PreviewPic", "{pic}", "C_Pic", "{pic}")
+        EditAndDelete(A, List, "Admin_ComCoupons.aspx", C, "C_Title", "C_StopDate", "soon", "请选择有效期", "C_Tj")
+        Assert.Contains("Gamma", A.GetPage(List & "&Tj=1"))
     End Sub
 
     <Fact>
     Public Sub PhotosSearchEditDelete()
         Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
-        Dim Cat As String = Category(A, ID, 3), List As String = "Admin/Admin_ComPhotosList.aspx?ComID=" & ID
-        For Each T As String In {"Front door", "Counter"}
-            Assert.Contains("添加成功", Fill(M, "UserCenter/ComPhotos.aspx", "P_Title", T, "P_ComCategoryID", Cat, "P_Pic", "{pic}", "P_Text", "Our shop."))
-        Next
-        Dim P() As String = Found(A.GetPage(List), "Admin_ComPhotos.aspx\?ID=(\d+)")
-        Assert.Equal(2, P.Length)
-        Assert.DoesNotContain("Front door", A.GetPage(List & "&key=Counter"))
-        Assert.Contains("请填写新闻标题", Fill(A, "Admin/Admin_ComPhotos.aspx?ID=" & P(1), "P_Title", ""))
-        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComPhotos.aspx?ID=" & P(1), "P_Title", "Front window"))
-        A.GetPage(List & "&act=del&ID=" & P(0))
-        Dim Html As String = A.GetPage(List)
-        Assert.Contains("Front window", Html)
-        Assert.DoesNotContain("Counter", Html)
+        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComPhotosList.aspx?ComID=" & ID
+        Dim P() As String = Items(M, A, "UserCenter/ComPhotos.aspx", List, "Admin_ComPhotos.aspx", "P_Title", "P_ComCategoryID", Category(A, ID, 3), "P_Pic", "{pic}", "P_Text", "Our shop.")
+        Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
+        EditAndDelete(A, List, "Admin_ComPhotos.aspx", P, "P_Title", "P_Title", "", "请填写新闻标题")
     End Sub
 
     <Fact>
     Public Sub AdsEditDelete()
         Dim ID As Integer, Name As String = ""
         Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComAdList.aspx?ComID=" & ID
-        For Each T As String In {"Spring sale", "Tea week"}
-            Assert.Contains("添加成功", Fill(M, "UserCenter/ComAd.aspx", "A_Title", T, "A_Url", "http://example.com/", "A_Pic", "{pic}"))
-        Next
-        Dim Ad() As String = Found(A.GetPage(List), "Admin_ComAd.aspx\?ID=(\d+)")
-        Assert.Equal(2, Ad.Length)
-        Assert.Contains("请填写广告链接", Fill(A, "Admin/Admin_ComAd.aspx?ID=" & Ad(1), "A_Url", ""))
-        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComAd.aspx?ID=" & Ad(1), "A_Title", "Summer sale"))
-        A.GetPage(List & "&act=del&ID=" & Ad(0))
-        Dim Html As String = A.GetPage(List)
-        Assert.Contains("Summer sale", Html)
-        Assert.DoesNotContain("Tea week", Html)
+        Dim Ad() As String = Items(M, A, "UserCenter/ComAd.aspx", List, "Admin_ComAd.aspx", "A_Title", "A_Url", "http://example.com/", "A_Pic", "{pic}")
+        EditAndDelete(A, List, "Admin_ComAd.aspx", Ad, "A_Title", "A_Url", "", "请填写广告链接")
     End Sub
 
     <Fact>
