@@ -55,6 +55,7 @@ Public Class Browser
         Dim Body As String = String.Join("&", Pairs.Select(Function(p) HttpUtility.UrlEncode(p.Key, Gb) & "=" & HttpUtility.UrlEncode(If(p.Value, ""), Gb)))
         Dim Req As New HttpRequestMessage(HttpMethod.Post, Url(Path))
         Req.Content = New StringContent(Body, Encoding.ASCII, "application/x-www-form-urlencoded")
+        Req.Content.Headers.ContentType.CharSet = Nothing ' the site reads a "charset=us-ascii" body as ASCII; a browser sends none
         Return Read(Send(Req))
     End Function
 
