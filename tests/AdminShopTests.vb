@@ -44,12 +44,18 @@ Public Class AdminShopTests
         Return B.Submit(Url, Html, Pairs.ToArray)
     End Function
 
+    ' Posts each row to an admin list page's add form (its own form posts to Page&Act=add) and gives the page after.
+    Private Shared Function AddRows(ByVal A As Browser, ByVal Page As String, ByVal ParamArray Rows As String()()) As String
+        A.GetPage(Page)
+        For Each R As String() In Rows
+            A.Post(Page & "&Act=add", R)
+        Next
+        Return A.GetPage(Page)
+    End Function
+
     ' Adds one of the shop's own categories (T: 0 product, 1 news, 3 photo) through the admin and gives its ID.
     Private Shared Function Category(ByVal A As Browser, ByVal ComID As Integer, ByVal T As Integer) As String
-        Dim Url As String = "Admin/Admin_ComCategory.aspx?ComID=" & ComID & "&T=" & T
-        A.GetPage(Url)
-        A.Post(Url & "&TID=0&Act=add", "T_Name", "Cat" & T, "T_OrderID", "0")
-        Return Regex.Match(A.GetPage(Url), "T_Name_(\d+)"" value=""Cat" & T & """").Groups(1).Value
+        Return Regex.Match(AddRows(A, "Admin/Admin_ComCategory.aspx?ComID=" & ComID & "&T=" & T & "&TID=0", {"T_Name", "Cat" & T, "T_OrderID", "0"}), "T_Name_(\d+)"" value=""Cat" & T & """").Groups(1).Value
     End Function
 
     ' Two items (Alpha, then Beta) made on a member-centre form, F = title field then the other fields; their IDs on the admin list, newest first.
@@ -132,37 +138,30 @@ Public Class AdminShopTests
     Public Sub MenuAddEditDelete()
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
-        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComMenu.aspx?ComID=" & ID & "&TID=0&Act="
-        A.GetPage("Admin/Admin_ComMenu.aspx?ComID=" & ID)
-        A.Post(Url & "add", "T_Name", "Home", "T_Selcoltype", "index", "T_Target", "_self", "T_OrderID", "1")
-        A.Post(Url & "add", "T_Name", "Elsewhere", "T_Selcoltype", "0", "T_Url", "http://example.com/", "T_OrderID", "2")
-        Dim Html As String = A.GetPage("Admin/Admin_ComMenu.aspx?ComID=" & ID)
+        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComMenu.aspx?ComID=" & ID & "&TID=0"
+        Dim Html As String = AddRows(A, Page, {"T_Name", "Home", "T_Selcoltype", "index", "T_Target", "_self", "T_OrderID", "1"}, {"T_Name", "Elsewhere", "T_Selcoltype", "0", "T_Url", "http://example.com/", "T_OrderID", "2"})
         Dim Ids = {"Home", "Elsewhere"}.Select(Function(n) Regex.Match(Html, "T_Name_(\d+)"" value=""" & n & """").Groups(1).Value).ToArray
-        Assert.Contains("恭喜您！修改成功", A.Submit(Url & "edit", Html, "T_Name_" & Ids(1), "Products", "T_Selcoltype_" & Ids(1), "product"))
-        Assert.Contains("删除成功", A.GetPage(Url & "del&T_ID=" & Ids(0)))
-        Html = A.GetPage("Admin/Admin_ComMenu.aspx?ComID=" & ID)
+        Assert.Contains("恭喜您！修改成功", A.Submit(Page & "&Act=edit", Html, "T_Name_" & Ids(1), "Products", "T_Selcoltype_" & Ids(1), "product"))
+        Assert.Contains("删除成功", A.GetPage(Page & "&Act=del&T_ID=" & Ids(0)))
+        Html = A.GetPage(Page)
         Assert.Contains("T_Selcoltype_" & Ids(1) & """><option value=""0"">自定义链接</option><option value=""index"">首页</option><option value=""product"" selected", Html)
         Assert.DoesNotContain("Home", Html)
-        Assert.Contains("非法提交", A.GetPage(Url & "del&T_ID=0"))
+        Assert.Contains("非法提交", A.GetPage(Page & "&Act=del&T_ID=0"))
     End Sub
 
     <Fact>
     Public Sub OnlineContactsAddEditDelete()
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
-        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComOnline.aspx?ComID=" & ID & "&Act="
-        A.GetPage("Admin/Admin_ComOnline.aspx?ComID=" & ID)
-        A.Post(Url & "add", "O_Name", "Sales", "O_Uin", "123456", "O_Type", "0")
-        A.Post(Url & "add", "O_Name", "Service", "O_Uin", "", "O_Type", "0")
-        A.Post(Url & "add", "O_Name", "Support", "O_Uin", "sup@example.com", "O_Type", "2")
-        Dim Html As String = A.GetPage("Admin/Admin_ComOnline.aspx?ComID=" & ID)
+        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComOnline.aspx?ComID=" & ID
+        Dim Html As String = AddRows(A, Page, {"O_Name", "Sales", "O_Uin", "123456", "O_Type", "0"}, {"O_Name", "Service", "O_Uin", "", "O_Type", "0"}, {"O_Name", "Support", "O_Uin", "sup@example.com", "O_Type", "2"})
         Assert.DoesNotContain("Service", Html)
         Dim Ids = Found(Html, "name=""O_ID"" value=""(\d+)""")
         Assert.Equal(2, Ids.Length)
-        Assert.Contains("非法提交", A.Submit(Url & "edit", Html, "O_Name_" & Ids(0), ""))
-        Assert.Contains("修改成功", A.Submit(Url & "edit", Html, "O_Uin_" & Ids(0), "654321"))
-        Assert.Contains("删除成功", A.GetPage(Url & "del&O_ID=" & Ids(1)))
-        Html = A.GetPage("Admin/Admin_ComOnline.aspx?ComID=" & ID)
+        Assert.Contains("非法提交", A.Submit(Page & "&Act=edit", Html, "O_Name_" & Ids(0), ""))
+        Assert.Contains("修改成功", A.Submit(Page & "&Act=edit", Html, "O_Uin_" & Ids(0), "654321"))
+        Assert.Contains("删除成功", A.GetPage(Page & "&Act=del&O_ID=" & Ids(1)))
+        Html = A.GetPage(Page)
         Assert.Contains("654321", Html)
         Assert.DoesNotContain("Support", Html)
     End Sub
@@ -171,18 +170,15 @@ Public Class AdminShopTests
     Public Sub OwnCategoriesAddRenameDelete()
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
-        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1&TID=0&Act="
-        A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1")
-        A.Post(Url & "add", "T_Name", "Company news", "T_OrderID", "1")
-        A.Post(Url & "add", "T_Name", "Trade news", "T_OrderID", "2")
-        Dim Html As String = A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1")
+        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1&TID=0"
+        Dim Html As String = AddRows(A, Page, {"T_Name", "Company news", "T_OrderID", "1"}, {"T_Name", "Trade news", "T_OrderID", "2"})
         Dim Ids = Found(Html, "name=""T_ID"" value=""(\d+)""")
         Assert.Equal(2, Ids.Length)
         Assert.DoesNotContain("Trade news", A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID))
-        Assert.Contains("重复", A.Submit(Url & "edit", Html, "T_Name_" & Ids(1), "Company news"))
-        Assert.Contains("修改成功", A.Submit(Url & "edit", Html, "T_Name_" & Ids(1), "Market news"))
-        Assert.Contains("T=1&TID=0'", A.GetPage(Url & "del&T_ID=" & Ids(0)))
-        Html = A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1")
+        Assert.Contains("重复", A.Submit(Page & "&Act=edit", Html, "T_Name_" & Ids(1), "Company news"))
+        Assert.Contains("修改成功", A.Submit(Page & "&Act=edit", Html, "T_Name_" & Ids(1), "Market news"))
+        Assert.Contains("T=1&TID=0'", A.GetPage(Page & "&Act=del&T_ID=" & Ids(0)))
+        Html = A.GetPage(Page)
         Assert.Contains("Market news", Html)
         Assert.DoesNotContain("Company news", Html)
     End Sub
@@ -191,17 +187,14 @@ Public Class AdminShopTests
     Public Sub AboutPagesAddEditDelete()
         Dim ID As Integer, Name As String = ""
         Shop(ID, Name)
-        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComAboutList.aspx?ComID=" & ID & "&Act="
-        A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID)
-        A.Post(Url & "add", "A_Title", "Who we are", "A_OrderID", "1")
-        A.Post(Url & "add", "A_Title", "Where we are", "A_OrderID", "2")
-        Dim Ids = Found(A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID), "Admin_ComAbout.aspx\?ID=(\d+)")
+        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComAboutList.aspx?ComID=" & ID
+        Dim Ids = Found(AddRows(A, Page, {"A_Title", "Who we are", "A_OrderID", "1"}, {"A_Title", "Where we are", "A_OrderID", "2"}), "Admin_ComAbout.aspx\?ID=(\d+)")
         Assert.Equal(2, Ids.Length)
         Assert.Contains("请填写商铺介绍标题", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", ""))
         Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", "About us", "A_Text", "Founded in 1999."))
         Assert.Contains("Founded in 1999.", A.GetPage("Admin/Admin_ComAbout.aspx?ID=" & Ids(0)))
-        Assert.Contains("删除成功", A.GetPage(Url & "del&A_ID=" & Ids(1)))
-        Dim Html As String = A.GetPage("Admin/Admin_ComAboutList.aspx?ComID=" & ID)
+        Assert.Contains("删除成功", A.GetPage(Page & "&Act=del&A_ID=" & Ids(1)))
+        Dim Html As String = A.GetPage(Page)
         Assert.Contains("About us", Html)
         Assert.DoesNotContain("Where we are", Html)
     End Sub
