@@ -27,6 +27,14 @@ Public Class PublicTests
         Return Regex.Match(B.GetPage("InfoSearch.aspx?Key=" & Title), "Info\.aspx\?ID=(\d+)"">" & Title).Groups(1).Value
     End Function
 
+    ' A new member signed in on B and the id of a listing he posts.
+    Private Shared Function MemberListing(ByVal B As Browser) As String
+        NewMember(B)
+        Dim Title As String = Browser.Unique("Desk")
+        PostListing(B, Title)
+        Return ListingID(B, Title)
+    End Function
+
     <Fact>
     Public Sub HomePagesOfTheSiteAndOfACity()
         Dim B As New Browser
@@ -146,10 +154,7 @@ Public Class PublicTests
     <Fact>
     Public Sub FavouritesTakeAListingOnce()
         Dim B As New Browser
-        NewMember(B)
-        Dim Title As String = Browser.Unique("Desk")
-        PostListing(B, Title)
-        Dim Id As String = ListingID(B, Title)
+        Dim Id As String = MemberListing(B)
         Assert.Equal("0", New Browser().GetPage("Ajax/InfoFavorites.aspx?ID=" & Id))
         Assert.Equal("1", B.GetPage("Ajax/InfoFavorites.aspx?ID=" & Id))
         Assert.Equal("2", B.GetPage("Ajax/InfoFavorites.aspx?ID=" & Id))
@@ -158,10 +163,7 @@ Public Class PublicTests
     <Fact>
     Public Sub CommentReportAndMessageRefuseAWrongCode()
         Dim B As New Browser
-        NewMember(B)
-        Dim Title As String = Browser.Unique("Lamp")
-        PostListing(B, Title)
-        Dim Id As String = ListingID(B, Title)
+        Dim Id As String = MemberListing(B)
         Assert.StartsWith("{counts:0,", B.GetPage("Ajax/CommentsJSON.aspx?ID=" & Id))
         For Each Url As String In {"CommentsSave.aspx?T=0&ID=" & Id, "ReportSave.aspx?ID=" & Id, "MessageSave.aspx?ID=1"}
             B.GetPage("Info.aspx?ID=" & Id)

@@ -1,5 +1,5 @@
-// 联动下拉框:Box为放下拉框的容器ID,Input为存所选值的隐藏框ID,ID为当前值,Root为未选时的值,
-// Text为首项文字,Fn为选择后调用的函数,Url为Ajax地址(不带.aspx,返回<select>列表)
+// ����������:BoxΪ�������������ID,InputΪ����ѡֵ�����ؿ�ID,IDΪ��ǰֵ,RootΪδѡʱ��ֵ,
+// TextΪ��������,FnΪѡ�����õĺ���,UrlΪAjax��ַ(����.aspx,����<select>�б�)
 function CreateSelect(Box, Input, ID, Root, Text, Fn, Url) {
     var B = $('#' + Box);
     function Add(Html) {
@@ -17,6 +17,6 @@ function CreateSelect(Box, Input, ID, Root, Text, Fn, Url) {
             B.append(S);
         });
     }
-    $.ajaxSetup({ mimeType: 'text/html; charset=gb2312' }); //回复为gb2312
+    $.ajaxSetup({ mimeType: 'text/html; charset=gb2312' }); //�ظ�Ϊgb2312
     $.get(Url + '.aspx', { P: ID > 0 ? 2 : 0, ID: ID, r: Math.random() }, Add);
 }
