@@ -54,7 +54,7 @@ if [ -f "$SQLSERVER" ]; then
 fi
 
 # Local mail server (prints each message it takes) and the SMS gateway stand-in
-nohup python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$RUN/mail.log" 2>&1 & echo $! >"$RUN/smtp.pid"
+nohup /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$RUN/mail.log" 2>&1 & echo $! >"$RUN/smtp.pid"
 SMS="$ROOT/stubs/SmsGateway/bin/SmsGateway.dll"
 if [ -f "$SMS" ]; then
   nohup dotnet "$SMS" --port 8025 --log "$RUN/sms.log" >"$RUN/sms.out" 2>&1 & echo $! >"$RUN/sms.pid"
