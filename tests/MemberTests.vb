@@ -26,6 +26,24 @@ Public Class MemberTests
         Return Regex.Match(File.ReadAllLines(Path.Combine(Dir.FullName, ".run", "sms.log")).Last(Function(l) l.Contains(Tel)), "(\d+)$").Groups(1).Value
     End Function
 
+    ' Runs SQL on the site's database (PostgreSQL behind the SQL Server stand-in, as start.sh starts it):
+    ' comments and product orders are only made through captcha-guarded pages, so their rows are put in here.
+    Private Shared Function Sql(ByVal Command As String) As String
+        Dim Info As New ProcessStartInfo("psql") With {.RedirectStandardOutput = True}
+        For Each A As String In {"-h", "127.0.0.1", "-p", "5433", "-U", "postgres", "-Atc", Command, "velrolor"}
+            Info.ArgumentList.Add(A)
+        Next
+        Using P As Process = Process.Start(Info)
+            Dim Out As String = P.StandardOutput.ReadToEnd()
+            P.WaitForExit()
+            Return Out.Trim()
+        End Using
+    End Function
+
+    Private Shared Function UserID(ByVal Name As String) As String
+        Return Sql("select u_id from yt_user where u_username='" & Name & "'")
+    End Function
+
     Private Shared Function NewMobile() As String
         Return "13" & New Random().Next(100000000, 999999999)
     End Function
@@ -165,6 +183,34 @@ Public Class MemberTests
         Assert.Contains("已读", R.GetPage(UC & "UserMessageInBox.aspx"))
         R.GetPage(UC & "UserMessageInBox.aspx?id=" & Row.Groups(1).Value & "&act=del")
         Assert.DoesNotContain(Title, R.GetPage(UC & "UserMessageInBox.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub CommentsAreListedAndDeleted()
+        Dim Name As String = Nothing
+        Dim B As Browser = Member(Name)
+        Dim Title As String = Browser.Unique("Talk"), Text As String = Browser.Unique("Nice")
+        Dim ID As String = NewListing(B, Title)
+        Sql("insert into yt_comments (c_adid,c_userid,c_text,c_type,c_mark) values (" & ID & "," & UserID(Name) & ",'" & Text & "',0,1)")
+        Dim Del As Match = Regex.Match(B.GetPage(UC & "UserComments.aspx"), ">" & Title & "</a></td><td>" & Text & "</td><td>[^<]*</td><td><a href=""(UserComments\.aspx\?t=0&id=\d+&act=del)""")
+        Assert.True(Del.Success)
+        B.GetPage(UC & Del.Groups(1).Value)
+        Assert.DoesNotContain(Text, B.GetPage(UC & "UserComments.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ProductOrdersAreListedAndShown()
+        Dim Name As String = Nothing
+        Dim B As Browser = Member(Name)
+        Dim Product As String = Browser.Unique("Lamp")
+        Dim PID As String = Sql("insert into yt_comproduct (p_comid,p_name,p_price) values (1,'" & Product & "',10) returning p_id").Split(vbLf)(0)
+        Dim OID As String = Sql("insert into yt_productorder (o_userid,o_pid,o_comid,o_quantity,o_realname,o_tel,o_mobile,o_add,o_price,o_count,o_logisticstype,o_tradestatus) values (" &
+                                UserID(Name) & "," & PID & ",1,2,'Wang','010-12345678','13800000000','Road 5',10,25,'EMS','1') returning o_id").Split(vbLf)(0)
+        Assert.Contains(">" & Product & "</td><td>2</td>", B.GetPage(UC & "UserProductOrder.aspx"))
+        Dim Html As String = B.GetPage(UC & "UserViewProductOrder.aspx?id=" & OID)
+        Assert.Contains(Product, Html)
+        Assert.Contains("EMS：5元", Html)
+        Assert.Contains("参数错误", Member().GetPage(UC & "UserViewProductOrder.aspx?id=" & OID))
     End Sub
 
     <Fact>
