@@ -1,12 +1,11 @@
 ' Site admin, shops: the shop list, editing, the recycle bin and a shop's items (issue 9).
 Public Class AdminShopTests
-    ' A signed-in member with a new shop; gives the shop's ID and name.
-    Private Shared Function Shop(ByRef ComID As Integer, ByRef Name As String) As Browser
-        Dim M As New Browser
+    ' Opens a shop for a new member (signed in on M) and gives its ID; Name gets the shop's name.
+    Private Shared Function Shop(Optional ByRef M As Browser = Nothing, Optional ByRef Name As String = "") As Integer
+        M = New Browser
         NewMember(M)
         Name = NewShop(M)
-        ComID = MemberID(M)
-        Return M
+        Return MemberID(M)
     End Function
 
     ' The check box of a shop's row on the shop list or in the recycle bin.
@@ -53,6 +52,19 @@ Public Class AdminShopTests
         Return A.GetPage(Page)
     End Function
 
+    ' A list page whose rows are edited in place: adds Rows (through its add form), refuses the first row's field Bad (name prefix, value) with Refusal, saves Good on it, deletes the second row (back to Page) and gives the page after.
+    Private Shared Function RowJob(ByVal A As Browser, ByVal Page As String, ByVal Key As String, ByVal Bad() As String, ByVal Refusal As String, ByVal Good() As String, ByVal ParamArray Rows As String()()) As String
+        Dim Html As String = AddRows(A, Page, Rows)
+        Dim Ids() As String = Found(Html, "name=""" & Key & """ value=""(\d+)""")
+        Assert.Equal(2, Ids.Length)
+        Assert.Contains(Refusal, A.Submit(Page & "&Act=edit", Html, Bad(0) & Ids(0), Bad(1)))
+        Assert.Contains("修改成功", A.Submit(Page & "&Act=edit", Html, Good(0) & Ids(0), Good(1)))
+        Assert.Contains("删除成功!');location='" & Page.Substring(6) & "'", A.GetPage(Page & "&Act=del&" & Key & "=" & Ids(1)))
+        Html = A.GetPage(Page)
+        Assert.Contains(Good(1), Html)
+        Return Html
+    End Function
+
     ' Adds one of the shop's own categories (T: 0 product, 1 news, 3 photo) through the admin and gives its ID.
     Private Shared Function Category(ByVal A As Browser, ByVal ComID As Integer, ByVal T As Integer) As String
         Return Regex.Match(AddRows(A, "Admin/Admin_ComCategory.aspx?ComID=" & ComID & "&T=" & T & "&TID=0", {"T_Name", "Cat" & T, "T_OrderID", "0"}), "T_Name_(\d+)"" value=""Cat" & T & """").Groups(1).Value
@@ -80,33 +92,22 @@ Public Class AdminShopTests
     End Sub
 
     <Fact>
-    Public Sub ListFindsAShopByNameAndState()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
-        Dim A As Browser = Admin()
-        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
-        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
-        Assert.DoesNotContain(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
-    End Sub
-
-    <Fact>
-    Public Sub EditSavesProfileAndApproval()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
-        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComEdit.aspx?ID=" & ID
+    Public Sub ListFiltersAndEditSavesProfileAndApproval()
+        Dim Name As String = "", ID As Integer = Shop(, Name)
+        Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComEdit.aspx?ID=" & ID, List As String = "Admin/Admin_ComList.aspx?Key=" & Name & "&ComMark="
+        Assert.Contains(Row(ID), A.GetPage(List & "2"))
+        Assert.DoesNotContain(Row(ID), A.GetPage(List & "1"))
         Assert.Contains("修改成功", A.Submit(Url & "&act=save", A.GetPage(Url), "ComMark", "1", "ComTel", "010-87654321", "ComDomain", "shop" & ID & ".example.com", "ComDomainStopDate", "2030-1-1", "ComDomainMark", "1"))
-        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=1&Key=" & Name))
-        Assert.Contains("shop" & ID & ".example.com 已审核", A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
+        Assert.Contains("shop" & ID & ".example.com 已审核", A.GetPage(List & "1"))
         Dim Html As String = A.GetPage(Url)
         Assert.Contains("value=""010-87654321""", Html)
         A.Submit(Url & "&act=save", Html, "ComMark", "2")
-        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?ComMark=2&Key=" & Name))
+        Assert.Contains(Row(ID), A.GetPage(List & "2"))
     End Sub
 
     <Fact>
     Public Sub EditRefusesAMissingNameOrAreaAndABadDomain()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
+        Dim Name As String = "", ID As Integer = Shop(, Name)
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComEdit.aspx?ID=" & ID
         Dim Html As String = A.GetPage(Url)
         Assert.Contains("请填写商铺名称", A.Submit(Url & "&act=save", Html, "ComName", ""))
@@ -118,8 +119,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub RecycleRestoreAndDeleteAShop()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
+        Dim Name As String = "", ID As Integer = Shop(, Name)
         Dim A As Browser = Admin()
         A.GetPage("Admin/Admin_ComList.aspx?Act=del&ID=x")
         Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name))
@@ -136,8 +136,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub MenuAddEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
+        Dim ID As Integer = Shop()
         Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComMenu.aspx?ComID=" & ID & "&TID=0"
         Dim Html As String = AddRows(A, Page, {"T_Name", "Home", "T_Selcoltype", "index", "T_Target", "_self", "T_OrderID", "1"}, {"T_Name", "Elsewhere", "T_Selcoltype", "0", "T_Url", "http://example.com/", "T_OrderID", "2"})
         Dim Ids = {"Home", "Elsewhere"}.Select(Function(n) Regex.Match(Html, "T_Name_(\d+)"" value=""" & n & """").Groups(1).Value).ToArray
@@ -151,58 +150,36 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub OnlineContactsAddEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
-        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComOnline.aspx?ComID=" & ID
-        Dim Html As String = AddRows(A, Page, {"O_Name", "Sales", "O_Uin", "123456", "O_Type", "0"}, {"O_Name", "Service", "O_Uin", "", "O_Type", "0"}, {"O_Name", "Support", "O_Uin", "sup@example.com", "O_Type", "2"})
+        Dim ID As Integer = Shop()
+        Dim Html As String = RowJob(Admin(), "Admin/Admin_ComOnline.aspx?ComID=" & ID, "O_ID", {"O_Name_", ""}, "非法提交", {"O_Uin_", "654321"}, {"O_Name", "Sales", "O_Uin", "123456", "O_Type", "0"}, {"O_Name", "Service", "O_Uin", "", "O_Type", "0"}, {"O_Name", "Support", "O_Uin", "sup@example.com", "O_Type", "2"})
         Assert.DoesNotContain("Service", Html)
-        Dim Ids = Found(Html, "name=""O_ID"" value=""(\d+)""")
-        Assert.Equal(2, Ids.Length)
-        Assert.Contains("非法提交", A.Submit(Page & "&Act=edit", Html, "O_Name_" & Ids(0), ""))
-        Assert.Contains("修改成功", A.Submit(Page & "&Act=edit", Html, "O_Uin_" & Ids(0), "654321"))
-        Assert.Contains("删除成功", A.GetPage(Page & "&Act=del&O_ID=" & Ids(1)))
-        Html = A.GetPage(Page)
-        Assert.Contains("654321", Html)
         Assert.DoesNotContain("Support", Html)
     End Sub
 
     <Fact>
     Public Sub OwnCategoriesAddRenameDelete()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
-        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1&TID=0"
-        Dim Html As String = AddRows(A, Page, {"T_Name", "Company news", "T_OrderID", "1"}, {"T_Name", "Trade news", "T_OrderID", "2"})
-        Dim Ids = Found(Html, "name=""T_ID"" value=""(\d+)""")
-        Assert.Equal(2, Ids.Length)
-        Assert.DoesNotContain("Trade news", A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID))
-        Assert.Contains("重复", A.Submit(Page & "&Act=edit", Html, "T_Name_" & Ids(1), "Company news"))
-        Assert.Contains("修改成功", A.Submit(Page & "&Act=edit", Html, "T_Name_" & Ids(1), "Market news"))
-        Assert.Contains("T=1&TID=0'", A.GetPage(Page & "&Act=del&T_ID=" & Ids(0)))
-        Html = A.GetPage(Page)
-        Assert.Contains("Market news", Html)
-        Assert.DoesNotContain("Company news", Html)
+        Dim ID As Integer = Shop()
+        Dim A As Browser = Admin()
+        Dim Html As String = RowJob(A, "Admin/Admin_ComCategory.aspx?ComID=" & ID & "&T=1&TID=0", "T_ID", {"T_Name_", "Trade news"}, "重复", {"T_Name_", "Market news"}, {"T_Name", "Company news", "T_OrderID", "1"}, {"T_Name", "Trade news", "T_OrderID", "2"})
+        Assert.DoesNotContain("Trade news", Html)
+        Assert.DoesNotContain("Market news", A.GetPage("Admin/Admin_ComCategory.aspx?ComID=" & ID))
     End Sub
 
     <Fact>
     Public Sub AboutPagesAddEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
-        Dim A As Browser = Admin(), Page As String = "Admin/Admin_ComAboutList.aspx?ComID=" & ID
-        Dim Ids = Found(AddRows(A, Page, {"A_Title", "Who we are", "A_OrderID", "1"}, {"A_Title", "Where we are", "A_OrderID", "2"}), "Admin_ComAbout.aspx\?ID=(\d+)")
-        Assert.Equal(2, Ids.Length)
-        Assert.Contains("请填写商铺介绍标题", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", ""))
-        Assert.Contains("修改成功", Fill(A, "Admin/Admin_ComAbout.aspx?ID=" & Ids(0), "A_Title", "About us", "A_Text", "Founded in 1999."))
-        Assert.Contains("Founded in 1999.", A.GetPage("Admin/Admin_ComAbout.aspx?ID=" & Ids(0)))
-        Assert.Contains("删除成功", A.GetPage(Page & "&Act=del&A_ID=" & Ids(1)))
-        Dim Html As String = A.GetPage(Page)
-        Assert.Contains("About us", Html)
+        Dim ID As Integer = Shop()
+        Dim A As Browser = Admin()
+        Dim Html As String = RowJob(A, "Admin/Admin_ComAboutList.aspx?ComID=" & ID, "A_ID", {"A_Title_", ""}, "非法提交", {"A_Title_", "About us"}, {"A_Title", "Who we are", "A_OrderID", "1"}, {"A_Title", "Where we are", "A_OrderID", "2"})
         Assert.DoesNotContain("Where we are", Html)
+        Dim Url As String = "Admin/Admin_ComAbout.aspx?ID=" & Found(Html, "Admin_ComAbout.aspx\?ID=(\d+)")(0)
+        Assert.Contains("请填写商铺介绍标题", Fill(A, Url, "A_Title", ""))
+        Assert.Contains("修改成功", Fill(A, Url, "A_Title", "About us", "A_Text", "Founded in 1999."))
+        Assert.Contains("Founded in 1999.", A.GetPage(Url))
     End Sub
 
     <Fact>
     Public Sub GuestbookReplyAndDelete()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
+        Dim ID As Integer = Shop()
         Seed("Insert Into YT_ComMessage (M_Message,M_Contact,M_ComID) Values ('Do you deliver?','tel 1'," & ID & "),('Open on Sunday?','tel 2'," & ID & ");")
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComMessage.aspx?ComID=" & ID
         Dim Html As String = A.GetPage(Url)
@@ -218,8 +195,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub ProductsFilterEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComProductList.aspx?ComID=" & ID
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComProductList.aspx?ComID=" & ID
         Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", List, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel.")
         Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
         Assert.Contains("请填写价格", Fill(A, "Admin/Admin_ComProduct.aspx?ID=" & P(1), "P_Price", "0"))
@@ -229,8 +205,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub OrdersListViewAndPurge()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin()
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin()
         Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", "Admin/Admin_ComProductList.aspx?ComID=" & ID, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel.")
         ' Orders of the second product as the shop front writes them (site-wide ordering is off in the seed); one is a year old.
         Seed("Insert Into YT_ProductOrder (O_UserID,O_PID,O_ComID,O_Quantity,O_RealName,O_Tel,O_Mobile,O_Add,O_Zip,O_Text,O_Price,O_Count,O_LogisticsType,O_TradeStatus,O_StartDate) Values " &
@@ -251,8 +226,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub NewsSearchEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComNewsList.aspx?ComID=" & ID
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComNewsList.aspx?ComID=" & ID
         Dim N() As String = Items(M, A, "UserCenter/ComNews.aspx", List, "Admin_ComNews.aspx", "N_Title", "N_ComCategoryID", Category(A, ID, 1), "N_Text", "Come and see.")
         Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
         EditAndDelete(A, List, "Admin_ComNews.aspx", N, "N_Title", "N_Title", "", "请填写新闻标题", "N_Tj")
@@ -260,8 +234,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub CouponsFilterEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComCouponsList.aspx?ComID=" & ID
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComCouponsList.aspx?ComID=" & ID
         Dim C() As String = Items(M, A, "UserCenter/ComCoupons.aspx", List, "Admin_ComCoupons.aspx", "C_Title", "C_Text", "At the till.", "C_StopDate", "2030-1-1", "C_PreviewPic", "{pic}", "C_Pic", "{pic}")
         EditAndDelete(A, List, "Admin_ComCoupons.aspx", C, "C_Title", "C_StopDate", "soon", "请选择有效期", "C_Tj")
         Assert.Contains("Gamma", A.GetPage(List & "&Tj=1"))
@@ -269,8 +242,7 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub PhotosSearchEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComPhotosList.aspx?ComID=" & ID
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComPhotosList.aspx?ComID=" & ID
         Dim P() As String = Items(M, A, "UserCenter/ComPhotos.aspx", List, "Admin_ComPhotos.aspx", "P_Title", "P_ComCategoryID", Category(A, ID, 3), "P_Pic", "{pic}", "P_Text", "Our shop.")
         Assert.DoesNotContain("Alpha", A.GetPage(List & "&key=Beta"))
         EditAndDelete(A, List, "Admin_ComPhotos.aspx", P, "P_Title", "P_Title", "", "请填写新闻标题")
@@ -278,16 +250,14 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub AdsEditDelete()
-        Dim ID As Integer, Name As String = ""
-        Dim M As Browser = Shop(ID, Name), A As Browser = Admin(), List As String = "Admin/Admin_ComAdList.aspx?ComID=" & ID
+        Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComAdList.aspx?ComID=" & ID
         Dim Ad() As String = Items(M, A, "UserCenter/ComAd.aspx", List, "Admin_ComAd.aspx", "A_Title", "A_Url", "http://example.com/", "A_Pic", "{pic}")
         EditAndDelete(A, List, "Admin_ComAd.aspx", Ad, "A_Title", "A_Url", "", "请填写广告链接")
     End Sub
 
     <Fact>
     Public Sub DeletingAReviewRecomputesTheRatings()
-        Dim ID As Integer, Name As String = ""
-        Shop(ID, Name)
+        Dim ID As Integer = Shop()
         ' Two reviews as the shop front saves them (it asks for a captcha): one of 5 points, one of 1.
         Seed("Insert Into YT_ComComments (C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3,C_ComID,C_Text,C_UserID,C_Score) Values (5,5,5,5," & ID & ",'Great tea',1,5),(1,1,1,1," & ID & ",'Too slow',1,1);" &
              "Update YT_User Set U_ComScore_5=U_ComScore_5+1,U_ComScore_1=U_ComScore_1+1,U_ComScoreCount=U_ComScoreCount+2,U_ComHaoScoreRate=50 Where U_ID=" & ID & ";")
