@@ -67,11 +67,13 @@ Public Class Browser
             Dim Name As String = Attr(m.Value, "name"), Type As String = Attr(m.Value, "type").ToLower
             If Name = "" OrElse Type = "submit" OrElse Type = "button" OrElse Type = "image" OrElse Type = "file" Then Continue For
             If (Type = "checkbox" OrElse Type = "radio") AndAlso Not Regex.IsMatch(m.Value, "\bchecked\b", RegexOptions.IgnoreCase) Then Continue For
-            Pairs.Add(New KeyValuePair(Of String, String)(Name, WebUtility.HtmlDecode(Attr(m.Value, "value"))))
+            ' a checkbox without a value attribute posts "on", as a browser sends it
+            Pairs.Add(New KeyValuePair(Of String, String)(Name, If(Type = "checkbox" AndAlso Not Regex.IsMatch(m.Value, "\bvalue\s*=", RegexOptions.IgnoreCase), "on", WebUtility.HtmlDecode(Attr(m.Value, "value")))))
         Next
         For Each m As Match In Regex.Matches(Html, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim Name As String = Attr(m.Groups(1).Value, "name")
-            If Name <> "" Then Pairs.Add(New KeyValuePair(Of String, String)(Name, WebUtility.HtmlDecode(m.Groups(2).Value)))
+            ' a browser drops the line break that follows <textarea>
+            If Name <> "" Then Pairs.Add(New KeyValuePair(Of String, String)(Name, WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "^\r?\n", ""))))
         Next
         For Each m As Match In Regex.Matches(Html, "<select\b([^>]*)>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim Name As String = Attr(m.Groups(1).Value, "name")

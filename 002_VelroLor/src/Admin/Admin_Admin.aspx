@@ -14,8 +14,8 @@
 <tr><td>密码</td><td><asp:TextBox ID="UserPass" runat="server" TextMode="Password" /></td></tr>
 <tr><td>管理分站</td><td><span id="CityList"><asp:HiddenField ID="CityID" runat="server" /></span> (不选为全部分站)</td></tr>
 <tr><td>权限</td><td id="PermissionList">
-<% Dim Names() As String = Split("全部权限,添加新闻,编辑新闻,删除新闻,编辑会员,删除会员,添加管理员,编辑管理员,删除管理员,添加友情链接,编辑友情链接,删除友情链接,添加图片广告,编辑图片广告,删除图片广告,添加文字广告,编辑文字广告,删除文字广告,添加代码广告,编辑代码广告,删除代码广告,添加帮助,编辑帮助,删除帮助,添加常用电话,编辑常用电话,删除常用电话,新闻评论,编辑信息,删除信息,信息管理,审核信息,删除评论,还原信息,彻底删除信息,还原新闻,彻底删除新闻,还原会员,彻底删除会员,审核评论,新闻评论审核,信息举报,发送短信,短信管理,删除短信,分站设置,积分发放,添加网址,编辑网址,删除网址,商铺管理,删除商铺,还原商铺,彻底删除商铺", ",") %>
-<% For i As Integer = 0 To UBound(Names) %><label><input type="checkbox" name="Permissions" value="<%= i %>" /><%= Names(i) %></label> <% Next %>
+<% Dim Names() As String = "全部权限,添加新闻,编辑新闻,删除新闻,编辑会员,删除会员,添加管理员,编辑管理员,删除管理员,添加友情链接,编辑友情链接,删除友情链接,添加图片广告,编辑图片广告,删除图片广告,添加文字广告,编辑文字广告,删除文字广告,添加代码广告,编辑代码广告,删除代码广告,添加帮助,编辑帮助,删除帮助,添加常用电话,编辑常用电话,删除常用电话,新闻评论,编辑信息,删除信息,信息管理,审核信息,删除评论,还原信息,彻底删除信息,还原新闻,彻底删除新闻,还原会员,彻底删除会员,审核评论,新闻评论审核,信息举报,发送短信,短信管理,删除短信,分站设置,积分发放,添加网址,编辑网址,删除网址,商铺管理,删除商铺,还原商铺,彻底删除商铺".Split(","c) %>
+<% For i As Integer = 0 To Names.Length - 1 %><label><input type="checkbox" name="Permissions" value="<%= i %>" /><%= Names(i) %></label> <% Next %>
 </td></tr>
 </table>
 <asp:Button ID="Submit" runat="server" Text="保存" OnClick="Submit_Click" />
