@@ -25,8 +25,9 @@ Public Class Browser
     End Sub
 
     ' A unique text for names that must not clash with earlier runs.
+    Private Shared Counter As Integer = New Random().Next(1000)
     Public Shared Function Unique(ByVal Prefix As String) As String
-        Return Prefix & DateTime.Now.ToString("MMddHHmmss") & New Random().Next(100, 999)
+        Return Prefix & DateTime.Now.ToString("MMddHHmmss") & (Threading.Interlocked.Increment(Counter) Mod 1000).ToString("000")
     End Function
 
     Public Shared Function Url(ByVal Path As String) As String
