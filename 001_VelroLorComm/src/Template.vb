@@ -1198,6 +1198,7 @@ Lab_End:
         If iI > 0 Then
             If iI = CID Then
                 TempArray = CPath
+                SbReturn.Append(" And N_CityPath Like '" & CPath & "%'")
             Else
                 Node = LoadCacheList("city").DocumentElement.SelectSingleNode("city[@c_id='" & iI & "']")
                 If Node Is Nothing Then
@@ -1213,6 +1214,7 @@ Lab_End:
         If iJ > 0 Then
             If iJ = NID Then
                 sH = NPath
+                SbReturn.Append(" And N_CategoryPath Like '" & NPath & "%'")
             Else
                 Node = LoadCacheList("NewsCategory").DocumentElement.SelectSingleNode("newscategory[@t_id='" & sArr(1) & "']")
                 If Node Is Nothing Then

@@ -22,7 +22,5 @@ Public Class _Ajax_GetUpPic
 
         If Not tsb.ToString = "" Then Response.Write(Mid(tsb.ToString, 2))
 
-
-        Response.Write(111)
     End Sub
 End Class
