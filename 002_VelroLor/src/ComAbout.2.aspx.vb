@@ -36,7 +36,7 @@ Partial Class _UserCenter_ComAbout
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim A_Text, A_Title, RanNum As String
         If ThisID > 0 Then
-            RanNum = (DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAbout] Where A_ID=" & ThisID & " And A_ComID=" & ComID)).ToString()
+            RanNum = (DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAbout] Where A_ID=" & ThisID & " And A_ComID=" & ComID)) & ""
         Else
             RanNum = A_RanNum.Value
         End If

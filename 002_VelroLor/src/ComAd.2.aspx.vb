@@ -44,7 +44,7 @@ Partial Class _UserCenter_ComAd
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim A_Title, A_Url, A_Pic, A_RanNum As String
         If ThisID > 0 Then
-            A_RanNum = DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAd] Where A_ID=" & ThisID & " And A_ComID=" & ComID).ToString
+            A_RanNum = DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAd] Where A_ID=" & ThisID & " And A_ComID=" & ComID) & ""
         Else
             A_RanNum = Me.A_RanNum.Value
         End If

@@ -61,7 +61,7 @@ Partial Class _UserCenter_ComCoupons
             ' When editing, RanNum comes from the database rather than the hidden field. For a
             ' coupon not owned by this shop the lookup is empty, and the check below stops the
             ' save.
-            RanNum = (DbHelper.ExecuteScalar(CommandType.Text, "Select C_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCoupons] Where C_ID=" & ThisID & " And C_ComID=" & ComID)).ToString
+            RanNum = (DbHelper.ExecuteScalar(CommandType.Text, "Select C_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCoupons] Where C_ID=" & ThisID & " And C_ComID=" & ComID)) & ""
         Else
             RanNum = C_RanNum.Value
         End If

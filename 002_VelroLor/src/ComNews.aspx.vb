@@ -41,7 +41,7 @@ Partial Public Class _UserCenter_ComNews
         Dim Str As String, Title As String, PreviewPic As String, RanNum As String, ComCategorypath As String, pid As Integer
         Dim NComCategoryID As Integer, SQLStr As String, DT As DataTable, ToTids As Integer, RootID As Integer
         If ThisID > 0 Then
-            RanNum = DbHelper.ExecuteScalar(1, "Select N_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID=" & ThisID & " And N_ComID=" & ComID).ToString()
+            RanNum = DbHelper.ExecuteScalar(1, "Select N_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID=" & ThisID & " And N_ComID=" & ComID) & ""
         Else
             RanNum = N_RanNum.Value.Replace("'", "''")
         End If

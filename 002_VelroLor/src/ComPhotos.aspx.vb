@@ -44,7 +44,7 @@ Partial Class _UserCenter_ComPhotos
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim P_RanNum_Value As String
         If ThisID > 0 Then
-            P_RanNum_Value = DbHelper.ExecuteScalar(CommandType.Text, "Select P_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComPhotos] Where P_ID=" & ThisID & " And P_ComID=" & ComID).ToString
+            P_RanNum_Value = DbHelper.ExecuteScalar(CommandType.Text, "Select P_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComPhotos] Where P_ID=" & ThisID & " And P_ComID=" & ComID) & ""
         Else
             P_RanNum_Value = P_RanNum.Value
         End If

@@ -67,7 +67,7 @@ Partial Public Class _UserCenter_ComProduct
         Dim RanNum As String = ""
 
         If ThisID > 0 Then
-            RanNum = DbHelper.ExecuteScalar(CommandType.Text, "Select P_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct] Where P_ID=" & ThisID & " And P_ComID=" & ComID).ToString
+            RanNum = DbHelper.ExecuteScalar(CommandType.Text, "Select P_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct] Where P_ID=" & ThisID & " And P_ComID=" & ComID) & ""
         Else
             RanNum = P_RanNum.Value
         End If

@@ -15,6 +15,6 @@ Public Class _ComTemplateIntroduction
 
         ' Reads the description of the template whose C_ID is the query string ID into Str for the
         ' page markup.
-        Str = DbHelper.ExecuteScalar(CommandType.Text, "Select C_Text From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComTemplate] Where C_ID=" & ID).ToString
+        Str = DbHelper.ExecuteScalar(CommandType.Text, "Select C_Text From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComTemplate] Where C_ID=" & ID) & ""
     End Sub
 End Class

@@ -7,7 +7,7 @@
 <div><input type="checkbox" name="ID" value="<%# Eval("M_ID") %>" /> <%# Eval("M_Contact") %>　<%# Eval("M_MessageDate") %><br />
 <%# Eval("M_Message") %><br />
 回复：<%# Eval("M_Reply") %> <%# Eval("M_ReplyDate") %><br />
-<a href="#reply" onclick="document.getElementById('M_ID').value='<%# Eval("M_ID") %>';">回复</a> <a href="<%# String.Format(DelUrl, Eval("M_ID")) %>" onclick="return confirm('确定删除吗？');">删除</a></div><hr />
+<a href="#reply" onclick="document.getElementById('M_ID').value='<%# Eval("M_ID") %>';">回复</a> <a href="<%# String.Format(DelUrl & "", Eval("M_ID")) %>" onclick="return confirm('确定删除吗？');">删除</a></div><hr />
 </ItemTemplate></asp:Repeater>
 <input type="submit" value="删除选中" onclick="return confirm('确定删除吗？');" />
 </form>
