@@ -75,8 +75,8 @@ Partial Public Class Admin_ComStyle
     Public Sub SetDefault()
         ' Only a company template that is not already the default can be made default.
         If XmlDoc.DocumentElement.SelectSingleNode("template[@t_default='0' and @t_id='" & ThisID & "' and @t_type='1']") Is Nothing = False Then
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Template] Set T_Type=1 And T_Default=0 Where T_Default=1")
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Template] Set T_Type=1 And T_Default=1 Where T_ID=" & ThisID)
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Template] Set T_Default=0 Where T_Type=1 And T_Default=1")
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Template] Set T_Default=1 Where T_Type=1 And T_ID=" & ThisID)
             ErrStr = "<script>location='Admin_ComStyle.aspx';</script>"
         Else
             ErrStr = "<script>alert('参数错误！');history.go(-1);</script>"
@@ -146,7 +146,7 @@ Partial Public Class Admin_ComStyle
             Exit Sub
         End If
         Dim TempDirectoryInfo As DirectoryInfo = New DirectoryInfo(Path)
-        Dim TempFileInfo() As FileInfo = TempDirectoryInfo.GetFiles("*.html", SearchOption.TopDirectoryOnly)
+        Dim TempFileInfo() As FileInfo = Array.FindAll(TempDirectoryInfo.GetFiles("*", SearchOption.TopDirectoryOnly), Function(F) String.Compare(F.Extension, ".html", True) = 0)
         For Each TempFi As FileInfo In TempFileInfo
             UpdateFilelist &= "," & Left(TempFi.Name, Len(TempFi.Name) - 5)
         Next

@@ -94,7 +94,7 @@ Partial Public Class Admin_ComStyleEdit
                     Else
                         SqlDefault = SqlDefault & ",D_HtmlUpDate"
                         SqlValue = SqlValue & ",getdate()"
-                        VelroLor.Comm.YTGlobal.WriteFile("Resource/ComStyle/" & ThisFolder & "/" & ThisPageName & ".html", ThisText)
+                        VelroLor.Comm.YTGlobal.WriteFile("Resource/ComStyle/" & ThisFolder & "/" & ThisPageName & ".html", ThisText.Replace("''", "'"))
                     End If
                     SqlDefault = SqlDefault & ") values " & SqlValue & ")"
                     VelroLor.Data.DbHelper.ExecuteNonQuery(SqlDefault)
@@ -142,8 +142,8 @@ Partial Public Class Admin_ComStyleEdit
         Response.Write("	<table width=""100%"" border=""0"" cellspacing=""0"" cellpadding=""0"" class=""M_B8"">" & Chr(13))
         Response.Write("	  <tr>" & Chr(13))
         Response.Write("		<td height=""31"" background=""Images/Li_1.gif"" class=""Li_Top"">" & Chr(13))
-        Response.Write("		当前位置：首页 &gt; <a href=""Admin_Template.aspx"">商铺风格</a>" & Chr(13))
-        Response.Write("		&gt; <a href=""Admin_Template.aspx?id=" & TID & """>" & ThisName & "</a>" & Chr(13))
+        Response.Write("		当前位置：首页 &gt; <a href=""Admin_ComStyle.aspx"">商铺风格</a>" & Chr(13))
+        Response.Write("		&gt; <a href=""Admin_ComStyle.aspx?id=" & TID & """>" & ThisName & "</a>" & Chr(13))
         Response.Write("		&gt; 编 辑 (<font color=red>" & ThisPageTitle & "</font>) 模 板</td>" & Chr(13))
         Response.Write("	  </tr>" & Chr(13))
         Response.Write("	</table>" & Chr(13))

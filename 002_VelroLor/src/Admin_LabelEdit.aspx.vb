@@ -114,7 +114,7 @@ Partial Public Class Admin_LabelEdit
             End If
         End If
 
-        YTGlobal.DataToXml("Select L_ID,L_Name,L_Type,L_CategoryID,L_CategoryPath,L_Remark From [" & ConfigurationManager.AppSettings("TablePrefix") & "Label]", "Label", "LabelCategoryList")
+        YTGlobal.DataToXml("Select L_ID,L_Name,L_Type,L_CategoryID,L_CategoryPath,L_Remark From [" & ConfigurationManager.AppSettings("TablePrefix") & "Label]", "Label", "LabelList")
 
         Response.Write("<script>location='?id=" & ThisID & "';</script>")
         Response.End()

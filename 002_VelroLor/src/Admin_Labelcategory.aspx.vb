@@ -36,7 +36,7 @@ Public Class Admin_LabelCategory
                     Call Del()
             End Select
             XMLDoc = Nothing
-            Comm.YTGlobal.DataToXml("Select * From [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] Order By T_OrderID", "LabelCategory", "LabelCategory")
+            Comm.YTGlobal.DataToXml("Select * From [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] Order By T_OrderID", "LabelCategory", "LabelCategoryList")
             Response.Write(Errstr) : Response.End()
         End If
 
@@ -63,7 +63,7 @@ Public Class Admin_LabelCategory
         Dim NodePath As String
         Dim Array() As String = Split(Comm.YTGlobal.ReplaceTitle(Request.QueryString("T_ID")).Replace("&nbsp;", ""), ",")
         Dim LName As String
-        For i As Integer = 0 To UBound(Array) - 1
+        For i As Integer = 0 To UBound(Array)
             Node = XMLDoc.DocumentElement.SelectSingleNode("labelcategory[@t_id='" & Array(i) & "']")
             If Node Is Nothing Then Errstr = "<script>alert('非法提交');history.go(-1);</script>" : Exit For
             LName = Node.Attributes("t_name").Value

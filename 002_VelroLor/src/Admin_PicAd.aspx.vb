@@ -219,7 +219,7 @@ Public Class Admin_PicAd
         Response.Write(vbTab & "      </form>" & vbCr)
         Response.Write(vbTab & vbTab & "</div>" & vbCr)
         Response.Write(vbTab & "</div>" & vbCr)
-        Response.Write(vbTab & "<form id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save"" style=""display:none""></form>" & vbCr)
+        Response.Write(vbTab & "<form id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save&cid=" & CID & """ style=""display:none""></form>" & vbCr)
         Response.Write(vbTab & "<table width=""100%"" border=""0"" cellspacing=""0"" cellpadding=""0"" class=""M_B8"">" & vbCr)
         Response.Write(vbTab & "  <tr>" & vbCr)
         Response.Write(vbTab & vbTab & "<td height=""31"" background=""Images/Li_1.gif"" class=""Li_Top"">" & vbCr)

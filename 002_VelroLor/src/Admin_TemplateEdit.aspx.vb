@@ -250,7 +250,7 @@ Public Class Admin_TemplateEdit
                         Else
                             FileName = FileName & ",D_HtmlUpDate"
                             Values = Values & ",getdate()"
-                            YTComm.YTGlobal.WriteFile("Resource/Template/" & Temp & "/" & P_ & PreName & ".html", text2)
+                            YTComm.YTGlobal.WriteFile("Resource/Template/" & Temp & "/" & P_ & PreName & ".html", text2.Replace("''", "'"))
                         End If
                         FileName = FileName & ") values " & Values & ")"
                         DbHelper.ExecuteNonQuery(FileName)

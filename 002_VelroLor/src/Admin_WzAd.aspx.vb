@@ -193,7 +193,7 @@ Public Class Admin_WzAd
             Response.Write("		</div>" & vbCr)
             Response.Write("	</div>" & vbCr)
 
-            Response.Write("	<form id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save"" style=""display:none""></form>" & vbCr)
+            Response.Write("	<form id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save&cid=" & CID & """ style=""display:none""></form>" & vbCr)
             Response.Write("	<table width=""100%"" border=""0"" cellspacing=""0"" cellpadding=""0"" class=""M_B8"">" & vbCr)
             Response.Write("	  <tr>" & vbCr)
             Response.Write("		<td height=""31"" background=""Images/Li_1.gif"" class=""Li_Top"">" & vbCr)
