@@ -194,6 +194,8 @@ Public Class AdminTests
         Assert.Contains("原始密码错误", S.Submit("Admin/Admin_EditPass.aspx", Html, "UserName", Name, "OUserPass", "wrong", "NUserPass", "new1234", "NUserPass1", "new1234", "Submit1", "修改"))
         Assert.Contains("修改成功", S.Submit("Admin/Admin_EditPass.aspx", Html, "UserName", Name, "OUserPass", Pass, "NUserPass", "new1234", "NUserPass1", "new1234", "Submit1", "修改"))
         Assert.Contains(Name, SignedIn(Name, "new1234").GetPage("Admin/Admin_Head.aspx"))
+        Dim B As Browser = Admin()
+        B.GetPage("Admin/Admin_AdminList.aspx?act=del&ID=" & Regex.Match(B.GetPage("Admin/Admin_AdminList.aspx?Key=" & Name), "Admin_Admin.aspx\?ID=(\d+)").Groups(1).Value)
     End Sub
 
     <Fact>

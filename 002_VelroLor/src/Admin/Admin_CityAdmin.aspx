@@ -27,7 +27,7 @@
 </form>
 <script type="text/javascript">
 if (window.CreateSelect) $(function(){
-	CreateSelect("CityList","CityID",<%= CID %>,0,"选择分站",function(){ if ($("#CityID").val() != "<%= CID %>") location = "?CID=" + $("#CityID").val(); },"../ajax/City");
+	CreateSelect("CityList","CityID",<%= CID %>,0,"选择分站",function(){ if ($("#CityID").val() != "<%= CID %>") location = "Admin_CityAdmin.aspx?CID=" + $("#CityID").val(); },"../ajax/City");
 });
 </script>
 </body>

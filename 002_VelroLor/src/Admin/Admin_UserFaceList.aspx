@@ -4,6 +4,8 @@
 <head><meta http-equiv="Content-Type" content="text/html; charset=gb2312" /><title>头像管理</title>
 <script type="text/javascript">
 function UpReturn(Err, Msg, T, ID) { if (Err != '') alert(Err); else document.getElementById(ID).value = Msg; }
+// 添加/删除后列表显示在 ?act= 地址上，换回列表地址，以免修改后返回时重做该操作
+if (location.search.indexOf('act=') >= 0 && window.history.replaceState) history.replaceState(null, '', 'Admin_UserFaceList.aspx');
 </script>
 </head>
 <body>
