@@ -93,4 +93,7 @@ http {
 EOF
 nohup nginx -c "$RUN/nginx.conf" >"$RUN/nginx.out" 2>&1 & echo $! >"$RUN/nginx.pid"
 waitport 9000; waitport 8080
+# The first drawing in a fresh Mono process must not run on several threads at once (libgdiplus then
+# draws empty boxes until a restart): draw one captcha before anything else reaches the site.
+/usr/bin/python3 -c 'import urllib.request; urllib.request.urlopen("http://127.0.0.1:8080/GetCode.aspx", timeout=300).read()'
 echo "VelroLor is running at http://127.0.0.1:8080/ (admin: http://127.0.0.1:8080/Admin/Admin_Login.aspx)"
