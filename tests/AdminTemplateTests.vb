@@ -77,8 +77,13 @@ Public Class AdminTemplateTests
         Assert.Contains("添加成功", B.Post("Admin/" & Page & "?act=add&cid=" & CID, Add.ToArray))
         Assert.Contains("到期时间重复", B.Post("Admin/" & Page & "?act=add&cid=" & CID, Add.ToArray))
         Dim Home As String = New Browser().GetPage("Index.aspx?cid=" & CID)
-        Dim Ids As List(Of String) = AdIDs(B.GetPage("Admin/" & Page & "?CID=" & CID & "&A_Ads=1"))
+        Dim List As String = B.GetPage("Admin/" & Page & "?CID=" & CID & "&A_Ads=1")
+        Dim Ids As List(Of String) = AdIDs(List)
         Assert.Single(Ids)
+        Assert.Contains("id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save&cid=" & CID & """", List)
+        Add.AddRange({"A_ID", Ids(0), "A_Description", "edited"})
+        B.Post("Admin/" & Page & "?act=save&cid=" & CID, Add.ToArray)
+        Assert.Contains("value=""edited""", B.GetPage("Admin/" & Page & "?CID=" & CID & "&A_Ads=1"))
         Assert.Contains("删除成功", B.GetPage("Admin/" & Page & "?act=del&CID=" & CID & "&A_ID=" & Ids(0)))
         Assert.DoesNotContain(Shown, New Browser().GetPage("Index.aspx?cid=" & CID))
         Return Home
@@ -123,9 +128,9 @@ Public Class AdminTemplateTests
             Assert.Matches("数据库更新时间：</td>", B.GetPage("Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city"))
             Assert.Contains("更新成功", B.GetPage("Admin/Admin_Template.aspx?act=update&ID=" & ID))
             Assert.Matches("数据库更新时间：\d{4}", B.GetPage("Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city"))
-            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>" & Mark & "</p>")
+            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>It's " & Mark & "</p>")
             Dim Home As String = AsDefault(B, "Admin_Template.aspx", ID, "Index.aspx")
-            Assert.Contains("<p>" & Mark & "</p>", Home)
+            Assert.Contains("<p>It's " & Mark & "</p>", Home)
             Assert.Contains("信息分类", Home)
             Assert.DoesNotContain(Mark, New Browser().GetPage("Index.aspx"))
             Assert.Contains("参数错误", B.GetPage("Admin/Admin_Template.aspx?ID=" & Regex.Match(B.GetPage("Admin/Admin_ComStyle.aspx"), "value='(\d+)'").Groups(1).Value))
@@ -244,7 +249,7 @@ Public Class AdminTemplateTests
         Dim B As Browser = Admin()
         Dim R As String = Regex.Match(B.GetPage("Admin/Admin_PicAd.aspx?CID=1"), "RanNum=(\d+)").Groups(1).Value
         Dim Pic As String = Regex.Match(B.Upload("upload.aspx?r=" & R, "upload", "a.gif", Gif), "UpFile/[^']+").Value
-        Dim Home As String = AdShown(B, "Admin_PicAd.aspx", "1", Pic, "A_RanNum", R, "A_Text", Pic, "A_Url", "http://ad.example.com/", "A_Description", "d")
+        Dim Home As String = AdShown(B, "Admin_PicAd.aspx", "1", Pic, "A_RanNum", R, "A_Text", Pic, "A_Url", "http://ad.example.com/")
         Assert.Matches("<a href=""Ad\.aspx\?ID=\d+"" target=""_blank""><img src=""" & Pic & """", Home)
     End Sub
 
