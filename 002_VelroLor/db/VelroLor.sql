@@ -704,7 +704,7 @@ GO
 -- 站点设置(单行); 各字段以 | 分隔, 序号含义见 Admin_Sysset
 INSERT INTO [YT_Setup] ([S_WebSetting],[S_VirtualStr],[S_UserReg],[S_UserSet],[S_ComReg],[S_UpSet],[S_AuthEmailHtml],[S_AuthMobileMessage],[S_SmsID],[S_SmsPass],[S_VerifyQA])
 VALUES (
-    N'VelroLor|VelroLor|VelroLor 城市分类信息与商铺黄页|分类信息,商铺,黄页|||127.0.0.1:8080|||0|Copyright &copy; VelroLor|noreply@velrolor.local||||2525|127.0.0.1|||1|1|1|0|0|10|10|10|0|0|1|0|0|0|1|1|1|1|0|1|0|0|1|1|0|0|1|1|0|0|0|0|||0|0|0|0|0',
+    N'VelroLor|VelroLor|VelroLor 城市分类信息与商铺黄页|分类信息,商铺,黄页|||127.0.0.1:8080|||0|Copyright &copy; VelroLor|noreply@velrolor.local||||2525|127.0.0.1|||1|1|1|0|0|10|10|10|0|0|1|0|0|0|1|1|1|1|0|1|0|0|1|1|0|0|1|1|0|0|0|0|||0|0|0|1|1',
     N'金币|个|10|100|1|2|0|0|10|0|2||||5|5|5||',
     N'1|0|0|0|0|0|0|3|16|0|1|0|1|1|0|',
     N'1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|0|',
