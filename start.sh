@@ -11,7 +11,7 @@ SITE="$ROOT/002_VelroLor/src"
 PGPORT=5433
 SQLPORT=1433
 PGCONN="Host=127.0.0.1;Port=$PGPORT;Username=postgres;Database=velrolor"
-export MONO_IOMAP=all
+export MONO_IOMAP=all MONO_ASPNET_WEBCONFIG_CACHESIZE=2000
 mkdir -p "$RUN"
 
 asuser() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
@@ -81,6 +81,7 @@ http {
   server {
     listen 127.0.0.1:8080;
     root $SITE;
+    charset gb2312;
     location / {
       index index.aspx Index.aspx default.aspx;
       fastcgi_pass 127.0.0.1:9000;
