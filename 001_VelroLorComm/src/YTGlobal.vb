@@ -434,7 +434,7 @@ Public Module YTGlobal
     Public Function FormatComUrl(ByVal Args As String) As String
         Dim A() As String = SplitArgument(Args, 4)
         If A(0) <> "" AndAlso A(2) = "1" AndAlso IsDate(A(1)) AndAlso CDate(A(1)) >= Today Then Return "http://" & A(0) & ConfigurationManager.AppSettings("WebPath") & A(4)
-        If A(4) = "" Then A(4) = "index.aspx"
+        If A(4) = "" Then A(4) = "Index.aspx"
         If Strint(A(3)) > 0 Then A(4) &= If(InStr(A(4), "?") > 0, "&", "?") & "ComID=" & Strint(A(3))
         Return ConfigurationManager.AppSettings("WebPath") & "Company/" & A(4)
     End Function
