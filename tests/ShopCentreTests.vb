@@ -82,11 +82,11 @@ Public Class ShopCentreTests
         Dim Name As String = Browser.Unique("menu")
         Owner.Post("UserCenter/ComMenu.aspx?TID=0&Act=add", "T_Name", Name, "T_OrderID", "20", "T_Target", "_blank", "T_Selcoltype", "0", "T_Url", "http://partner.example.com/")
         Dim ID As String = Regex.Match(Owner.GetPage("UserCenter/ComMenu.aspx"), "T_Name_(\d+)"" value=""" & Name).Groups(1).Value
-        Assert.Contains("<a href=""http://partner.example.com/"" target=""_blank"">" & Name & "</a>", Front("index.aspx"))
+        Assert.Contains("<a href=""http://partner.example.com/"" target=""_blank"">" & Name & "</a>", Front(""))
         Assert.Contains("修改成功", Owner.Post("UserCenter/ComMenu.aspx?TID=0&Act=edit", "T_ID", ID, "T_Name_" & ID, Name & "x", "T_OrderID_" & ID, "20", "T_Target_" & ID, "_self", "T_Selcoltype_" & ID, "news"))
-        Assert.Contains("newslist.aspx?ComID=" & OwnerID.Value & """ target=""_self"">" & Name & "x<", Front("index.aspx"))
+        Assert.Contains("newslist.aspx?ComID=" & OwnerID.Value & """ target=""_self"">" & Name & "x<", Front(""))
         Deleted("ComMenu.aspx?Act=del&T_ID=" & ID)
-        Gone("index.aspx", Name)
+        Gone("", Name)
     End Sub
 
     <Fact>
@@ -184,7 +184,7 @@ Public Class ShopCentreTests
         Owner.Post("UserCenter/ComOnline.aspx?Act=add", "O_Name", Name, "O_Uin", "12345678", "O_Type", "0")
         Dim ID As String = Regex.Match(Owner.GetPage("UserCenter/ComOnline.aspx"), "O_Name_(\d+)"" value=""" & Name).Groups(1).Value
         Assert.Contains("修改成功", Owner.Post("UserCenter/ComOnline.aspx?Act=edit", "O_ID", ID, "O_Name_" & ID, Name, "O_Uin_" & ID, "87654321", "O_Type_" & ID, "0"))
-        Assert.Contains("87654321", Front("index.aspx"))
+        Assert.Contains("87654321", Front(""))
         Deleted("ComOnline.aspx?Act=del&O_ID=" & ID)
         Assert.DoesNotContain(Name, Owner.GetPage("UserCenter/ComOnline.aspx"))
     End Sub
