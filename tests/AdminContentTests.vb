@@ -72,15 +72,45 @@ Public Class AdminContentTests
         Assert.Contains("value=""5""", A.GetPage(Page))
     End Sub
 
-    <Fact>
-    Public Sub CommentAndReportListsOpenAndRefuseBadIds()
-        Dim A As Browser = Admin()
-        For Each P As String In {"Admin_InfoCommentsList", "Admin_NewsCommentsList"}
-            Assert.Contains("<th>审核</th>", A.GetPage("Admin/" & P & ".aspx?Key=" & Browser.Unique("k")))
-            Assert.Equal("参数错误", A.Post("Admin/" & P & ".aspx?Act=save", "ID", "x"))
-            Assert.Equal("参数错误", A.GetPage("Admin/" & P & ".aspx?Act=del&ID=1,x"))
+    ' A member comments twice on a listing (T=0) or news item (T=1); the admin withdraws approval
+    ' of the older comment and deletes the newer one.
+    Private Shared Sub ModerateComments(ByVal Page As String, ByVal T As String, ByVal Id As String)
+        Dim A As Browser = Admin(), B As New Browser, Key As String = If(T = "0", "I_ID", "N_ID")
+        NewMember(B)
+        For Each Text As String In {"First word", "Second word"}
+            Assert.Contains("提交成功", B.Post("CommentsSave.aspx?T=" & T & "&ID=" & Id, "Text", Text, "Proof", ReadCaptcha(B)))
         Next
-        Assert.Contains("<th>举报内容</th>", A.GetPage("Admin/Admin_InfoReportList.aspx"))
+        Dim List As String = "Admin/" & Page & "?" & Key & "=" & Id
+        Dim Ids = Regex.Matches(A.GetPage(List), "name=""ID"" value=""(\d+)""").Select(Function(m) m.Groups(1).Value).ToArray
+        Assert.Equal(2, Ids.Length)
+        A.Post(List & "&Act=save", "ID", Ids(0) & "," & Ids(1), "Mark_" & Ids(0), "1")
+        Dim Html As String = A.GetPage(List)
+        Assert.Contains("name=""Mark_" & Ids(0) & """ value=""1"" checked", Html)
+        Assert.Contains("name=""Mark_" & Ids(1) & """ value=""1""  />", Html)
+        A.GetPage(List & "&Act=del&ID=" & Ids(0))
+        Assert.DoesNotContain("Second word", A.GetPage(List))
+        Assert.Equal("参数错误", A.Post("Admin/" & Page & "?Act=save", "ID", "x"))
+        Assert.Equal("参数错误", A.GetPage("Admin/" & Page & "?Act=del&ID=1,x"))
+    End Sub
+
+    <Fact>
+    Public Sub ListingCommentsAreApprovedAndDeleted()
+        ModerateComments("Admin_InfoCommentsList.aspx", "0", PostListing(Browser.Unique("Lamp")))
+    End Sub
+
+    <Fact>
+    Public Sub NewsCommentsAreApprovedAndDeleted()
+        ModerateComments("Admin_NewsCommentsList.aspx", "1", AddNews(Admin(), Browser.Unique("Fair")))
+    End Sub
+
+    <Fact>
+    Public Sub AbuseReportIsListedAndDeleted()
+        Dim A As Browser = Admin(), B As New Browser, Id As String = PostListing(Browser.Unique("Vase"), B), R As String = Browser.Unique("Fake")
+        Assert.Contains("举报成功", B.Post("ReportSave.aspx?ID=" & Id, "Text", R, "Proof", ReadCaptcha(B)))
+        Dim Row As Match = Regex.Match(A.GetPage("Admin/Admin_InfoReportList.aspx"), "<tr><td>(\d+)</td><td><a href=""../Info.aspx\?ID=" & Id & """")
+        Assert.True(Row.Success)
+        A.GetPage("Admin/Admin_InfoReportList.aspx?act=del&ID=" & Row.Groups(1).Value)
+        Assert.DoesNotContain(R, A.GetPage("Admin/Admin_InfoReportList.aspx"))
     End Sub
 
     ' News with a category read from the category page; returns its id from the list.
