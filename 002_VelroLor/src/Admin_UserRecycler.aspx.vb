@@ -121,7 +121,7 @@ Partial Class Admin_UserRecycler
             ' U_ComMark is lowered only when it is above 2. For example, 3 becomes 1 and 2 stays
             ' 2.
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Set U_ComMark=U_ComMark-2 Where U_ComMark>2 And U_ID in (" & tempstr & ")")
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Info] Set I_Mark=I_Mark-2 Where I_UserID in (" & tempstr & ")")
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Info] Set I_Mark=I_Mark-2 Where I_Mark>1 And I_UserID in (" & tempstr & ")")
         End If
         Response.Write("<script>location='" & PageUrl & "';</script>")
         Response.End()
