@@ -166,7 +166,8 @@ Public Class AdminContentTests
 
     <Fact>
     Public Sub MemberIsEditedThroughItsTemplateAndRecycled()
-        Dim A As Browser = Admin(), Name As String = NewMember(New Browser), Id As String = MemberID(A, Name)
+        Dim A As Browser = Admin(), B As New Browser, Name As String = NewMember(B), Id As String = MemberID(A, Name)
+        Dim T As String = Browser.Unique("Lamp"), Info As String = PostListing(T, B)
         Dim Form As String = A.GetPage("Admin/Admin_UserEdit.aspx?ID=" & Id)
         Dim Save As String = "Admin/Admin_UserEdit.aspx?ID=" & Id & "&act=save"
         Assert.Contains("Email不合法", A.Submit(Save, Form, "Email", "no-mail", "mark", "1"))
@@ -177,6 +178,7 @@ Public Class AdminContentTests
         Assert.Contains(">" & Name & "<", A.GetPage("Admin/Admin_UserRecycler.aspx?Key=" & Name))
         A.GetPage("Admin/Admin_UserRecycler.aspx?Act=restore&ID=" & Id)
         Assert.Equal(Id, MemberID(A, Name))
+        Assert.Equal(Info, RowID(A.GetPage("Admin/Admin_InfoList.aspx?Mark=2&Key=" & T)))
     End Sub
 
     <Fact>
