@@ -185,7 +185,7 @@ Public Class Admin_InfoRecycler
             ID = Mid(ID, 2)
 
             DbHelper.ExecuteNonQuery("Delete [" & ConfigurationManager.AppSettings("TablePrefix") & "Info] Where I_ID in (" & ID & ")")
-            DbHelper.ExecuteNonQuery("Delete [" & ConfigurationManager.AppSettings("TablePrefix") & "Comments] Where C_ADID in (" & ID & ")")
+            DbHelper.ExecuteNonQuery("Delete [" & ConfigurationManager.AppSettings("TablePrefix") & "Comments] Where C_Type=0 And C_ADID in (" & ID & ")")
             DbHelper.ExecuteNonQuery("Delete [" & ConfigurationManager.AppSettings("TablePrefix") & "InfoReport] Where R_ADID in (" & ID & ")")
 
             If UserIDstr <> "" Then
