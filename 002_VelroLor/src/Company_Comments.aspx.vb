@@ -120,7 +120,7 @@ Public Class _Company_Comments
                 Response.Write("<script>alert('恭喜您，点评成功！');location='" & YTGlobal.PageLink("Comments.aspx?ComID=" & ComID) & "';</script>")
             Else
                 Dim RedirectUrl As String = "alert('恭喜您，点评成功！');location='" & YTGlobal.PageLink("Comments.aspx?ComID=" & ComID) & "';"
-                Comm.User.CityLogin(RedirectUrl, "jslogin.aspx?act=logo&un=" & UserName & "&up=" & YTGlobal.MD5(UserPass, 16) & "&u=" & YTGlobal.MD5(UserName & UserPass & ConfigurationManager.AppSettings("CacheName"), 32))
+                Comm.User.CityLogin(RedirectUrl, "jslogin.aspx?act=logo&un=" & UserName & "&up=" & YTGlobal.MD5(UserPass, 16) & "&u=" & YTGlobal.MD5(UserName & YTGlobal.MD5(UserPass, 16) & ConfigurationManager.AppSettings("CacheName"), 32))
             End If
 			Response.End()
 		End If
