@@ -22,24 +22,18 @@ Public Class AdminTests
         Return B
     End Function
 
+    ' The login form (Admin.AdminLogin): a wrong code or password is sent back to the form, the seeded account gets the frame page.
     <Fact>
-    Public Sub LoginPageShowsItsForm()
+    Public Sub AdminSignsInThroughTheLoginForm()
         Dim B As New Browser
-        Dim Html As String = B.GetPage("Admin/Admin_Login.aspx")
-        Assert.Equal(Net.HttpStatusCode.OK, B.LastStatus)
-        Assert.Contains("name=""UserName""", Html)
-        Assert.Contains("name=""UserPass""", Html)
-        Assert.Contains("name=""Proof""", Html)
-    End Sub
-
-    <Fact>
-    Public Sub WrongCaptchaIsRefused()
-        Dim B As New Browser
-        B.GetPage("Admin/Admin_Login.aspx")
+        Assert.Contains("name=""Proof""", B.GetPage("Admin/Admin_Login.aspx"))
+        Dim Login = Function(Pass As String, Proof As String) B.Post("Admin/Admin_Login.aspx?act=login", "UserName", "admin", "UserPass", Pass, "Proof", Proof)
         B.GetBytes("GetCode.aspx")
-        Dim Html As String = B.Post("Admin/Admin_Login.aspx?act=login", "UserName", "admin", "UserPass", "admin888", "Proof", "x")
-        Assert.Contains("验证码错误", Html)
+        Assert.Contains("验证码错误", Login("admin888", "x"))
+        Assert.Contains("location.href=""Admin_Login.aspx""", Login("wrong", ReadCaptcha(B)))
         Assert.Contains("Admin_Login.aspx", B.GetPage("Admin/Index.aspx"))
+        Assert.Contains("location.href=""index.aspx""", Login("admin888", ReadCaptcha(B)))
+        Assert.Contains("src=""Admin_Head.aspx""", B.GetPage("Admin/Index.aspx"))
     End Sub
 
     <Fact>
@@ -52,11 +46,6 @@ Public Class AdminTests
         Assert.Contains("Admin_Sysset.aspx", B.GetPage("Admin/Admin_Left.aspx"))
         B.GetPage("Admin/Admin_Login.aspx?act=out")
         Assert.Contains("top.location.href=""Admin_Login.aspx""", B.GetPage("Admin/Admin_Main.aspx"))
-    End Sub
-
-    <Fact>
-    Public Sub WrongPasswordIsRefused()
-        Assert.Contains("top.location.href=""Admin_Login.aspx""", SignedIn("admin", "wrong").GetPage("Admin/Admin_Main.aspx"))
     End Sub
 
     <Fact>

@@ -80,13 +80,18 @@ Public Class PublicTests
         Assert.Contains("没有找到相关信息", B.GetPage("InfoSearch.aspx?Key=" & Title & "x"))
     End Sub
 
-    <Fact>
-    Public Sub NewsArticleListAndSearch()
+    ' A news item posted by the admin in the first news category; returns the category's id.
+    Private Shared Function AddNews(ByVal Title As String) As String
         Dim A As Browser = Admin()
-        Dim Title As String = Browser.Unique("News")
         Dim Nid As String = Regex.Match(A.GetPage("NewsList.aspx"), "NewsList\.aspx\?NID=(\d+)").Groups(1).Value
         Dim Cid As String = Regex.Match(A.GetPage("City.aspx"), "cid=(\d+)").Groups(1).Value
         A.Submit("Admin/Admin_News.aspx", A.GetPage("Admin/Admin_News.aspx"), "N_Title", Title, "N_Text", "Body of the news.", "CityID", Cid, "NCategoryID", Nid, "Button1", "提交")
+        Return Nid
+    End Function
+
+    <Fact>
+    Public Sub NewsArticleListAndSearch()
+        Dim Title As String = Browser.Unique("News"), Nid As String = AddNews(Title)
         Dim B As New Browser
         Dim Id As String = Regex.Match(B.GetPage("NewsList.aspx?NID=" & Nid), "News\.aspx\?ID=(\d+)"">" & Title).Groups(1).Value
         Assert.Contains("Body of the news.", B.GetPage("News.aspx?ID=" & Id))
@@ -160,15 +165,42 @@ Public Class PublicTests
         Assert.Equal("2", B.GetPage("Ajax/InfoFavorites.aspx?ID=" & Id))
     End Sub
 
+    ' The comment form of a listing and of a news item (both checked by YTGlobal.CheckCode, as are reports and messages).
     <Fact>
-    Public Sub CommentReportAndMessageRefuseAWrongCode()
-        Dim B As New Browser
+    Public Sub MemberCommentsOnAListingAndANewsItem()
+        Dim B As New Browser, Title As String = Browser.Unique("Fair")
         Dim Id As String = MemberListing(B)
-        Assert.StartsWith("{counts:0,", B.GetPage("Ajax/CommentsJSON.aspx?ID=" & Id))
-        For Each Url As String In {"CommentsSave.aspx?T=0&ID=" & Id, "ReportSave.aspx?ID=" & Id, "MessageSave.aspx?ID=1"}
-            B.GetPage("Info.aspx?ID=" & Id)
-            B.GetBytes("GetCode.aspx")
-            Assert.Contains("验证码错误", B.Post(Url, "Title", "Hi", "Text", "Hello", "Proof", "x"))
+        AddNews(Title)
+        Dim Nid As String = Regex.Match(B.GetPage("NewsSearch.aspx?Key=" & Title), "News\.aspx\?ID=(\d+)").Groups(1).Value
+        For Each Page As String In {"Info.aspx?ID=" & Id, "News.aspx?ID=" & Nid}
+            Dim Action As String = HttpUtility.HtmlDecode(Regex.Match(B.GetPage(Page), "action=""/(CommentsSave\.aspx[^""]*)""").Groups(1).Value)
+            Assert.Contains("提交成功", B.Post(Action, "Text", "Well said", "Proof", ReadCaptcha(B)))
         Next
+        B.GetBytes("GetCode.aspx")
+        Assert.Contains("验证码错误", B.Post("CommentsSave.aspx?T=0&ID=" & Id, "Text", "Wrong code", "Proof", "x"))
+        For Each Json As String In {"Ajax/CommentsJSON.aspx?ID=" & Id, "Ajax/CommentsJSON.aspx?t=1&ID=" & Nid}
+            Dim Text As String = B.GetPage(Json)
+            Assert.StartsWith("{counts:1,", Text)
+            Assert.EndsWith(",c_text:""Well said""}]}", Text)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub VisitorReportsAListingOnceAndTheAdminSeesIt()
+        Dim Id As String = MemberListing(New Browser), Why As String = Browser.Unique("Fake")
+        Dim B As New Browser
+        B.GetPage("Info.aspx?ID=" & Id)
+        Assert.Contains("举报成功", B.Post("ReportSave.aspx?ID=" & Id, "Text", Why, "Proof", ReadCaptcha(B)))
+        Assert.Contains("您已举报", B.Post("ReportSave.aspx?ID=" & Id, "Text", Why, "Proof", ReadCaptcha(B)))
+        Assert.Matches("Info\.aspx\?ID=" & Id & """.*\s*<td>" & Why & "</td>", Admin().GetPage("Admin/Admin_InfoReportList.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub MemberMessagesTheListingsPoster()
+        Dim Poster As New Browser, Id As String = MemberListing(Poster), Title As String = Browser.Unique("Hi")
+        Dim B As New Browser, Name As String = NewMember(B)
+        Dim Action As String = Regex.Match(B.GetPage("Info.aspx?ID=" & Id), "action=""/(MessageSave\.aspx\?ID=\d+)""").Groups(1).Value
+        Assert.Contains("发送成功", B.Post(Action, "Title", Title, "Text", "Is it still for sale?", "Proof", ReadCaptcha(B)))
+        Assert.Contains(">" & Title & "</a></td><td>" & Name & "</td>", Poster.GetPage("UserCenter/UserMessageInBox.aspx"))
     End Sub
 End Class

@@ -222,28 +222,37 @@ Public Class ShopFrontTests
         Assert.DoesNotContain("<td>" & RechargeID & "</td>", Member.GetPage("UserCenter/UserRechargeList.aspx"))
     End Sub
 
+    ' A review, refused with a wrong code (YTGlobal.CheckCode, as the guestbook and quick order use it) and once it is in for the day.
     <Fact>
-    Public Sub ReviewWithAWrongCodeIsRefused()
-        Dim B As Browser = Visitor()
+    Public Sub ReviewIsListedAndOnlyOneADay()
+        Dim B As New Browser, Name As String = NewMember(B), Text As String = Browser.Unique("很好")
+        Dim Page As String = "Company/Comments.aspx?ComID=" & ComID
+        Dim Review = Function(Proof As String) B.Post(Page & "&act=save", "Comments_0", "5", "Comments_1", "5", "Comments_2", "5", "Comments_3", "5", "Text", Text, "Proof", Proof)
+        B.GetPage(Page)
         B.GetBytes("GetCode.aspx")
-        Dim Html As String = B.Post("Company/Comments.aspx?ComID=" & ComID & "&act=save", "Comments_0", "5", "Comments_1", "5", "Comments_2", "5",
-                                    "Comments_3", "5", "Text", "很好", "Proof", "x")
-        Assert.Contains("验证码错误", Html)
-        Assert.Contains("暂无点评", New Browser().GetPage("Company/Comments.aspx?ComID=" & ComID))
+        Assert.Contains("验证码错误", Review("x"))
+        Assert.Contains("点评成功", Review(ReadCaptcha(B)))
+        Assert.Contains("每天只能点评一次", Review(ReadCaptcha(B)))
+        Assert.Contains(Name & "（5分）：" & Text, New Browser().GetPage(Page))
     End Sub
 
     <Fact>
-    Public Sub GuestbookMessageWithAWrongCodeIsRefused()
-        Dim B As New Browser
-        Assert.Contains("name=""Proof""", B.GetPage("Company/Message.aspx?ComID=" & ComID))
-        Assert.Contains("验证码错误", B.Post("Company/Message.aspx?ComID=" & ComID & "&act=save", "Message", "周末营业吗", "Contact", "13800138000", "Proof", "x"))
-        Assert.Contains("暂无留言", B.GetPage("Company/Message.aspx?ComID=" & ComID))
+    Public Sub GuestbookMessageIsListed()
+        Dim B As New Browser, Text As String = Browser.Unique("周末营业吗")
+        Dim Page As String = "Company/Message.aspx?ComID=" & ComID
+        B.GetPage(Page)
+        Assert.Contains("留言成功", B.Post(Page & "&act=save", "Message", Text, "Contact", "13800138000", "Proof", ReadCaptcha(B)))
+        Assert.Contains(Text & "（13800138000，", B.GetPage(Page))
     End Sub
 
     <Fact>
-    Public Sub QuickOrderWithAWrongCodeIsRefused()
-        Dim ID As String = AddProduct(Browser.Unique("p"))
-        Assert.Contains("验证码错误", Visitor().Post("Ajax/ProductOrderSave.aspx?ID=" & ID, "quantity", "1", "realname", "王五", "tel", "010-66668888",
-                                                   "mobile", "13800138000", "add", "长安街3号", "text", "", "Proof", "x"))
+    Public Sub QuickOrderReachesTheShopOwner()
+        Dim Product As String = Browser.Unique("p"), ID As String = AddProduct(Product)
+        Dim B As New Browser, Buyer As String = NewMember(B)
+        Assert.Contains("Ajax/ProductOrderSave.aspx?ID=" & ID, B.GetPage("Company/Product.aspx?ID=" & ID))
+        Assert.Contains("订单提交成功", B.Post("Ajax/ProductOrderSave.aspx?ID=" & ID, "quantity", "3", "realname", "王五", "tel", "010-66668888",
+                                          "mobile", "13800138000", "add", "长安街3号", "text", "", "Proof", ReadCaptcha(B)))
+        Assert.Contains("已订购 3", B.GetPage("Company/Product.aspx?ID=" & ID))
+        Assert.Contains("<td>" & Product & "</td><td>3</td><td>" & Buyer & "</td>", Owner.GetPage("UserCenter/ComProductOrder.aspx"))
     End Sub
 End Class
