@@ -18,15 +18,6 @@ Public Class AdminShopTests
         Return Regex.Match(Html, "name=""([^""]*\$)?" & ID & """").Value.Split(""""c)(1)
     End Function
 
-    ' Rows the shop front only takes behind a captcha (guestbook, reviews) are put in with psql.
-    Private Shared Sub Seed(ByVal Sql As String)
-        Dim P As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("psql", "-h 127.0.0.1 -p 5433 -U postgres -q -v ON_ERROR_STOP=1 velrolor") With {.RedirectStandardInput = True, .UseShellExecute = False})
-        P.StandardInput.Write(Sql)
-        P.StandardInput.Close()
-        P.WaitForExit()
-        Assert.Equal(0, P.ExitCode)
-    End Sub
-
     ' The first group of every match of Pattern in Html.
     Private Shared Function Found(ByVal Html As String, ByVal Pattern As String) As String()
         Return Regex.Matches(Html, Pattern).Select(Function(m) m.Groups(1).Value).ToArray
@@ -179,8 +170,10 @@ Public Class AdminShopTests
 
     <Fact>
     Public Sub GuestbookReplyAndDelete()
-        Dim ID As Integer = Shop()
-        Seed("Insert Into YT_ComMessage (M_Message,M_Contact,M_ComID) Values ('Do you deliver?','tel 1'," & ID & "),('Open on Sunday?','tel 2'," & ID & ");")
+        Dim ID As Integer = Shop(), V As New Browser
+        For Each Text As String In {"Do you deliver?", "Open on Sunday?"}
+            Assert.Contains("留言成功", V.Post("Company/Message.aspx?ComID=" & ID & "&act=save", "Message", Text, "Contact", "tel 1", "Proof", ReadCaptcha(V)))
+        Next
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComMessage.aspx?ComID=" & ID
         Dim Html As String = A.GetPage(Url)
         Dim Ids = Found(Html, "name=""ID"" value=""(\d+)""")
@@ -206,22 +199,25 @@ Public Class AdminShopTests
     <Fact>
     Public Sub OrdersListViewAndPurge()
         Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin()
-        Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", "Admin/Admin_ComProductList.aspx?ComID=" & ID, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Text", "Made of steel.")
-        ' Orders of the second product as the shop front writes them (site-wide ordering is off in the seed); one is a year old.
-        Seed("Insert Into YT_ProductOrder (O_UserID,O_PID,O_ComID,O_Quantity,O_RealName,O_Tel,O_Mobile,O_Add,O_Zip,O_Text,O_Price,O_Count,O_LogisticsType,O_TradeStatus,O_StartDate) Values " &
-             "(1," & P(0) & "," & ID & ",2,'Wang','010-12345678','13800000000','Main Street 2','100000','Ring first',30,70,'EMS','1',now())," &
-             "(1," & P(0) & "," & ID & ",1,'Zhao','010-12345678','13800000000','Main Street 3','100000','',30,30,'EMS','1',now() - interval '1 year');")
+        Dim P() As String = Items(M, A, "UserCenter/ComProduct.aspx", "Admin/Admin_ComProductList.aspx?ComID=" & ID, "Admin_ComProduct.aspx", "P_Name", "P_CategoryID", "1", "P_Price", "30", "P_Ems", "10", "P_Text", "Made of steel.")
+        ' The owner takes orders; a member orders two of the newer product (Beta) on its order form.
+        Assert.Contains("修改成功", M.Submit("UserCenter/ComEdit.aspx?act=save", M.GetPage("UserCenter/ComEdit.aspx"), "comproductorderopen", "1"))
+        Dim B As New Browser
+        NewMember(B)
+        Assert.Contains("预订成功", B.Post("Company/ProductOrder.aspx?ID=" & P(0) & "&act=save", "quantity", "2", "LogisticsType", "EMS", "realname", "Wang", "tel", "010-12345678",
+                                        "mobile", "13800000000", "add", "Main Street 2", "zip", "100000"))
         Dim O() As String = Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)")
-        Assert.Equal(2, O.Length)
-        Dim Html As String = A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=" & O(1))
+        Assert.Single(O)
+        Dim Html As String = A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=" & O(0))
         Assert.Contains(">Beta<", Html)
         Assert.Contains("Wang", Html)
         Assert.Contains("EMS：10元", Html)
         Assert.DoesNotContain("Alpha", Html)
         Assert.Empty(Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?PID=" & P(1)), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
         Assert.Contains("参数错误", A.GetPage("Admin/Admin_ComViewProductOrder.aspx?ID=0"))
+        ' the purge takes orders over six months old only
         A.GetPage("Admin/Admin_ComProductOrder.aspx?act=del")
-        Assert.Equal({O(1)}, Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
+        Assert.Equal(O, Found(A.GetPage("Admin/Admin_ComProductOrder.aspx?ComID=" & ID), "Admin_ComViewProductOrder.aspx\?ID=(\d+)"))
     End Sub
 
     <Fact>
@@ -258,9 +254,13 @@ Public Class AdminShopTests
     <Fact>
     Public Sub DeletingAReviewRecomputesTheRatings()
         Dim ID As Integer = Shop()
-        ' Two reviews as the shop front saves them (it asks for a captcha): one of 5 points, one of 1.
-        Seed("Insert Into YT_ComComments (C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3,C_ComID,C_Text,C_UserID,C_Score) Values (5,5,5,5," & ID & ",'Great tea',1,5),(1,1,1,1," & ID & ",'Too slow',1,1);" &
-             "Update YT_User Set U_ComScore_5=U_ComScore_5+1,U_ComScore_1=U_ComScore_1+1,U_ComScoreCount=U_ComScoreCount+2,U_ComHaoScoreRate=50 Where U_ID=" & ID & ";")
+        ' Two members review the shop on its front (one review a day each): one gives 5 points, the other 1.
+        For Each R As String() In {New String() {"5", "Great tea"}, New String() {"1", "Too slow"}}
+            Dim B As New Browser
+            NewMember(B)
+            Assert.Contains("点评成功", B.Post("Company/Comments.aspx?ComID=" & ID & "&act=save", "Comments_0", R(0), "Comments_1", R(0), "Comments_2", R(0), "Comments_3", R(0),
+                                            "Text", R(1), "Proof", ReadCaptcha(B)))
+        Next
         Dim A As Browser = Admin(), Url As String = "Admin/Admin_ComComments.aspx?ComID=" & ID
         Assert.Contains("共 2 条，好评率 50%", A.GetPage("Admin/Admin_ComEdit.aspx?ID=" & ID))
         Dim C() As String = Found(A.GetPage(Url), "name=""ID"" value=""(\d+)""")

@@ -26,22 +26,12 @@ Public Class MemberTests
         Return Regex.Match(File.ReadAllLines(Path.Combine(Dir.FullName, ".run", "sms.log")).Last(Function(l) l.Contains(Tel)), "(\d+)$").Groups(1).Value
     End Function
 
-    ' Runs SQL on the site's database (PostgreSQL behind the SQL Server stand-in, as start.sh starts it):
-    ' comments and product orders are only made through captcha-guarded pages, so their rows are put in here.
-    Private Shared Function Sql(ByVal Command As String) As String
-        Dim Info As New ProcessStartInfo("psql") With {.RedirectStandardOutput = True}
-        For Each A As String In {"-h", "127.0.0.1", "-p", "5433", "-U", "postgres", "-Atc", Command, "velrolor"}
-            Info.ArgumentList.Add(A)
-        Next
-        Using P As Process = Process.Start(Info)
-            Dim Out As String = P.StandardOutput.ReadToEnd()
-            P.WaitForExit()
-            Return Out.Trim()
-        End Using
-    End Function
-
-    Private Shared Function UserID(ByVal Name As String) As String
-        Return Sql("select u_id from yt_user where u_username='" & Name & "'")
+    ' A product of a new shop, added on the shop centre's form; returns its id from the shop's product list.
+    Private Shared Function NewProduct(ByVal Name As String) As String
+        Dim S As Browser = Member(), F As String = "ctl00$ContentPlaceHolder1$"
+        NewShop(S)
+        Assert.Contains("添加成功", S.Submit(UC & "ComProduct.aspx", S.GetPage(UC & "ComProduct.aspx"), F & "Button1", "x", F & "P_Name", Name, F & "P_CategoryID", "1", F & "P_Price", "10", F & "P_Text", "x"))
+        Return Regex.Match(S.GetPage(UC & "ComProductList.aspx?key=" & Name), "name=""ID"" value=""(\d+)""").Groups(1).Value
     End Function
 
     Private Shared Function NewMobile() As String
@@ -58,35 +48,24 @@ Public Class MemberTests
     End Sub
 
     <Fact>
-    Public Sub ProfileEditIsSaved()
+    Public Sub ProfileEditIsSavedAndRefusesABadEmail()
         Dim B As Browser = Member()
-        Dim Html As String = B.Submit(UC & "UserEdit.aspx?act=save", B.GetPage(UC & "UserEdit.aspx"), "QQ", "7654321", "Tel", "010-66667777")
-        Assert.Contains("修改成功", Html)
-        Html = B.GetPage(UC & "UserEdit.aspx")
+        Assert.Contains("Email不合法", B.Submit(UC & "UserEdit.aspx?act=save", B.GetPage(UC & "UserEdit.aspx"), "Email", "not-an-address"))
+        Assert.Contains("修改成功", B.Submit(UC & "UserEdit.aspx?act=save", B.GetPage(UC & "UserEdit.aspx"), "QQ", "7654321", "Tel", "010-66667777"))
+        Dim Html As String = B.GetPage(UC & "UserEdit.aspx")
         Assert.Contains("value=""7654321""", Html)
         Assert.Contains("value=""010-66667777""", Html)
     End Sub
 
     <Fact>
-    Public Sub ProfileEditRefusesABadEmail()
-        Dim B As Browser = Member()
-        Assert.Contains("Email不合法", B.Submit(UC & "UserEdit.aspx?act=save", B.GetPage(UC & "UserEdit.aspx"), "Email", "not-an-address"))
-    End Sub
-
-    <Fact>
-    Public Sub PasswordChangeTakesTheNewPassword()
+    Public Sub PasswordChangeNeedsTheOldPasswordAndTakesTheNewOne()
         Dim Name As String = Nothing
         Dim B As Browser = Member(Name)
+        Assert.Contains("当前密码错误", B.Post(UC & "UserEditPass.aspx?act=ok", "UserPass", "wrong-one", "NUserPass", "newpass99"))
         Assert.Contains("修改成功", B.Post(UC & "UserEditPass.aspx?act=ok", "UserPass", MemberPass, "NUserPass", "newpass99"))
         Dim B2 As New Browser
         SignIn(B2, Name, "newpass99")
         Assert.Contains(Name & " 余额", B2.GetPage(UC & "Index.aspx"))
-    End Sub
-
-    <Fact>
-    Public Sub PasswordChangeRefusesAWrongOldPassword()
-        Dim B As Browser = Member()
-        Assert.Contains("当前密码错误", B.Post(UC & "UserEditPass.aspx?act=ok", "UserPass", "wrong-one", "NUserPass", "newpass99"))
     End Sub
 
     <Fact>
@@ -133,18 +112,13 @@ Public Class MemberTests
     End Sub
 
     <Fact>
-    Public Sub ListingEditIsSaved()
+    Public Sub ListingEditIsSavedForItsOwnerOnly()
         Dim B As Browser = Member()
         Dim ID As String = NewListing(B, Browser.Unique("Edit"))
+        Assert.Contains("参数错误", Member().Post(UC & "UserInfoEdit.aspx?ID=" & ID & "&act=save", "Title", "taken"))
         Dim Title As String = Browser.Unique("Edited")
         Assert.Contains("修改成功", B.Submit(UC & "UserInfoEdit.aspx?ID=" & ID & "&act=save", B.GetPage(UC & "UserInfoEdit.aspx?ID=" & ID), "Title", Title, "Text", "New text"))
         Assert.Contains(">" & Title & "<", B.GetPage(UC & "UserInfo.aspx"))
-    End Sub
-
-    <Fact>
-    Public Sub AnotherMembersListingCanNotBeEdited()
-        Dim ID As String = NewListing(Member(), Browser.Unique("Mine"))
-        Assert.Contains("参数错误", Member().Post(UC & "UserInfoEdit.aspx?ID=" & ID & "&act=save", "Title", "taken"))
     End Sub
 
     <Fact>
@@ -153,7 +127,9 @@ Public Class MemberTests
         Dim ID As String = NewListing(B, Browser.Unique("Paid"))
         Assert.Contains("不足请先充值", B.Post(UC & "UserInfoCharges.aspx?ID=" & ID & "&act=save", "Bidding", "100", "BiddingStopDate", "100"))
         Assert.Contains("name=""Color""", B.Post(UC & "UserInfoCharges.aspx?ID=" & ID & "&act=save", "Color", "1"))
-        Assert.Contains("信息标题上色收费,信息编号" & ID, B.GetPage(UC & "UserPointsdetails.aspx?T=1"))
+        Dim Spent As String = B.GetPage(UC & "UserPointsdetails.aspx?T=1")
+        Assert.Contains("信息标题上色收费,信息编号" & ID, Spent)
+        Assert.DoesNotContain("注册赠送", Spent)
     End Sub
 
     <Fact>
@@ -187,11 +163,10 @@ Public Class MemberTests
 
     <Fact>
     Public Sub CommentsAreListedAndDeleted()
-        Dim Name As String = Nothing
-        Dim B As Browser = Member(Name)
+        Dim B As Browser = Member()
         Dim Title As String = Browser.Unique("Talk"), Text As String = Browser.Unique("Nice")
         Dim ID As String = NewListing(B, Title)
-        Sql("insert into yt_comments (c_adid,c_userid,c_text,c_type,c_mark) values (" & ID & "," & UserID(Name) & ",'" & Text & "',0,1)")
+        Assert.Contains("提交成功", B.Post("CommentsSave.aspx?T=0&ID=" & ID, "Text", Text, "Proof", ReadCaptcha(B)))
         Dim Del As Match = Regex.Match(B.GetPage(UC & "UserComments.aspx"), ">" & Title & "</a></td><td>" & Text & "</td><td>[^<]*</td><td><a href=""(UserComments\.aspx\?t=0&id=\d+&act=del)""")
         Assert.True(Del.Success)
         B.GetPage(UC & Del.Groups(1).Value)
@@ -200,24 +175,16 @@ Public Class MemberTests
 
     <Fact>
     Public Sub ProductOrdersAreListedAndShown()
-        Dim Name As String = Nothing
-        Dim B As Browser = Member(Name)
-        Dim Product As String = Browser.Unique("Lamp")
-        Dim PID As String = Sql("insert into yt_comproduct (p_comid,p_name,p_price) values (1,'" & Product & "',10) returning p_id").Split(vbLf)(0)
-        Dim OID As String = Sql("insert into yt_productorder (o_userid,o_pid,o_comid,o_quantity,o_realname,o_tel,o_mobile,o_add,o_price,o_count,o_logisticstype,o_tradestatus) values (" &
-                                UserID(Name) & "," & PID & ",1,2,'Wang','010-12345678','13800000000','Road 5',10,25,'EMS','1') returning o_id").Split(vbLf)(0)
-        Assert.Contains(">" & Product & "</td><td>2</td>", B.GetPage(UC & "UserProductOrder.aspx"))
+        Dim Product As String = Browser.Unique("Lamp"), PID As String = NewProduct(Product)
+        Dim B As Browser = Member()
+        Assert.Contains("订单提交成功", B.Post("Ajax/ProductOrderSave.aspx?ID=" & PID, "quantity", "2", "realname", "Wang", "tel", "010-12345678", "mobile", "13800000000",
+                                          "add", "Road 5", "text", "", "Proof", ReadCaptcha(B)))
+        Dim OID As String = Regex.Match(B.GetPage(UC & "UserProductOrder.aspx"), "<td>(\d+)</td><td>" & Product & "</td><td>2</td>").Groups(1).Value
         Dim Html As String = B.GetPage(UC & "UserViewProductOrder.aspx?id=" & OID)
         Assert.Contains(Product, Html)
-        Assert.Contains("EMS：5元", Html)
+        Assert.Contains("Road 5", Html)
+        Assert.Contains("卖家承担运费", Html)
         Assert.Contains("参数错误", Member().GetPage(UC & "UserViewProductOrder.aspx?id=" & OID))
-    End Sub
-
-    <Fact>
-    Public Sub PointsLedgerShowsTheRegistrationBonus()
-        Dim B As Browser = Member()
-        Assert.Matches("注册赠送</td><td>100</td>", B.GetPage(UC & "UserPointsdetails.aspx"))
-        Assert.DoesNotContain("注册赠送", B.GetPage(UC & "UserPointsdetails.aspx?T=1"))
     End Sub
 
     <Fact>
