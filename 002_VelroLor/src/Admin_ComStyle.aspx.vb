@@ -146,7 +146,7 @@ Partial Public Class Admin_ComStyle
             Exit Sub
         End If
         Dim TempDirectoryInfo As DirectoryInfo = New DirectoryInfo(Path)
-        Dim TempFileInfo() As FileInfo = Array.FindAll(TempDirectoryInfo.GetFiles("*", SearchOption.TopDirectoryOnly), Function(F) String.Compare(F.Extension, ".html", True) = 0)
+        Dim TempFileInfo() As FileInfo = TempDirectoryInfo.GetFiles("*.html", SearchOption.TopDirectoryOnly)
         For Each TempFi As FileInfo In TempFileInfo
             UpdateFilelist &= "," & Left(TempFi.Name, Len(TempFi.Name) - 5)
         Next

@@ -141,7 +141,7 @@ Partial Public Class Admin_Template
         End If
         '获取所有html文件
         FolderInfo = New DirectoryInfo(UPath)
-        fc = Array.FindAll(FolderInfo.GetFiles("*", SearchOption.TopDirectoryOnly), Function(F) String.Compare(F.Extension, ".html", True) = 0)
+        fc = FolderInfo.GetFiles("*.html", SearchOption.TopDirectoryOnly)
         For Each fd In fc
             TStr = TStr & "," & Left(fd.Name, Len(fd.Name) - 5)
         Next
