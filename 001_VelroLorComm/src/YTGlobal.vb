@@ -400,12 +400,15 @@ Public Module YTGlobal
     End Function
 
     '+++++++++++++++++++++++++++++输出与地址+++++++++++++++++++++++++++++
+    '页面开头至<head>与编码声明
+    Private Const PageHead As String = "<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf & "<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf & "<head>" & vbCrLf & "<meta http-equiv=""Content-Type"" content=""text/html; charset=gb2312"" />" & vbCrLf
+
     '输出错误提示页并结束
     Public Sub ShowErr(ByVal Message As String)
         With HttpContext.Current.Response
             .Clear()
             .ContentType = "text/html"
-            .Write("<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf & "<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf & "<head>" & vbCrLf & "<meta http-equiv=""Content-Type"" content=""text/html; charset=gb2312"" />" & vbCrLf & "<title>错误提示</title>" & vbCrLf & "</head>" & vbCrLf & "<body>" & vbCrLf & "<ul><li>" & Message & "</li></ul>" & vbCrLf & "<p><a href=""javascript:history.back();"">返回</a></p>" & vbCrLf & "</body>" & vbCrLf & "</html>")
+            .Write(PageHead & "<title>错误提示</title>" & vbCrLf & "</head>" & vbCrLf & "<body>" & vbCrLf & "<ul><li>" & Message & "</li></ul>" & vbCrLf & "<p><a href=""javascript:history.back();"">返回</a></p>" & vbCrLf & "</body>" & vbCrLf & "</html>")
             .End()
         End With
     End Sub
@@ -414,7 +417,7 @@ Public Module YTGlobal
     Public Function Head(ByVal T As Template, Optional ByVal Title As String = "", Optional ByVal Keywords As String = "", Optional ByVal Description As String = "") As String
         Dim W() As String = GetWebCache(If(T Is Nothing, 0, T.CID))
         Dim Show As Func(Of String, String, String) = Function(S, D) If(S = "", D, If(T IsNot Nothing AndAlso InStr(S, "{") > 0, T.ShowTemplate("", S), S))
-        Return "<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf & "<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf & "<head>" & vbCrLf & "<meta http-equiv=""Content-Type"" content=""text/html; charset=gb2312"" />" & vbCrLf & _
+        Return PageHead & _
             "<title>" & Show(Title, W(1)) & "</title>" & vbCrLf & "<meta name=""keywords"" content=""" & Show(Keywords, W(3)) & """ />" & vbCrLf & "<meta name=""description"" content=""" & Show(Description, W(2)) & """ />" & vbCrLf
     End Function
 
