@@ -64,6 +64,10 @@ fi
 PATH="$ROOT/stubs/vbnc:$PATH" nohup fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:9000 \
   >"$RUN/fastcgi.log" 2>&1 & echo $! >"$RUN/fastcgi.pid"
 mkdir -p "$RUN/nginx"
+# IIS finds a file or folder whatever the case of the link: nginx maps each path under the web root,
+# looked up in lower case, to its own name (names that differ only in case are left as they are)
+(cd "$SITE" && find . \( -path ./bin -o -path ./obj \) -prune -o -mindepth 1 \( -type d -printf '/%P\n/%P/\n' -o -printf '/%P\n' \)) |
+  awk '{ k = tolower($0); n[k]++; v[k] = $0 } END { for (k in n) if (n[k] == 1) printf "  \"%s\" \"%s\";\n", k, v[k] }' >"$RUN/nginx/paths.map"
 cat >"$RUN/nginx.conf" <<EOF
 worker_processes 1;
 pid $RUN/nginx/nginx.pid;
@@ -78,10 +82,16 @@ http {
   uwsgi_temp_path $RUN/nginx/uwsgi;
   scgi_temp_path $RUN/nginx/scgi;
   client_max_body_size 10m;
+  map_hash_bucket_size 256;
+  map \$uri \$site_uri {
+    default \$uri;
+    include $RUN/nginx/paths.map;
+  }
   server {
     listen 127.0.0.1:8080;
     root $SITE;
     charset gb2312;
+    if (\$site_uri != \$uri) { rewrite ^ \$site_uri; }
     location / {
       index index.aspx Index.aspx default.aspx;
       fastcgi_pass 127.0.0.1:9000;

@@ -218,4 +218,16 @@ Public Class MemberTests
             Assert.Matches("(?i)location='/login\.aspx\?Page=UserCenter/(" & Page & "\.aspx)?", B.GetPage(UC & Page & ".aspx"))
         Next
     End Sub
+
+    ' login.aspx lower-cases the return address; the host finds the folder and its default page in any case.
+    <Fact>
+    Public Sub SignInReturnsToTheMemberCentreInLowerCase()
+        Dim Name As String = Nothing
+        Member(Name)
+        Dim B As New Browser
+        B.GetPage("login.aspx?Page=UserCenter/")
+        Dim Target As String = Regex.Match(B.Post("login.aspx?act=login", "UserName", Name, "UserPass", MemberPass), "location='([^']+)'").Groups(1).Value
+        Assert.Equal("usercenter/", Target)
+        Assert.Contains(Name & " 余额", B.GetPage(Target))
+    End Sub
 End Class
