@@ -65,9 +65,13 @@ PATH="$ROOT/stubs/vbnc:$PATH" nohup fastcgi-mono-server4 /applications=/:"$SITE"
   >"$RUN/fastcgi.log" 2>&1 & echo $! >"$RUN/fastcgi.pid"
 mkdir -p "$RUN/nginx"
 # IIS finds a file or folder whatever the case of the link: nginx maps each path under the web root,
-# looked up in lower case, to its own name (names that differ only in case are left as they are)
+# looked up in lower case, to its own name (names that differ only in case are left as they are), and
+# the folders of a path to theirs, deepest first, for files written later (uploads, whose folder is made here)
+mkdir -p "$SITE/$(sed -n 's/.*key="UpFolder" value="\([^"]*\)".*/\1/p' "$SITE/web.config")"
 (cd "$SITE" && find . \( -path ./bin -o -path ./obj \) -prune -o -mindepth 1 \( -type d -printf '/%P\n/%P/\n' -o -printf '/%P\n' \)) |
   awk '{ k = tolower($0); n[k]++; v[k] = $0 } END { for (k in n) if (n[k] == 1) printf "  \"%s\" \"%s\";\n", k, v[k] }' >"$RUN/nginx/paths.map"
+(cd "$SITE" && find . \( -path ./bin -o -path ./obj \) -prune -o -mindepth 1 -type d -printf '%P\n') | sort -r |
+  awk '{ printf "  \"~*^/%s(/.*)$\" \"/%s$1\";\n", tolower($0), $0 }' >>"$RUN/nginx/paths.map"
 cat >"$RUN/nginx.conf" <<EOF
 worker_processes 1;
 pid $RUN/nginx/nginx.pid;
