@@ -2,7 +2,7 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
 <h3>会员首页</h3>
 <table>
-<tr><td>头像：</td><td><img src="<%=UserFace%>" alt="" /></td></tr>
+<tr><td>头像：</td><td><img src="<%=System.Configuration.ConfigurationManager.AppSettings("WebPath") & UserFace%>" alt="" /></td></tr>
 <tr><td>余额：</td><td><%=UserVirtual%><%=TF.ShowTemplate("", "{$getcache(virset,1)$}{$getcache(virset,0)$}")%> <a href="UserRecharge.aspx">充值</a></td></tr>
 <tr><td>认证：</td><td><a href="UserAuthEmail.aspx"><%=AuthEmailPic%></a> <a href="UserAuthMobile.aspx"><%=AuthMobilePic%></a> <a href="UserAuthRealName.aspx"><%=AuthRealNamePic%></a></td></tr>
 <tr><td>商铺：</td><td><%=ComUrlStr%></td></tr>
