@@ -196,11 +196,12 @@ Public Class AdminContentTests
     Public Sub MessageIsSentListedEditedAndDeleted()
         Dim A As Browser = Admin(), Name As String = NewMember(New Browser), T As String = Browser.Unique("Msg")
         Assert.Contains("非法提交", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", Name, "m_title", "", "m_text", "Hi"))
-        Assert.Matches("用户.nobody_x.发送失败", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", Name & ",nobody_x", "m_title", T, "m_text", "Hello"))
+        Assert.Matches("用户.nobody_x.发送失败", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", Name & ",nobody_x", "m_title", T, "m_text", "Hello & welcome, 5<6"))
         Dim List As String = A.GetPage("Admin/Admin_MessageList.aspx?R=" & MemberID(A, Name))
         Assert.Contains(">" & T & "<", List)
         Dim Id As String = Regex.Match(List, "Admin_EditMessage\.aspx\?ID=(\d+)").Groups(1).Value
         Assert.Contains("编辑成功", Send(A, "Admin/Admin_EditMessage.aspx?ID=" & Id, "M_Title", T & "e"))
+        Assert.Contains("Hello &amp; welcome, 5&lt;6</textarea>", A.GetPage("Admin/Admin_EditMessage.aspx?ID=" & Id))
         Assert.Contains(">" & T & "e<", A.GetPage("Admin/Admin_MessageList.aspx?Key=" & T))
         A.GetPage("Admin/Admin_MessageList.aspx?act=del&ID=" & Id)
         Assert.DoesNotContain(">" & T & "e<", A.GetPage("Admin/Admin_MessageList.aspx?Key=" & T))

@@ -90,6 +90,8 @@ Public Class AdminShopTests
         Assert.DoesNotContain(Row(ID), A.GetPage(List & "1"))
         Assert.Contains("修改成功", A.Submit(Url & "&act=save", A.GetPage(Url), "ComMark", "1", "ComTel", "010-87654321", "ComDomain", "shop" & ID & ".example.com", "ComDomainStopDate", "2030-1-1", "ComDomainMark", "1"))
         Assert.Contains("shop" & ID & ".example.com 已审核", A.GetPage(List & "1"))
+        Assert.Contains(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name & "&ComDomainMark=2"))
+        Assert.DoesNotContain(Row(ID), A.GetPage("Admin/Admin_ComList.aspx?Key=" & Name & "&ComDomainMark=3"))
         Dim Html As String = A.GetPage(Url)
         Assert.Contains("value=""010-87654321""", Html)
         A.Submit(Url & "&act=save", Html, "ComMark", "2")

@@ -101,8 +101,11 @@ Public Class AdminTemplateTests
         Dim Html As String = B.GetPage("Admin/Admin_Label.aspx")
         Assert.Contains(">　" & Top & "x<", Html)
         Assert.Contains(">　　" & Top & "c<", Html)
+        Dim AddLabel = Function(Category As String) B.Post("Admin/Admin_Label.aspx?act=add", "Add_LCategoryID", Category, "L_Name", Top, "L_Type", "0", "L_Text", "x")
+        Assert.Contains("添加成功", AddLabel(ID))
         Assert.Contains("删除成功", B.GetPage("Admin/Admin_LabelCategory.aspx?Act=del&T_ID=" & ID))
         Assert.DoesNotContain(Top, B.GetPage("Admin/Admin_Label.aspx"))
+        Assert.Contains("添加成功", AddLabel("0"))
     End Sub
 
     <Fact>
@@ -112,6 +115,9 @@ Public Class AdminTemplateTests
         Assert.Contains("添加成功", B.Post("Admin/Admin_Label.aspx?act=add", "Add_LCategoryID", "0", "L_Name", Name, "L_Remark", "r", "L_Type", "0", "L_Text", "<b>first</b>"))
         Assert.Contains("标签名重复", B.Post("Admin/Admin_Label.aspx?act=add", "Add_LCategoryID", "0", "L_Name", Name, "L_Type", "0", "L_Text", "x"))
         Assert.Contains("标签名不能为空", B.Post("Admin/Admin_Label.aspx?act=add", "Add_LCategoryID", "0", "L_Name", "", "L_Type", "0", "L_Text", "x"))
+        Dim Multi As String = Browser.Unique("lm").ToLower
+        Assert.Contains("添加成功", B.Post("Admin/Admin_Label.aspx?act=add", "Add_LCategoryID", "0", "L_Name", Multi, "L_Type", "1", "L_Text_0", "a", "L_Text_1", "b"))
+        Assert.Contains("{$my_" & Multi & "$}", B.GetPage("Admin/Admin_Label.aspx?LType=2&Key=" & Multi))
         Dim ID As String = Regex.Match(B.GetPage("Admin/Admin_Label.aspx?Key=" & Name), "Admin_LabelEdit\.aspx\?ID=(\d+)").Groups(1).Value
         Dim Edit As String = "Admin/Admin_LabelEdit.aspx?ID=" & ID
         B.Submit(Edit, B.GetPage(Edit), "L_Text", "<i>It's {$cname$} " & Name & "</i>", "Button1", "保存")

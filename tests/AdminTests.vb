@@ -155,7 +155,15 @@ Public Class AdminTests
         Assert.Contains("距左", Html)
         Html = B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_4", "11", "Button1", "保存")
         Assert.Contains("value=""11""", Html)
-        B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_3", "3", "UpSet_4", "10", "Button1", "保存")
+        ' a watermark is drawn on pictures sent as image/bmp
+        Dim Mark As String = Regex.Match(B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "w.gif", Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==")), "UpFile/[^']+").Value
+        Try
+            B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_0", "1", "UpSet_1", "1", "UpSet_2", Mark, "UpSet_3", "3", "UpSet_4", "0", "UpSet_5", "0", "Button1", "保存")
+            B.UploadType = "image/bmp"
+            Assert.Matches("^\{'err':'','msg':'/UpFile/", B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "a.bmp", Convert.FromBase64String("Qk06AAAAAAAAADYAAAAoAAAAAQAAAAEAAAABABgAAAAAAAQAAAATCwAAEwsAAAAAAAAAAAAAAAD/AA==")))
+        Finally
+            B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_0", "0", "UpSet_3", "3", "UpSet_4", "10", "Button1", "保存")
+        End Try
     End Sub
 
     <Fact>

@@ -13,6 +13,7 @@ Public Class Browser
     Private ReadOnly Client As HttpClient
     Public LastUrl As String = Site
     Public LastStatus As HttpStatusCode
+    Public UploadType As String = "application/octet-stream"
 
     Private Shared Function GetGb() As Encoding
         Encoding.RegisterProvider(CodePagesEncodingProvider.Instance)
@@ -98,7 +99,7 @@ Public Class Browser
         Next
         ' a browser sends the file's type with it (the site reads it)
         Dim Part As New ByteArrayContent(Data)
-        Part.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/octet-stream")
+        Part.Headers.ContentType = New Headers.MediaTypeHeaderValue(UploadType)
         Content.Add(Part, FieldName, FileName)
         Dim Req As New HttpRequestMessage(HttpMethod.Post, Url(Path))
         Req.Content = Content

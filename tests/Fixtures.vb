@@ -6,11 +6,11 @@ Public Module Fixtures
     Public Const MemberPass As String = "pass1234"
 
     ' Registers a member, activates it with the link from its activation mail and signs it in on B.
-    Public Function NewMember(ByVal B As Browser) As String
+    Public Function NewMember(ByVal B As Browser, Optional ByVal Face As String = "") As String
         Dim Name As String = Browser.Unique("m")
         Dim Email As String = Name & "@example.com"
         Dim Html As String = B.Post("UserCenter/UserRegSave.aspx", "UserName", Name, "UserPass", MemberPass, "Email", Email,
-                                    "Question", "q", "Answer", "a", "RanNum", DateTime.Now.ToString("yyyyMMddHHmmss") & "1234")
+                                    "Question", "q", "Answer", "a", "RanNum", DateTime.Now.ToString("yyyyMMddHHmmss") & "1234", "UserFace", Face)
         Assert.Contains("注册成功", Html)
         B.GetPage(ActivationLink(Email))
         SignIn(B, Name)

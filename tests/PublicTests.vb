@@ -130,10 +130,24 @@ Public Class PublicTests
         Assert.Contains("用户名或密码错误", C.Post("login.aspx?act=login", "UserName", Name, "UserPass", "wrong"))
     End Sub
 
+    ' A stock avatar added in the admin in this place of the list; returns its picture.
+    Private Shared Function StockAvatar(ByVal OrderID As String) As String
+        Dim A As Browser = Admin(), RanNum As String = DateTime.Now.ToString("yyyyMMddHHmmss") & "1234"
+        A.GetPage("Admin/Admin_UserFaceList.aspx")
+        Dim Pic As String = Regex.Match(A.Upload("upload.aspx?r=" & RanNum & "&t=0&ID=F_Pic", "upload", "f.gif", Gif), "UpFile/[^']+").Value
+        A.Post("Admin/Admin_UserFaceList.aspx?act=save", "F_Name", Browser.Unique("f"), "F_Pic", Pic, "F_RanNum", RanNum, "F_OrderID", OrderID)
+        Return Pic
+    End Function
+
     <Fact>
-    Public Sub RegistrationRefusesATakenNameOrEmail()
-        Dim B As New Browser
-        Dim Name As String = NewMember(B)
+    Public Sub RegistrationTakesTheChosenAvatarAndRefusesATakenNameOrEmail()
+        StockAvatar("0")
+        Dim Pic As String = StockAvatar("1"), B As New Browser
+        Assert.Contains("<img src=""/" & Pic & """", B.GetPage("UserCenter/UserReg.aspx"))
+        Dim Name As String = NewMember(B, Pic)
+        Dim Face As String = Regex.Match(B.GetPage("UserCenter/Index.aspx"), "头像：</td><td><img src=""([^""]+)""").Groups(1).Value
+        Assert.Equal(("/" & Pic).ToLower, Face.ToLower)
+        Assert.Equal(Gif, B.GetBytes(Face))
         Dim C As New Browser
         Assert.Contains("name=""RanNum""", C.GetPage("UserCenter/UserReg.aspx"))
         Dim Reg = Function(N As String, E As String) C.Post("UserCenter/UserRegSave.aspx", "UserName", N, "UserPass", "x1", "Email", E, "Question", "q", "Answer", "a", "RanNum", DateTime.Now.ToString("yyyyMMddHHmmss") & "1")

@@ -228,9 +228,15 @@ Public Class ShopFrontTests
         Dim B As New Browser, Name As String = NewMember(B), Text As String = Browser.Unique("很好")
         Dim Page As String = "Company/Comments.aspx?ComID=" & ComID
         Dim Review = Function(Proof As String) B.Post(Page & "&act=save", "Comments_0", "5", "Comments_1", "5", "Comments_2", "5", "Comments_3", "5", "Text", Text, "Proof", Proof)
+        Dim Other As String = NewShop(B), OtherFront As String = "Company/?ComID=" & MemberID(B)
         B.GetPage(Page)
         B.GetBytes("GetCode.aspx")
         Assert.Contains("验证码错误", Review("x"))
+        Assert.Contains(Other, New Browser().GetPage(OtherFront))
+        Dim Guest As New Browser
+        Guest.GetPage(Page)
+        Assert.Contains("用户名或密码错误", Guest.Post(Page & "&act=save", "UserName", Name, "UserPass", "wrong", "Text", Text, "Proof", ReadCaptcha(Guest)))
+        Assert.Contains(Other, New Browser().GetPage(OtherFront))
         Assert.Contains("点评成功", Review(ReadCaptcha(B)))
         Assert.Contains("每天只能点评一次", Review(ReadCaptcha(B)))
         Assert.Contains(Name & "（5分）：" & Text, New Browser().GetPage(Page))

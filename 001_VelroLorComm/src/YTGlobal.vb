@@ -361,7 +361,7 @@ Public Module YTGlobal
     End Sub
 
     '比较提交的Name字段与Session(Key)(不分大小写,不能为空),用后清除
-    Private Function CheckSession(ByVal Key As String, ByVal Name As String) As Boolean
+    Public Function CheckSession(ByVal Key As String, ByVal Name As String) As Boolean
         Dim Value As String = HttpContext.Current.Session(Key) & ""
         HttpContext.Current.Session(Key) = ""
         Return Value <> "" AndAlso String.Compare(Trim(HttpContext.Current.Request.Form(Name) & ""), Value, True) = 0

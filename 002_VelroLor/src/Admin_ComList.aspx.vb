@@ -67,7 +67,7 @@ Partial Public Class Admin_ComList
         If ComDomainMarkValue = 1 Then
             SqlStr = SqlStr & " And U_ComDomain<>'' And U_ComDomainMark=0 And U_ComDomainStopdate>='" & CDate(Today) & "'"
         ElseIf ComDomainMarkValue = 2 Then
-            SqlStr = SqlStr & " And U_ComDomain<>'' And U_ComDomainMark=1 And U_ComDomainStopdate<='" & CDate(Today) & "'"
+            SqlStr = SqlStr & " And U_ComDomain<>'' And U_ComDomainMark=1 And U_ComDomainStopdate>='" & CDate(Today) & "'"
         ElseIf ComDomainMarkValue = 3 Then
             SqlStr = SqlStr & " And U_ComDomain<>'' And U_ComDomainStopdate<'" & CDate(Today) & "'"
         End If

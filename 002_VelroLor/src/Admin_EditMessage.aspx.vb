@@ -30,7 +30,7 @@ Partial Class Admin_EditMessage
             dr.Read()
 
             M_Title.Text = dr("M_Title")
-            M_Text.Text = Server.HtmlEncode(dr("M_Text"))
+            M_Text.Text = Server.HtmlDecode(dr("M_Text"))
 
             dr.Close()
 

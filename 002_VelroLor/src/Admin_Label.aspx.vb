@@ -150,7 +150,7 @@ Public Class Admin_Label
             Next
             LText = Mid(LText, 2)
         End If
-        Data.DbHelper.ExecuteNonQuery("Insert into [" & ConfigurationManager.AppSettings("TablePrefix") + "Label] (L_Text,L_Name,L_Remark,L_CategoryID,L_CategoryPath) values ('" & LText & "','" & LName & "','" & LRemark & "'," & LCategoryID & ",'" & LCategoryPath & "')")
+        Data.DbHelper.ExecuteNonQuery("Insert into [" & ConfigurationManager.AppSettings("TablePrefix") + "Label] (L_Text,L_Name,L_Remark,L_CategoryID,L_CategoryPath,L_Type) values ('" & LText & "','" & LName & "','" & LRemark & "'," & LCategoryID & ",'" & LCategoryPath & "'," & LType & ")")
         Comm.YTGlobal.WriteFile("Resource/Label/" & LName & ".tpl", LText.Replace("''", "'"))
         ErrStr = "<script>alert('添加成功！');location='Admin_Label.aspx';</script>"
     End Sub

@@ -77,6 +77,7 @@ Public Class Admin_LabelCategory
             Data.DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] Where T_Path Like '" & NodePath & "%'")
         Next
         Array = Nothing
+        Comm.YTGlobal.DataToXml("Select L_ID,L_Name,L_Type,L_CategoryID,L_CategoryPath,L_Remark From [" & ConfigurationManager.AppSettings("TablePrefix") & "Label]", "Label", "LabelList")
         If Errstr = "" Then Errstr = "<script>alert('删除成功!');location='Admin_LabelCategory.aspx';</script>"
     End Sub
 

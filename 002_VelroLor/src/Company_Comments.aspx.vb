@@ -30,7 +30,7 @@ Public Class _Company_Comments
 		If LCase(YTGlobal.ReplaceTitle(Request.QueryString("act"))) = "save" Then
             Dim blnAutoLogin As Boolean = True
             Dim Errstr As String
-			YTGlobal.CheckCode()
+			If Not YTGlobal.CheckSession("GetCode", "Proof") Then ComInfo.Clear : YTGlobal.ShowErr("验证码错误！")
 			YTGlobal.CheckLogin("")
 			Dim UserID As Integer = YTGlobal.Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
 			Dim UserName As String = YTGlobal.ReplaceTitle(Request.Form("UserName"))
@@ -39,6 +39,7 @@ Public Class _Company_Comments
                 blnAutoLogin = False
 				Errstr = Comm.User.UserLogin(UserName, UserPass, "", true)
 				If Errstr <> "" Then
+					ComInfo.Clear
 					Response.Write(Errstr)
 					Response.End()
 				End If

@@ -69,7 +69,7 @@ Public Class Upload
                 Request.Files(0).SaveAs(FullFolder & "\" & sNewFilename)
                 If sFileType = "image/bmp" OrElse sFileType = "image/pjpeg" Then
                     If Val(YTGlobal.GetCache("upset")(0)) > 0 AndAlso Val(YTGlobal.GetCache("upset")(1)) > 0 Then
-                        Dim objImg As System.Drawing.Image = System.Drawing.Image.FromFile(FullFolder & "\" & sNewFilename)
+                        Dim objImg As System.Drawing.Image = System.Drawing.Image.FromFile(Path.Combine(FullFolder, sNewFilename))
                         Dim objWat As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath(System.Configuration.ConfigurationManager.AppSettings("WebPath") & YTGlobal.GetCache("upset")(2)))
                         If objImg.Width >= Val(YTGlobal.GetCache("upset")(0)) AndAlso objImg.Height >= Val(YTGlobal.GetCache("upset")(1)) Then
                             Select Case YTGlobal.GetCache("upset")(3)
@@ -89,7 +89,7 @@ Public Class Upload
                             Dim g As Graphics = Graphics.FromImage(objImg)
                             g.DrawImage(objWat, New Rectangle(j, i, objWat.Width, objWat.Height), 0, 0, objWat.Width, objWat.Height, GraphicsUnit.Pixel)
                             g.Dispose()
-                            objImg.Save(FullFolder & "\Pic_" & sNewFilename)
+                            objImg.Save(Path.Combine(FullFolder, "Pic_" & sNewFilename))
                             objWat.Dispose()
                             objImg.Dispose()
                             System.IO.File.Delete(FullFolder & "\" & sNewFilename)

@@ -128,7 +128,7 @@ Public Class _UserCenter_UserRegSave
         End If
         ''防止相同文件注册
         If UserFace <> "" Then
-            If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 F_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Where F_Pic='" & UserFace & "'")) > 0 Then
+            If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 F_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Where F_Pic='" & UserFace & "'")) = 0 Then
                 UserFace = YTGlobal.ExtractionPic(RanNum, UserFace)
             End If
         End If
