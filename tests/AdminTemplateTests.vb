@@ -80,6 +80,13 @@ Public Class AdminTemplateTests
         Dim List As String = B.GetPage("Admin/" & Page & "?CID=" & CID & "&A_Ads=1")
         Dim Ids As List(Of String) = AdIDs(List)
         Assert.Single(Ids)
+        ' the ad's link (Ad.aspx) leads to its address
+        Dim Url As Integer = Add.IndexOf("A_Url")
+        If Url >= 0 Then
+            Dim Visitor As New Browser
+            Visitor.GetPage("Ad.aspx?ID=" & Ids(0))
+            Assert.Equal(Add(Url + 1), Visitor.LastUrl)
+        End If
         Assert.Contains("id=""BatchSubmit"" name=""BatchSubmit"" method=""post"" action=""?act=save&cid=" & CID & """", List)
         Add.AddRange({"A_ID", Ids(0), "A_Description", "edited"})
         B.Post("Admin/" & Page & "?act=save&cid=" & CID, Add.ToArray)
@@ -255,15 +262,16 @@ Public Class AdminTemplateTests
         Dim B As Browser = Admin()
         Dim R As String = Regex.Match(B.GetPage("Admin/Admin_PicAd.aspx?CID=1"), "RanNum=(\d+)").Groups(1).Value
         Dim Pic As String = Regex.Match(B.Upload("upload.aspx?r=" & R, "upload", "a.gif", Gif), "UpFile/[^']+").Value
-        Dim Home As String = AdShown(B, "Admin_PicAd.aspx", "1", Pic, "A_RanNum", R, "A_Text", Pic, "A_Url", "http://ad.example.com/")
+        Dim Home As String = AdShown(B, "Admin_PicAd.aspx", "1", Pic, "A_RanNum", R, "A_Text", Pic, "A_Url", Browser.Url("WebList.aspx?ad=" & R))
         Assert.Matches("<a href=""Ad\.aspx\?ID=\d+"" target=""_blank""><img src=""" & Pic & """", Home)
+        Assert.Contains("参数错误", New Browser().GetPage("Ad.aspx?ID=0"))
     End Sub
 
     <Fact>
     Public Sub TextAndCodeAdsAreShownInTheirSlots()
         Dim B As Browser = Admin(), Text As String = Browser.Unique("ad"), Code As String = "<span>" & Browser.Unique("code") & "</span>"
         Assert.Contains("非法提交", B.Post("Admin/Admin_WzAd.aspx?act=add&cid=0", "A_Ads", "99", "A_Text", Text, "A_Url", "http://w.example.com/", "A_StopDate", "2030-01-01"))
-        Assert.Matches("<a href=""Ad\.aspx\?ID=\d+"" target=""_blank"">" & Text & "</a>", AdShown(B, "Admin_WzAd.aspx", "0", Text, "A_Text", Text, "A_Url", "http://w.example.com/"))
+        Assert.Matches("<a href=""Ad\.aspx\?ID=\d+"" target=""_blank"">" & Text & "</a>", AdShown(B, "Admin_WzAd.aspx", "0", Text, "A_Text", Text, "A_Url", Browser.Url("WebList.aspx?ad=" & Text)))
         Assert.Contains(Code, AdShown(B, "Admin_DmAd.aspx", "0", Code, "A_Text", Code))
     End Sub
 
