@@ -70,11 +70,13 @@ Public Class ShopCentreTests
         Assert.Contains("value=""" & Name & """", B.GetPage("UserCenter/ComEdit.aspx"))
         Assert.Contains("开通商铺收费", B.GetPage("UserCenter/UserPointsdetails.aspx?T=1"))
         Assert.Contains("留言反馈", B.GetPage("UserCenter/ComMenu.aspx"))
-        Dim NewName As String = Browser.Unique("Shop")
-        Assert.Contains("修改成功", B.Submit("UserCenter/ComEdit.aspx?act=save", B.GetPage("UserCenter/ComEdit.aspx"), "ComName", NewName, "ComFax", "010-7654321"))
+        Dim NewName As String = Browser.Unique("Shop"), Form As String = B.GetPage("UserCenter/ComEdit.aspx")
+        Dim Logo As String = Regex.Match(B.Upload("upload.aspx?r=" & Regex.Match(Form, "upload\.aspx\?r=(\d+)").Groups(1).Value & "&t=0", "upload", "logo.png", Convert.FromBase64String(Png)), "UpFile/[\w/.-]+").Value
+        Assert.Contains("修改成功", B.Submit("UserCenter/ComEdit.aspx?act=save", Form, "ComName", NewName, "ComFax", "010-7654321", "ComLogo", Logo))
         Dim Html As String = New Browser().GetPage("Company/Contact.aspx?ComID=" & MemberID(B))
         Assert.Contains(NewName, Html)
         Assert.Contains("010-7654321", Html)
+        Assert.Contains("<h1 style=""background:url('/" & Logo & "')", Html)
     End Sub
 
     <Fact>
@@ -119,6 +121,7 @@ Public Class ShopCentreTests
     <Fact>
     Public Sub BackgroundPictureIsSaved()
         Assert.Contains("修改成功", Save(Owner, "ComBackgroundPic.aspx", "headpic", "^"))
+        Assert.Matches("<body style=""background:url\('/UpFile/[\w/-]+\.png'\)", Front(""))
     End Sub
 
     <Fact>
@@ -185,6 +188,9 @@ Public Class ShopCentreTests
         Dim ID As String = Regex.Match(Owner.GetPage("UserCenter/ComOnline.aspx"), "O_Name_(\d+)"" value=""" & Name).Groups(1).Value
         Assert.Contains("修改成功", Owner.Post("UserCenter/ComOnline.aspx?Act=edit", "O_ID", ID, "O_Name_" & ID, Name, "O_Uin_" & ID, "87654321", "O_Type_" & ID, "0"))
         Assert.Contains("87654321", Front(""))
+        Dim Ww As String = Browser.Unique("ww")
+        Owner.Post("UserCenter/ComOnline.aspx?Act=add", "O_Name", Ww, "O_Uin", "shop_ww", "O_Type", "1")
+        Assert.Contains("阿里旺旺：" & Ww & " shop_ww", Front(""))
         Deleted("ComOnline.aspx?Act=del&O_ID=" & ID)
         Assert.DoesNotContain(Name, Owner.GetPage("UserCenter/ComOnline.aspx"))
     End Sub
