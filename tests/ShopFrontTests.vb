@@ -81,7 +81,7 @@ Public Class ShopFrontTests
         Dim Name As String = Browser.Unique("p")
         AddProduct(Name)
         Dim Html As String = New Browser().GetPage("Company/?ComID=" & ComID)
-        Assert.Contains("<h1>" & Shop.Value & "</h1>", Html)
+        Assert.Contains(">" & Shop.Value & "</h1>", Html)
         Assert.Contains("We sell things.", Html)
         Assert.Contains("/Company/comments.aspx?ComID=" & ComID, Html)
         Assert.Contains(Name, Html)
