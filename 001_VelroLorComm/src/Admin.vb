@@ -11,10 +11,10 @@ Public Class Ad
 
         Dim dt As DataTable = GetCache()
 
-        dt.Select("U_ComDomain='" & Domain & "'")
+        Dim drs() As DataRow = dt.Select("U_ComDomain='" & Domain & "'")
 
-        If dt.Rows.Count > 0 Then
-            UserID = dt.Rows(0)("U_ID")
+        If drs.Length > 0 Then
+            UserID = drs(0)("U_ID")
         End If
 
         dt.Dispose()
@@ -38,13 +38,13 @@ Public Class Ad
 
     Public Shared Sub Edit(ByVal UserID As Integer, ByVal Domain As String)
         Dim dt As DataTable = GetCache()
-        dt.Select("U_ID=" & UserID)
-        If dt.Rows.Count > 0 Then
+        Dim drs() As DataRow = dt.Select("U_ID=" & UserID)
+        If drs.Length > 0 Then
             If Domain = "" Then
-                dt.Rows(0).Delete()
+                drs(0).Delete()
                 dt.AcceptChanges()
             Else
-                dt.Rows(0)("Ad") = Domain
+                drs(0)("U_ComDomain") = Domain
             End If
         Else
             If Domain = "" Then
@@ -59,7 +59,7 @@ Public Class Ad
             End If
         End If
 
-        HttpContext.Current.Cache("UserDomain") = dt
+        HttpContext.Current.Cache("Ad") = dt
 
         dt.Dispose()
     End Sub
