@@ -89,7 +89,7 @@ Public Class User
             s_str.Remove(0, s_str.Length)
             Dim isbank As String() = Split(LCase(YTGlobal.GetCache("webset")(52)), vbCrLf)
             Dim sc, se, ss As Integer
-            If UBound(UrlA) > 0 AndAlso UBound(isbank) > 0 Then
+            If UBound(UrlA) > 0 AndAlso UBound(isbank) >= 0 Then
                 For sc = 0 To UBound(isbank)
                     If isbank(sc) <> "" Then
                         For se = 0 To UBound(UrlA)
