@@ -9,8 +9,10 @@ Public Class UserDomain
         If Domainstr.ToLower.StartsWith("www.") Then
             Domainstr = Domainstr.Substring(4)
         End If
-        urs = rs.Select("U_ComDomain='www." & Domainstr & "' Or U_ComDomain='" & Domainstr & "'")
-        If urs.Length > 0 Then ss = urs(0)("U_ID")
+        SyncLock rs
+            urs = rs.Select("U_ComDomain='www." & Domainstr & "' Or U_ComDomain='" & Domainstr & "'")
+            If urs.Length > 0 Then ss = urs(0)("U_ID")
+        End SyncLock
         urs = Nothing
         rs = Nothing
         Return ss
@@ -26,6 +28,7 @@ Public Class UserDomain
     Public Shared Sub Edit(ByVal UserID As Integer, ByVal Domainstr As String)
         Dim urs() As DataRow, rs As DataTable
         rs = GetCache()
+        SyncLock rs
         urs = rs.Select("U_ID=" & UserID)
         If urs.Length > 0 Then
             If Domainstr = "" Then
@@ -43,6 +46,7 @@ Public Class UserDomain
             End If
         End If
         rs.AcceptChanges()
+        End SyncLock
         urs = Nothing
         rs = Nothing
     End Sub
