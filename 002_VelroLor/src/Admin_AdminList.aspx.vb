@@ -33,8 +33,10 @@ Partial Class Admin_AdminList
     End Sub
 
     Public Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        Admin_List_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "A_ID,A_UserName"), New SqlClient.SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Admin"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By A_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        Admin_List_Repeater.DataBind()
+        Using ListReader As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "A_ID,A_UserName"), New SqlClient.SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Admin"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By A_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+            Admin_List_Repeater.DataSource = ListReader
+            Admin_List_Repeater.DataBind()
+        End Using
     End Sub
     Sub Del()
         If CheckPermissions("8") = False Then
