@@ -161,7 +161,7 @@ Partial Public Class Admin_City : Inherits System.Web.UI.Page
         If CID = 0 Then
             DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "City] Set C_RootID=" & NewID & " Where C_ID=" & NewID)
         End If
-        Errstr = "<script>location='" & HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
         DT = Nothing
     End Sub
     Sub Edit()
@@ -261,7 +261,7 @@ Partial Public Class Admin_City : Inherits System.Web.UI.Page
             DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "City] Set C_Mark=" & Marks & " Where C_PID<>0 And C_Path Like '%," & RowID & ",%'")
         Next
         DT = Nothing
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Sub Del()
         C_ID = Split(YTGlobal.ReplaceTitle(Request.QueryString("C_ID")).Replace(" ", ""), ",")
