@@ -140,7 +140,7 @@ Partial Public Class Admin_ComCategory
             End If
         End If
 
-        Errstr = "<script>location='" + System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>"
+        Errstr = "<script>location='" + HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>"
     End Sub
 
 
@@ -169,13 +169,13 @@ Partial Public Class Admin_ComCategory
 
             searchRows = Dt.Select("t_id<>" & ThisID & " And t_pid=" & TPID & " And t_name='" & QuoteLiteral(P_Name) & "'")
             If searchRows.Length > 0 Then
-                Errstr = "<script>alert('分类名" & Chr(-24144) & P_Name & Chr(-24143) & "重复！');location='" & System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+                Errstr = "<script>alert('分类名" & Chr(-24144) & P_Name & Chr(-24143) & "重复！');location='" & HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
                 Exit Sub
             End If
             searchRows = Nothing
             Data.DbHelper.ExecuteNonQuery("UpDate [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComCategory] Set T_Name='" & QuoteLiteral(P_Name) & "',T_OrderID=" & P_OrderID & " Where T_ID=" & ThisID)
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" + System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" + HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>"
     End Sub
 
     Private Shared Function QuoteLiteral(ByVal Value As String) As String
