@@ -39,12 +39,12 @@ Partial Public Class Admin_ComComments
         CProject_1 = ComInfo.ShowCommentsProject(1)
         CProject_2 = ComInfo.ShowCommentsProject(2)
         CProject_3 = ComInfo.ShowCommentsProject(3)
+        Where = "C_ComID=" & ComID
         If Not IsPostBack Then
             Navigation.Text = ComInfo.ComInfoDt.Rows(0)("u_comname")
             If (Not Request.QueryString("act") Is Nothing) AndAlso Request.QueryString("act").ToLower = "del" Then
                 Del()
             End If
-            Where = "C_ComID=" & ComID
             YTPage.RecordCount = Convert.ToInt32(Data.DbHelper.ExecuteScalar(CommandType.Text, "Select Count(C_ID) From " + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComComments Where " & Where))
         End If
 
@@ -80,6 +80,7 @@ Partial Public Class Admin_ComComments
             Score(i) = 0
         Next
         Reader = Data.DbHelper.ExecuteReader(CommandType.Text, "Select C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3 From [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComComments] Where C_ID in (" & ID & ") And C_ComID=" & ComID)
+        Try
         While Reader.Read()
             Comm = Int((Reader("C_Comments_0") + Reader("C_Comments_1") + Reader("C_Comments_2") + Reader("C_Comments_3")) / CProject_Count)
             If Comm < 1 Then
@@ -90,7 +91,9 @@ Partial Public Class Admin_ComComments
             Score(Comm - 1) += 1
             ThisCount += 1
         End While
-        Reader.Close()
+        Finally
+            Reader.Close()
+        End Try
         Data.DbHelper.ExecuteNonQuery("Delete From [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComComments] Where C_ID in (" & ID & ") And C_ComID=" & ComID)
         Data.DbHelper.ExecuteNonQuery("UpDate [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "User] Set U_ComScore_1=U_ComScore_1-" & Score(0) & ",U_ComScore_2=U_ComScore_2-" & Score(1) & ",U_ComScore_3=U_ComScore_3-" & Score(2) & ",U_ComScore_4=U_ComScore_4-" & Score(3) & ",U_ComScore_5=U_ComScore_5-" & Score(4) & ",U_ComScoreCount=U_ComScoreCount-" & ThisCount & " Where U_ID=" & ComID)
         Data.DbHelper.ExecuteNonQuery("UpDate [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "User] Set U_ComHaoScoreRate=Case When U_ComScoreCount>0 Then (U_ComScore_3+U_ComScore_4+U_ComScore_5)*100/U_ComScoreCount Else 0 End Where U_ID=" & ComID)
