@@ -46,7 +46,7 @@ Partial Class Admin_ComCoupons
             C_Text.Text = Dt.Rows(0)("C_Text").ToString.Replace("<br />", Chr(13) & Chr(10)).Replace("&nbsp;", " ")
             C_PreviewPic.Value = Dt.Rows(0)("C_PreviewPic").ToString
             C_Pic.Value = Dt.Rows(0)("C_Pic").ToString
-            C_StopDate.Text = String.Format(Dt.Rows(0)("C_StopDate"), "yyyy-MM-dd")
+            C_StopDate.Text = String.Format("{0:yyyy-MM-dd}", Dt.Rows(0)("C_StopDate"))
             ' Only a value of 1 checks the box. Any other value leaves it unchecked.
             If Dt.Rows(0)("C_Tj")=1 Then C_Tj.Checked = True
         End If
