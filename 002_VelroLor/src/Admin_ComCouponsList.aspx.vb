@@ -60,7 +60,7 @@ Partial Class Admin_ComCouponsList
         ' Each part starts with " And ". Mid(Where, 6) drops the first one, so " And C_ComID=5"
         ' becomes "Where C_ComID=5".
         If Not Where = "" Then Where = "Where " & Mid(Where, 6)
-        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(C_ID) From " & ConfigurationManager.AppSettings("TablePrefix") & "ComCoupons " & Where))
+        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(C_ID) From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCoupons],[" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ID=C_ComID And U_ComCityPath Like '" & CPath & "%'" & CStr(IIf(Where = "", "", " And " & Mid(Where, 7)))))
     End Sub
     Public Sub bindData(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' This reverses the step in Page_Load, because @Where already begins with the join
@@ -76,6 +76,7 @@ Partial Class Admin_ComCouponsList
             New SqlParameter("@page", YTPage.CurrentPageIndex), _
             New SqlParameter("@Counts", YTPage.RecordCount))
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Public Sub Del()
