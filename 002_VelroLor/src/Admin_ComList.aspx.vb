@@ -79,8 +79,10 @@ Partial Public Class Admin_ComList
     End Sub
 
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Admin_ComList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "U_ID,U_UserName,U_ComMark,U_ComName,U_ComRegDate,U_ComDomain,U_ComDomainStopDate,U_ComDomainMark"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By U_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        Admin_ComList_Repeater.DataBind()
+        Using Reader As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "U_ID,U_UserName,U_ComMark,U_ComName,U_ComRegDate,U_ComDomain,U_ComDomainStopDate,U_ComDomainMark"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By U_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+            Me.Admin_ComList_Repeater.DataSource = Reader
+            Admin_ComList_Repeater.DataBind()
+        End Using
     End Sub
 
     Sub Del()
