@@ -108,7 +108,7 @@ Partial Public Class Admin_ComMenu
                 ExecuteText("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCategory] Set T_Path=@T_Path Where T_ID=" & ThisID, New SqlParameter("@T_Path", TPath & ThisID & ","))
             End If
         End If
-        Errstr = "<script>location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Sub Edit()
         Dim T_OrderID As Integer, T_Target As String, T_Name As String, T_Url As String, T_SelColType As String
@@ -146,7 +146,7 @@ Partial Public Class Admin_ComMenu
                 ExecuteText("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCategory] Set T_Name=@T_Name,T_OrderID=" & T_OrderID & ",T_Target=@T_Target,T_Selcoltype=@T_Selcoltype,T_Url=@T_Url Where T_ComID=" & ComID & " And T_ID=" & ThisID, New SqlParameter("@T_Name", T_Name), New SqlParameter("@T_Target", T_Target), New SqlParameter("@T_Selcoltype", T_SelColType), New SqlParameter("@T_Url", T_Url))
             End If
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Private Shared Sub ExecuteText(ByVal Sql As String, ByVal ParamArray Parms() As SqlParameter)
         Dim Reader As IDataReader = DbHelper.ExecuteReader(CommandType.Text, Sql, Parms)
