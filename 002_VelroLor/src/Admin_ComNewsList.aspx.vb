@@ -48,8 +48,10 @@ Partial Class Admin_ComNewsList
     End Sub
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         If Where <> "" Then Where = " And " & Mid(Where, 7)
-        Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "N_ID,N_Title,N_ComID,U_ComName"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", "U_ID=N_ComID And U_ComCityPath Like '" & CPath & "%'" & Where), New SqlClient.SqlParameter("@Orderby", " Order By N_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        Repeater.DataBind()
+        Using Rs As SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "N_ID,N_Title,N_ComID,U_ComName"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", "U_ID=N_ComID And U_ComCityPath Like '" & CPath & "%'" & Where), New SqlClient.SqlParameter("@Orderby", " Order By N_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+            Repeater.DataSource = Rs
+            Repeater.DataBind()
+        End Using
     End Sub
     Sub Del()
         Dim Dr As SqlDataReader
@@ -64,12 +66,13 @@ Partial Class Admin_ComNewsList
             End If
         Next
         Ids = Nothing
-        Dr = DbHelper.ExecuteReader(CommandType.Text, "Select N_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID in (" & ID & ")")
+        Dim RegionWhere As String = " And N_ComID in (Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ComCityPath Like '" & CPath & "%')"
+        Dr = DbHelper.ExecuteReader(CommandType.Text, "Select N_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID in (" & ID & ")" & RegionWhere)
         While Dr.Read()
             YTGlobal.RanNumDelFile(Dr("N_RanNum"))
         End While
         Dr.Close()
-        DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID in (" & ID & ")")
+        DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews] Where N_ID in (" & ID & ")" & RegionWhere)
         Response.Write("<script>alert('删除成功！');location='Admin_ComNewsList.aspx?COmID=" & ComID & "';</script>")
         Response.End()
     End Sub
