@@ -62,7 +62,7 @@ Public Class Admin_ComProductList
         ' Mid(...,6) drops the leading " And " (5 chars), e.g. " And P_ComID=5 And P_TJ=1" becomes
         ' "Where P_ComID=5 And P_TJ=1".
         If Where <> "" Then Where = "Where " & Mid(Where, 6)
-        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(P_ID) From " & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct " & Where))
+        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(P_ID) From [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ID=P_ComID And U_ComCityPath Like '" & CPath & "%'" & If(Where <> "", " And " & Mid(Where, 7), "")))
     End Sub
 
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -72,6 +72,7 @@ Public Class Admin_ComProductList
         If Where <> "" Then Where = " And " & Mid(Where, 7)
         Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "P_ID,P_Name,U_ComName,P_ComID"), New SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "U_ID=P_ComID And U_ComCityPath Like '" & CPath & "%'" & Where), New SqlParameter("@Orderby", " Order By P_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Sub Del()
