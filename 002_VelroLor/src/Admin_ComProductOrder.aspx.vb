@@ -69,7 +69,7 @@ Public Class Admin_ComProductOrder
         If ComID > 0 Then Where &= " And O_ComID=" & ComID
         If OrderID > 0 Then Where &= " And O_ID=" & OrderID
         If PID > 0 Then Where &= " And O_PID=" & PID
-        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(O_ID) From " & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder " & Where))
+        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(O_ID) From [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User] Where P_ID=O_PID And P_ComID=U_ID And U_ComCityPath Like '" & CPath & "%' And " & Mid(Where, 7)))
     End Sub
 
 
