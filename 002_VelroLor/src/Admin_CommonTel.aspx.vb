@@ -74,7 +74,11 @@ Public Class Admin_CommonTel
                                     New System.Data.SqlClient.SqlParameter("@PageSize", YTPage.PageSize), _
                                     New System.Data.SqlClient.SqlParameter("@Page", YTPage.CurrentPageIndex), _
              New System.Data.SqlClient.SqlParameter("@Counts", YTPage.RecordCount)})
-        CommonTel_Repeater.DataBind()
+        Try
+            CommonTel_Repeater.DataBind()
+        Finally
+            CType(CommonTel_Repeater.DataSource, IDisposable).Dispose()
+        End Try
     End Sub
 #End Region
 
