@@ -51,7 +51,7 @@ Public Class Admin_CommonWeb
     Sub bindData(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Pinned rows come first, then C_OrderID, with C_ID breaking ties so the order stays fixed
         ' across pages.
-        CommonWeb_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New DbParameter() { _
+        Using dr As System.Data.IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New DbParameter() { _
                                     New System.Data.SqlClient.SqlParameter("@Fieldstr", "C_ID,C_Name,C_Url,C_OrderID,C_Color,C_Top"), _
                                     New System.Data.SqlClient.SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") + "CommonWeb"), _
                                     New System.Data.SqlClient.SqlParameter("@Where", SqlStr), _
@@ -59,7 +59,9 @@ Public Class Admin_CommonWeb
                                     New System.Data.SqlClient.SqlParameter("@PageSize", YTPage.PageSize), _
                                     New System.Data.SqlClient.SqlParameter("@Page", YTPage.CurrentPageIndex), _
              New System.Data.SqlClient.SqlParameter("@Counts", YTPage.RecordCount)})
-        CommonWeb_Repeater.DataBind()
+            CommonWeb_Repeater.DataSource = dr
+            CommonWeb_Repeater.DataBind()
+        End Using
     End Sub
 
 #End Region
