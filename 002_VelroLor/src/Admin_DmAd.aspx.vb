@@ -293,7 +293,7 @@ Public Class Admin_DmAd
         If Not Admin.CheckPermissions("18") Then Response.Write("$('*[permissions=""add""]').remove();")
         If Not Admin.CheckPermissions("19") Then Response.Write("$('*[permissions=""edit""]').remove();$('#operating').width($('#operating').width()-30);")
         If Not Admin.CheckPermissions("20") Then Response.Write("$('*[permissions=""del""]').remove();$('#operating').width($('#operating').width()-30);")
-        If Not Admin.CheckPermissions("19|20") Then Response.Write("$('#editdel').remove();" & _
+        If Not Admin.CheckPermissions("19|20") Then Response.Write("$('*[permissions=""editdel""]').remove();" & _
             "$('#no').attr('colspan',$('#no').attr('colspan')-2);")
         Response.Write("	HideSelect();" & vbCr)
         Response.Write("	});" & vbCr)
@@ -338,7 +338,7 @@ Public Class Admin_DmAd
             & "','" & A_Text & "','" & A_StopDate & "',2," & A_Ads & ",'" & A_Description & "')"
         DbHelper.ExecuteNonQuery(SqlStr)
         Ad.ClearCache()
-        Response.Write("<script>alert('添加成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('添加成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
     End Sub
 
     Sub Save()
@@ -366,7 +366,7 @@ Public Class Admin_DmAd
             DbHelper.ExecuteNonQuery(SqlStr)
         Next
         Ad.ClearCache()
-        Response.Write("<script>alert('编辑成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('编辑成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
     End Sub
 
     Sub Del()
