@@ -7,7 +7,7 @@ Imports VelroLor.Data
 
 Partial Public Class Admin_Help
     Inherits System.Web.UI.Page
-    Public Shared ThisID As Integer
+    Public ThisID As Integer
     Dim Dr As DataTable
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -42,7 +42,8 @@ Partial Public Class Admin_Help
                 ''编辑，读取帮助中心内容
                 Dr = DbHelper.ExecuteDataset(CommandType.Text, "Select H_Title,H_CityID,H_CategoryID,H_Text,H_RanNum From [" & ConfigurationManager.AppSettings("TablePrefix") & "Help] Where H_CityPath Like '" & Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%' And H_ID=" & ThisID).Tables(0)
                 If Dr.Rows.Count > 0 Then
-                    H_CategoryID.Items.FindByValue(Dr.Rows(0)("H_CategoryID").ToString()).Selected = True
+                    Dim CatItem As System.Web.UI.WebControls.ListItem = H_CategoryID.Items.FindByValue(Dr.Rows(0)("H_CategoryID").ToString())
+                    If CatItem IsNot Nothing Then CatItem.Selected = True
                     H_Title.Text = Dr.Rows(0)("H_Title").ToString()
                     H_Text.Text = Dr.Rows(0)("H_Text").ToString()
                     CityID.Value = Dr.Rows(0)("H_CityID").ToString()
@@ -107,10 +108,10 @@ Partial Public Class Admin_Help
 
         If ThisID = 0 Then
             DbHelper.ExecuteNonQuery("Insert into [" & ConfigurationManager.AppSettings("TablePrefix") & "Help] (H_Title,H_CityID,H_CityPath,H_CategoryID,H_Text,H_RanNum) values ('" & ThisTitle & "'," & ThisCityID & ",'" & ThisCityPath & "'," & ThisCategoryID & ",'" & ThisText & "','" & ThisRanNum.Replace("'", "''") & "')")
-            Response.Write("<script>alert('恭喜您！添加成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            Response.Write("<script>alert('恭喜您！添加成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Else
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Help] Set H_Title='" & ThisTitle & "',H_CityID=" & ThisCityID & ",H_CityPath='" & ThisCityPath & "',H_CategoryID=" & ThisCategoryID & ",H_Text='" & ThisText & "' Where H_ID=" & ThisID)
-            Response.Write("<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Help] Set H_Title='" & ThisTitle & "',H_CityID=" & ThisCityID & ",H_CityPath='" & ThisCityPath & "',H_CategoryID=" & ThisCategoryID & ",H_Text='" & ThisText & "' Where H_CityPath Like '" & Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%' And H_ID=" & ThisID)
+            Response.Write("<script>alert('恭喜您！修改成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         End If
 
     End Sub
