@@ -45,14 +45,17 @@ Partial Public Class Admin_HelpList
         ' @Where.
         If SqlStr <> "" Then SqlStr = Mid(SqlStr, 6)
 
-        Dim tmpNodes As XmlNodeList = LoadCacheList("helpcategory").DocumentElement.SelectNodes("helpcategory")
-        H_CategoryID.Items.Add(New ListItem("选择分类", "0"))
-        For Each xNode1 As XmlNode In tmpNodes
-            H_CategoryID.Items.Add(New ListItem(xNode1.Attributes("t_name").Value, xNode1.Attributes("t_id").Value))
-        Next
-        tmpNodes = Nothing
-        ' HID must be 0 or an id in the cached list, or FindByValue finds no item.
-        H_CategoryID.Items.FindByValue(cHID.ToString).Selected = True
+        If Not IsPostBack Then
+            Dim tmpNodes As XmlNodeList = LoadCacheList("helpcategory").DocumentElement.SelectNodes("helpcategory")
+            H_CategoryID.Items.Add(New ListItem("选择分类", "0"))
+            For Each xNode1 As XmlNode In tmpNodes
+                H_CategoryID.Items.Add(New ListItem(xNode1.Attributes("t_name").Value, xNode1.Attributes("t_id").Value))
+            Next
+            tmpNodes = Nothing
+            ' If HID is not 0 or an id in the cached list, FindByValue finds no item and nothing is selected.
+            Dim selItem As ListItem = H_CategoryID.Items.FindByValue(cHID.ToString)
+            If selItem IsNot Nothing Then selItem.Selected = True
+        End If
         ' Keeps the region across searches and postbacks.
         CityID.Value = CID
         Key.Text = cKey
@@ -62,8 +65,13 @@ Partial Public Class Admin_HelpList
     ''' Relies on SqlStr and RecordCount from Page_Load.
     ''' </summary>
     Sub bindData(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Admin_HelpList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "H_ID,H_Title"), New SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Help"), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By H_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        Admin_HelpList_Repeater.DataBind()
+        Dim listDr As SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "H_ID,H_Title"), New SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Help"), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By H_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
+        Try
+            Admin_HelpList_Repeater.DataSource = listDr
+            Admin_HelpList_Repeater.DataBind()
+        Finally
+            listDr.Close()
+        End Try
     End Sub
 
     Sub Del()
