@@ -111,7 +111,7 @@ Partial Class Admin_Industry
     Sub Add()
         Dim CountRows As Integer = Strint(Request.Form("CountRows"))
         Dim I_Name As String, I_OrderID As Integer, I_Comments As String
-        Dim i As Integer
+        Dim i As Integer, AddedNames As New System.Collections.Generic.List(Of String)
 
         For i = 0 To CountRows
             I_Name = ReplaceTitle(Request.Form("Name_" & i)).Replace("&nbsp;", "")
@@ -119,7 +119,8 @@ Partial Class Admin_Industry
             I_Comments = ReplaceTitle(Request.Form("Comments_" & i)).Replace("&nbsp;", "")
 
             If Not I_Name = "" Then
-                If FindIndustryByName(IID, I_Name, Nothing) Is Nothing Then
+                If FindIndustryByName(IID, I_Name, Nothing) Is Nothing AndAlso Not AddedNames.Contains(I_Name) Then
+                    AddedNames.Add(I_Name)
                     ExecuteNonQuery(ThisID, "Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "Industry] (I_Pid,I_Path,I_Name,I_OrderID,I_RootID,I_Comments) values (" & IID & ",'" & IPath & "','" & I_Name.Replace("'", "''") & "'," & I_OrderID & "," & IRootID & ",'" & I_Comments.Replace("'", "''") & "')")
                     ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Industry] Set I_Path='" & IPath & ThisID & ",' Where I_ID=" & ThisID)
                     If IID = 0 Then ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Industry] Set I_RootID=" & ThisID & " Where I_ID=" & ThisID)
