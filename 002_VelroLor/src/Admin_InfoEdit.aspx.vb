@@ -107,7 +107,7 @@ Public Class Admin_InfoEdit
 		Dim ColNum As Short
 		InfoDataStr = ""
 		For ColNum = Ai To Dt.Columns.Count() - 1
-			InfoDataStr = InfoDataStr & "infodata['" & Mid(Dt.Columns.Item(ColNum).ColumnName, 3).ToLower() & "']='" & Dt.Rows(0)(ColNum).ToString() & "';"
+			InfoDataStr = InfoDataStr & "infodata['" & Mid(Dt.Columns.Item(ColNum).ColumnName, 3).ToLower() & "']='" & HttpUtility.JavaScriptStringEncode(Dt.Rows(0)(ColNum).ToString()) & "';"
 		Next
 		MyTemp.OtherLabelObject = New Other
 		MyTemp.OtherLabelObject.Datas = Dt
