@@ -155,12 +155,12 @@ Public Class Admin_InfoRecycler
         ID = Join(IDArr, ",")
         IDArr = Nothing
 
-        SqlStr = "Select I_ID,I_RanNum,I_UserID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Info] Where I_ID in (" & ID & ")"
+        SqlStr = "Select I_ID,I_RanNum,I_UserID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Info] Where I_Mark>1 And I_ID in (" & ID & ")"
         If CID > 0 Then
             SqlStr = SqlStr & " And I_CityPath Like '" & CPath & "%'"
         End If
 
-        ' Only IDs that exist and pass the city filter come back, so later deletes use this
+        ' Only recycled IDs that exist and pass the city filter come back, so later deletes use this
         ' reduced list.
         PDR = DbHelper.ExecuteReader(CommandType.Text, SqlStr)
 
