@@ -54,7 +54,7 @@ Public Class Admin_InfoReportList
     ''' </summary>
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
 
-        Admin_InfoReportList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
+        Using RDR As SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
             New SqlParameter("@Fieldstr", "R_ID,I_Title,R_Adid,R_Text,R_IP,R_Date"), _
             New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "InfoReport],[" & ConfigurationManager.AppSettings("TablePrefix") & "Info]"), _
             New SqlParameter("@Where", SqlStr), _
@@ -63,7 +63,9 @@ Public Class Admin_InfoReportList
             New SqlParameter("@page", YTPage.CurrentPageIndex), _
            New SqlParameter("@Counts", YTPage.RecordCount))
 
-        Admin_InfoReportList_Repeater.DataBind()
+            Admin_InfoReportList_Repeater.DataSource = RDR
+            Admin_InfoReportList_Repeater.DataBind()
+        End Using
 
     End Sub
 
