@@ -21,6 +21,7 @@ Public Class Admin_Left
         ' upload at 10:00 still counts 24 at 10:59 the next day and 25 at 11:00, so files go after
         ' between just over 24 and 25 hours.
         RSAF = DbHelper.ExecuteReader(CommandType.Text, "Select F_FileName From [" & ConfigurationManager.AppSettings("TablePrefix") & "UpFile] Where F_DY=0 And DateDiff(hour,F_Date,GetDate())>24")
+        Try
         Do While RSAF.Read()
             ' F_FileName is joined to the WebPath setting before mapping, so it is stored relative
             ' to that path.
@@ -31,6 +32,9 @@ Public Class Admin_Left
                 File.Delete(UPF)
             End If
         Loop
+        Finally
+            RSAF.Close()
+        End Try
         ' This must keep the same Where clause as the Select above. A row matched only here loses
         ' its record while its file stays on disk.
         DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "UpFile] Where F_DY=0 And DateDiff(hour,F_Date,GetDate())>24")
