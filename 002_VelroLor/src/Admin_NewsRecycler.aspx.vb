@@ -69,6 +69,7 @@ Partial Class Admin_NewsRecycler
                      New SqlParameter("@page", YTPage.CurrentPageIndex), _
                      New SqlParameter("@Counts", YTPage.RecordCount)})
         Admin_NewsRecycler_Repeater.DataBind()
+        CType(Admin_NewsRecycler_Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         If Admin.CheckPermissions("36") = False Then
@@ -90,6 +91,7 @@ Partial Class Admin_NewsRecycler
             YTGlobal.RanNumDelFile(Reader.Item("N_RanNum"))
             DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "Comments] Where C_Type=1 And C_Adid=" & Reader.Item("N_ID"))
         End While
+        Reader.Close()
         DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "News] Where " & SqlStr)
         Response.Write("<script>alert('删除成功！');location='" & Url & "';</script>")
         Response.End()
