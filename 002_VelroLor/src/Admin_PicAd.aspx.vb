@@ -381,7 +381,7 @@ Public Class Admin_PicAd
         If Admin.CheckPermissions("13") = False Then Response.Write("$('*[permissions=""edit""]').remove();$('#operating').width($('#operating').width()-30);")
         If Admin.CheckPermissions("14") = False Then Response.Write("$('*[permissions=""del""]').remove();$('#operating').width($('#operating').width()-30);")
         If Admin.CheckPermissions("13,14") = False Then
-            Response.Write("$('#editdel').remove();")
+            Response.Write("$('*[permissions=""editdel""]').remove();")
             Response.Write("$('#no').attr('colspan',$('#no').attr('colspan')-2);")
         End If
         Response.Write(vbTab & "HideSelect();" & vbCr)
@@ -417,15 +417,15 @@ Public Class Admin_PicAd
         AUrl = YTGlobal.ReplaceTitle(Request.Form("A_Url"))
         AStopDate = Request.Form("A_StopDate")
         If Len(RanNum) < 14 OrElse Len(RanNum) > 18 Then
-            Response.Write("<script>alert('随机码错误!');history.go(-1);</script>")
+            Response.Write("<script>alert('随机码错误!');history.go(-1);</script>") : Exit Sub
         Else
-            If Not IsDate(Left(RanNum, 4) & "-" & Mid(RanNum, 5, 2) & "-" & Mid(RanNum, 7, 2)) Then Response.Write("<script>alert('随机码错误!');history.go(-1);</script>")
+            If Not IsDate(Left(RanNum, 4) & "-" & Mid(RanNum, 5, 2) & "-" & Mid(RanNum, 7, 2)) Then Response.Write("<script>alert('随机码错误!');history.go(-1);</script>") : Exit Sub
         End If
         If AText = "" OrElse AUrl = "" OrElse RanNum = "" OrElse A_Ads < 1 OrElse A_Ads > YTGlobal.Strint(YTGlobal.GetCache("webset")(24)) OrElse IsDate(AStopDate) = False Then Response.Write("<script>alert('非法提交');history.go(-1);</script>") : Exit Sub
         If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Where A_Cityid=" & CID & " And A_StopDate='" & AStopDate & "' And A_Type=0 And A_Ads=" & A_Ads)) > 0 Then Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>") : Exit Sub
         YTGlobal.UpDateFile(AText, "")
         DbHelper.ExecuteNonQuery("Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] (A_CityID,A_CityPath,A_Text,A_Url,A_StopDate,A_RanNum,A_Ads,A_Description) values (" & CID & ",'" & CPath & "','" & AText & "','" & AUrl & "','" & AStopDate & "','" & RanNum & "'," & A_Ads & ",'" & ADescription & "')")
-        Response.Write("<script>alert('添加成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('添加成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Ad.ClearCache()
     End Sub
 
@@ -446,7 +446,7 @@ Public Class Admin_PicAd
             YTGlobal.UpDateFile(AText, "")
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Set A_Ads=" & A_Ads & ",A_Text='" & AText & "',A_Url='" & AUrl & "',A_StopDate='" & AStopDate & "',A_Description='" & ADescription & "' Where A_Cityid=" & CID & " And A_ID=" & AID)
         Next
-        Response.Write("<script>alert('编辑成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('编辑成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Ad.ClearCache()
     End Sub
 
