@@ -83,13 +83,13 @@ Partial Public Class Admin_Piclink
             DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "UpFile] Set F_DY=0 Where F_RanNum = @RanNum", New SqlParameter("@RanNum", L_RanNum)).Close()
             '更新该记录
             UpDateFile(L_Pic, "")
-            DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "Link] Set L_CityID=@CityID,L_CityPath=@CityPath,L_Pic=@Pic,L_Url=@Url,L_Name=@Name,L_OrderID=@OrderID Where L_Type=0 And L_ID=@ID", New SqlParameter("@CityID", CID), New SqlParameter("@CityPath", CPath), New SqlParameter("@Pic", L_Pic), New SqlParameter("@Url", L_Url), New SqlParameter("@Name", L_Name), New SqlParameter("@OrderID", L_OrderID), New SqlParameter("@ID", L_ID)).Close()
-            Response.Write("<script>alert('修改成功!');location='" & current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "Link] Set L_CityID=@CityID,L_CityPath=@CityPath,L_Pic=@Pic,L_Url=@Url,L_Name=@Name,L_OrderID=@OrderID Where L_Type=0 And L_ID=@ID And L_CityID=@CityID", New SqlParameter("@CityID", CID), New SqlParameter("@CityPath", CPath), New SqlParameter("@Pic", L_Pic), New SqlParameter("@Url", L_Url), New SqlParameter("@Name", L_Name), New SqlParameter("@OrderID", L_OrderID), New SqlParameter("@ID", L_ID)).Close()
+            Response.Write("<script>alert('修改成功!');location='" & HttpUtility.JavaScriptStringEncode(current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Else
             '添加
             UpDateFile(L_Pic, "")
             DbHelper.ExecuteReader(CommandType.Text, "Insert Into [" & AppSettings("TablePrefix") & "Link] (L_CityID,L_CityPath,L_Pic,L_Url,L_Name,L_RanNum,L_Type,L_OrderID) values (@CityID,@CityPath,@Pic,@Url,@Name,@RanNum,0,@OrderID)", New SqlParameter("@CityID", CID), New SqlParameter("@CityPath", CPath), New SqlParameter("@Pic", L_Pic), New SqlParameter("@Url", L_Url), New SqlParameter("@Name", L_Name), New SqlParameter("@RanNum", L_RanNum), New SqlParameter("@OrderID", L_OrderID)).Close()
-            Response.Write("<script>alert('添加成功!');location='" & current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            Response.Write("<script>alert('添加成功!');location='" & HttpUtility.JavaScriptStringEncode(current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         End If
     End Sub
 
@@ -129,11 +129,11 @@ Partial Public Class Admin_Piclink
             DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "UpFile] Set F_DY=0 Where F_RanNum = @RanNum", New SqlParameter("@RanNum", L_RanNum)).Close()
             UpDateFile(L_Pic, "")
             '更新该记录
-            DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "Link] Set L_CityID=@CityID,L_CityPath=@CityPath,L_Pic=@Pic,L_Url=@Url,L_Name=@Name,L_OrderID=@OrderID Where L_Type=0 And L_ID=@ID", New SqlParameter("@CityID", L_CityID), New SqlParameter("@CityPath", L_CityPath), New SqlParameter("@Pic", L_Pic), New SqlParameter("@Url", L_Url), New SqlParameter("@Name", L_Name), New SqlParameter("@OrderID", L_OrderID), New SqlParameter("@ID", Is_ID)).Close()
+            DbHelper.ExecuteReader(CommandType.Text, "UpDate [" & AppSettings("TablePrefix") & "Link] Set L_CityID=@CityID,L_CityPath=@CityPath,L_Pic=@Pic,L_Url=@Url,L_Name=@Name,L_OrderID=@OrderID Where L_Type=0 And L_ID=@ID And (@AdminPath = '' Or CharIndex(@AdminPath, L_CityPath) > 0)", New SqlParameter("@CityID", L_CityID), New SqlParameter("@CityPath", L_CityPath), New SqlParameter("@Pic", L_Pic), New SqlParameter("@Url", L_Url), New SqlParameter("@Name", L_Name), New SqlParameter("@OrderID", L_OrderID), New SqlParameter("@ID", Is_ID), New SqlParameter("@AdminPath", CStr(HttpContext.Current.Session(AppSettings("CacheName") & "Admin_CityPath")) & "")).Close()
         Next
         CityXML = Nothing
         If bol = True Then
-            Response.Write("<script>alert('修改成功!');location='" & current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            Response.Write("<script>alert('修改成功!');location='" & HttpUtility.JavaScriptStringEncode(current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         End If
     End Sub
 
