@@ -37,7 +37,7 @@ Partial Class Admin_SendMessage
             Dr=ExecuteReader(CommandType.Text,"Select U_ID,U_UserName From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_Mark<2 And U_UserName in ('" & Replace(Replace(username,"'","''"),",","','") & "')")
             username ="," & username & ","
 			While Dr.Read
-                username=Replace(username,"," & dr("U_UserName") & ",",",")
+                username=Replace(username,"," & dr("U_UserName") & ",",",",1,-1,CompareMethod.Text)
                 ExecuteNonQuery("Insert into [" & ConfigurationManager.AppSettings("TablePrefix") & "Message] (M_RUserID,M_Title,M_Text,M_IP,M_AdminID) values (" & dr("U_ID") & ",'" & Replace(m_title,"'","''")  & "','" & Replace(m_text,"'","''") & "','" & Replace(GetIP(),"'","''") & "','" & Replace(Convert.ToString(HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_ID")),"'","''") & "')")
 			End While
             Dr.Close
