@@ -64,8 +64,13 @@ Public Class Admin_WebCategory
             Response.End()
         End If
         XmlDoc = Nothing
-        Admin_WebCategory_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.Text, "Select T_ID,T_Name,T_Color,T_OrderID From [" & ConfigurationManager.AppSettings("TablePrefix") & "WebCategory] Where T_Pid=" & WID & " Order By T_OrderID,T_ID")
-        Admin_WebCategory_Repeater.DataBind()
+        Dr = DbHelper.ExecuteReader(CommandType.Text, "Select T_ID,T_Name,T_Color,T_OrderID From [" & ConfigurationManager.AppSettings("TablePrefix") & "WebCategory] Where T_Pid=" & WID & " Order By T_OrderID,T_ID")
+        Try
+            Admin_WebCategory_Repeater.DataSource = Dr
+            Admin_WebCategory_Repeater.DataBind()
+        Finally
+            Dr.Close()
+        End Try
     End Sub
 
     Sub Del()
