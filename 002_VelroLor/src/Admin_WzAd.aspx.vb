@@ -292,7 +292,7 @@ Public Class Admin_WzAd
             If Not CheckPermissions("16") Then Response.Write("$('*[permissions=""edit""]').remove();$('#operating').width($('#operating').width()-30);")
             If Not CheckPermissions("17") Then Response.Write("$('*[permissions=""del""]').remove();$('#operating').width($('#operating').width()-30);")
             If Not CheckPermissions("16|17") Then
-                Response.Write("$('#editdel').remove();")
+                Response.Write("$('*[permissions=""editdel""]').remove();")
                 Response.Write("$('#no').attr('colspan',$('#no').attr('colspan')-2);")
             End If
             Response.Write("	HideSelect();" & vbCr)
@@ -332,7 +332,7 @@ Public Class Admin_WzAd
                 Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>")
             Else
                 DbHelper.ExecuteNonQuery("Insert Into [" & AppSettings("TablePrefix") & "Ad] (A_CityID,A_CityPath,A_Text,A_Url,A_StopDate,A_Type,A_Ads,A_Description) values (" & CID & ",'" & CPath & "','" & A_Text & "','" & A_Url & "','" & A_StopDate & "',1," & A_Ads & ",'" & A_Description & "')")
-                Response.Write("<script>alert('添加成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+                Response.Write("<script>alert('添加成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
                 Ad.ClearCache()
             End If
         End If
@@ -350,17 +350,19 @@ Public Class Admin_WzAd
             A_StopDate = Request.Form.GetValues("A_StopDate")(i - 1)
             If A_Text = "" OrElse A_Url = "" OrElse Not (A_Ads >= 1 AndAlso A_Ads <= Strint(GetCache("webset")(25)) AndAlso IsDate(A_StopDate)) Then
                 Response.Write("<script>alert('非法提交');history.go(-1);</script>")
+                Ad.ClearCache()
                 Exit Sub
             Else
                 If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select A_ID From [" & AppSettings("TablePrefix") & "Ad] Where A_Cityid=" & CID & " And A_StopDate='" & A_StopDate & "' And A_ID<>" & A_ID & " And A_Type=1 And A_Ads=" & A_Ads)) > 0 Then
                     Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>")
+                    Ad.ClearCache()
                     Exit Sub
                 Else
                     DbHelper.ExecuteNonQuery("UpDate [" & AppSettings("TablePrefix") & "Ad] Set A_Ads=" & A_Ads & ",A_Text='" & A_Text & "',A_Url='" & A_Url & "',A_StopDate='" & A_StopDate & "',A_Description='" & A_Description & "' Where A_CityID=" & CID & " And A_Type=1 And A_ID=" & A_ID)
                 End If
             End If
         Next
-        Response.Write("<script>alert('修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('修改成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Ad.ClearCache()
     End Sub
 
@@ -377,7 +379,7 @@ Public Class Admin_WzAd
 
         DbHelper.ExecuteNonQuery("Delete From [" & AppSettings("TablePrefix") & "Ad] Where A_Type=1 And A_CityID=" & CID & " And A_ID in (" & Join(ID, ",") & ")")
         Ad.ClearCache()
-        Response.Write("<script>alert('删除成功!');location='Admin_WzAd.aspx?CID=" & CID & "&A_Ads=" & Request.QueryString("A_Ads") & "';</script>")
+        Response.Write("<script>alert('删除成功!');location='Admin_WzAd.aspx?CID=" & CID & "&A_Ads=" & Strint(Request.QueryString("A_Ads")) & "';</script>")
     End Sub
 
 End Class
