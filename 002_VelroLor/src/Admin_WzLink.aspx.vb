@@ -61,14 +61,14 @@ Public Partial Class Admin_WzLink
     End Sub
 
     Public Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
-        Me.WzLink_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "L_ID,L_Url,L_Name,L_CityID,L_Type,L_OrderID"), _
+        Using dr As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "L_ID,L_Url,L_Name,L_CityID,L_Type,L_OrderID"), _
                                           New SqlParameter("@tblName", System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link"), _
                                           New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", "Order By L_OrderID asc,L_ID asc"), New SqlParameter("@PageSize", YTPage.PageSize), _
                                           New SqlParameter("@Page", YTPage.CurrentPageIndex), _
                                           New SqlParameter("@Counts", YTPage.RecordCount))
-
-
-        Me.WzLink_Repeater.DataBind()
+            Me.WzLink_Repeater.DataSource = dr
+            Me.WzLink_Repeater.DataBind()
+        End Using
     End Sub
 
     '添加
@@ -95,13 +95,13 @@ Public Partial Class Admin_WzLink
         End If
         Dim strSql As String
         If L_ID > 0 Then
-            strSql = "UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link] Set L_CityID=" & CID & ",L_CityPath=@L_CityPath,L_Url=@L_Url,L_Name=@L_Name,L_OrderID=" & L_OrderID & " Where L_Type=1 And L_ID=" & L_ID
-            ExecuteLinkCommand(strSql, New SqlParameter("@L_CityPath", CPath), New SqlParameter("@L_Url", L_Url), New SqlParameter("@L_Name", L_Name))
-            Response.Write("<script>alert('修改成功!');location='" & HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            strSql = "UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link] Set L_CityID=" & CID & ",L_CityPath=@L_CityPath,L_Url=@L_Url,L_Name=@L_Name,L_OrderID=" & L_OrderID & " Where L_Type=1 And L_ID=" & L_ID & " And L_CityPath Like @AdminPath"
+            ExecuteLinkCommand(strSql, New SqlParameter("@L_CityPath", CPath), New SqlParameter("@L_Url", L_Url), New SqlParameter("@L_Name", L_Name), New SqlParameter("@AdminPath", "%" & HttpContext.Current.Session(System.Configuration.ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%"))
+            Response.Write("<script>alert('修改成功!');location='" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Else
             strSql = "Insert Into [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link] (L_CityID,L_CityPath,L_Url,L_Name,L_Type,L_OrderID) values (" & CID & ",@L_CityPath,@L_Url,@L_Name,1," & L_OrderID & ")"
             ExecuteLinkCommand(strSql, New SqlParameter("@L_CityPath", CPath), New SqlParameter("@L_Url", L_Url), New SqlParameter("@L_Name", L_Name))
-            Response.Write("<script>alert('添加成功!');location='" & HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+            Response.Write("<script>alert('添加成功!');location='" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         End If
     End Sub
 
@@ -143,11 +143,11 @@ Public Partial Class Admin_WzLink
                 Exit For
             End If
             Dim strSql As String
-            strSql = "UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link] Set L_CityID=" & L_CityID & ",L_CityPath=@L_CityPath,L_Url=@L_Url,L_Name=@L_Name,L_OrderID=" & L_OrderID & " Where L_Type=1 And L_ID=" & Id
-            ExecuteLinkCommand(strSql, New SqlParameter("@L_CityPath", L_CityPath), New SqlParameter("@L_Url", L_Url), New SqlParameter("@L_Name", L_Name))
+            strSql = "UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "Link] Set L_CityID=" & L_CityID & ",L_CityPath=@L_CityPath,L_Url=@L_Url,L_Name=@L_Name,L_OrderID=" & L_OrderID & " Where L_Type=1 And L_ID=" & Id & " And L_CityPath Like @AdminPath"
+            ExecuteLinkCommand(strSql, New SqlParameter("@L_CityPath", L_CityPath), New SqlParameter("@L_Url", L_Url), New SqlParameter("@L_Name", L_Name), New SqlParameter("@AdminPath", "%" & HttpContext.Current.Session(System.Configuration.ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%"))
         Next
         xmlDoc = Nothing
-        If isOk Then Response.Write("<script>alert('修改成功!');location='" & HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        If isOk Then Response.Write("<script>alert('修改成功!');location='" & HttpUtility.JavaScriptStringEncode(HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>")
     End Sub
 
     Private Sub ExecuteLinkCommand(ByVal strSql As String, ByVal ParamArray parms() As SqlParameter)
