@@ -109,7 +109,7 @@ Partial Class Admin_CityAdmin
             End If
         End While
 
-        Response.Write("<script>alert('修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('修改成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
         Response.End()
 
     End Sub
