@@ -157,6 +157,7 @@ Public Class _NEWSSEARCH
                 Else
                     NewsSearchList = "暂无"
                 End If
+                DR.Close()
             End If
         End Function
         Public Function OtherLabel(ByVal L As String, ByVal A As String) As String
@@ -332,6 +333,9 @@ Public Class CreatePhoneImage
         HttpContext.Current.Response.ContentType = "image/Jpeg"
         HttpContext.Current.Response.BinaryWrite(ms.ToArray)
         g.Dispose()
+        f.Dispose()
+        b.Dispose()
+        ms.Dispose()
         image.Dispose()
     End Sub
 End Class
