@@ -76,7 +76,7 @@ Partial Class Admin_ComAboutList
         If A_Title <> "" Then
             DbHelper.ExecuteNonQuery(ThisID, "Insert Into [" & Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAbout] (A_Title,A_OrderID,A_ComID,A_RanNum) values ('" & A_Title & "'," & A_OrderID & "," & ComID & ",'" & GetRanNum() & "')")
         End If
-        Errstr = "<script>location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
 
     End Sub
 
@@ -95,7 +95,7 @@ Partial Class Admin_ComAboutList
             End If
             DbHelper.ExecuteNonQuery("UpDate [" & Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComAbout] Set A_Title='" & A_Title & "',A_OrderID=" & A_OrderID & " Where A_ID=" & ThisID)
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
 
 End Class
