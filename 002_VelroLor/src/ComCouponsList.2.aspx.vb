@@ -53,7 +53,7 @@ Partial Class _UserCenter_ComCouponsList
     ''' This loads one page through YT_Page, newest first, limited to this shop's coupons.
     ''' </summary>
     Public Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        ComCoupons_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
+        Dim Dr As SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
                                                              New SqlParameter("@Fieldstr", "C_ID,C_Title,C_StopDate"), _
                                                              New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComCoupons]"), _
                                                              New SqlParameter("@Where", "C_ComID=" & ComID), _
@@ -61,7 +61,12 @@ Partial Class _UserCenter_ComCouponsList
                                                              New SqlParameter("@pageSize", YTPage.PageSize), _
                                                              New SqlParameter("@page", YTPage.CurrentPageIndex), _
                                                              New SqlParameter("@Counts", YTPage.RecordCount))
-        ComCoupons_Repeater.DataBind()
+        Try
+            ComCoupons_Repeater.DataSource = Dr
+            ComCoupons_Repeater.DataBind()
+        Finally
+            Dr.Close()
+        End Try
 
     End Sub
 
