@@ -156,15 +156,15 @@ Partial Public Class _ComCouponsList
 
             ' With a "my_" prefix, the second argument names a label loaded by LoadLabel.
             ' Otherwise it is the loop markup itself.
-            If Left(Argument, 3) = "my_" Then
+            If Left(Args(1), 3) = "my_" Then
                 ListArgument = LoadLabel(Args(1))
             Else
                 ListArgument = Args(1)
             End If
-            Args = Nothing
             If ListArgument = "" Then
-                Return Chr(-24144) & ListArgument & Chr(-24143) & "标签不存在或非法!"
+                Return Chr(-24144) & Args(1) & Chr(-24143) & "标签不存在或非法!"
             End If
+            Args = Nothing
             Dim Rs As SqlClient.SqlDataReader
 
             ' YT_Page receives the fields, both tables joined by the Where text, the order, page
