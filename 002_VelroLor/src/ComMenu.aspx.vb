@@ -128,7 +128,7 @@ Public Class _UserCenter_ComMenu
             End If
         End If
 
-        Errstr = "<script>location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
 
     End Sub
 
@@ -173,7 +173,7 @@ Public Class _UserCenter_ComMenu
             End If
         Next
 
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
 
     Private Shared Function SqlString(ByVal Value As String) As String
