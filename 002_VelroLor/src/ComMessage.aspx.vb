@@ -26,7 +26,7 @@ Partial Class _UserCenter_ComMessage
         End If
     End Sub
     Public Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        ComMessage_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
+        Using reader As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
             New SqlParameter("@Fieldstr", "M_ID,M_Message,M_MessageDate,M_Reply,M_ReplyDate,M_Contact"), _
             New SqlParameter("@tblName", "[" & AppSettings("TablePrefix") & "ComMessage]"), _
             New SqlParameter("@Where", Where), _
@@ -34,7 +34,9 @@ Partial Class _UserCenter_ComMessage
             New SqlParameter("@pageSize", YTPage.PageSize), _
             New SqlParameter("@page", YTPage.CurrentPageIndex), _
             New SqlParameter("@Counts", YTPage.RecordCount))
-        ComMessage_Repeater.DataBind()
+            ComMessage_Repeater.DataSource = reader
+            ComMessage_Repeater.DataBind()
+        End Using
     End Sub
     Public Sub Del()
         Dim TempStr As String = ReplaceTitle(Replace(Request.QueryString("ID"), " ", ""))
