@@ -96,7 +96,7 @@ Partial Public Class _UserCenter_ComNewsCategory
                 End If
             End If
         End If
-        Errstr = "<script>location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Sub Edit()
         Dim T_Name As String, OrderID As Integer
@@ -122,13 +122,13 @@ Partial Public Class _UserCenter_ComNewsCategory
 
             searchRows = DT.Select("t_id<>" & ThisID & " And t_pid=" & TPID & " And t_name='" & T_Name & "'")
             If searchRows.Length > 0 Then
-                Errstr = "<script>alert('分类名" & Chr(-24144) & T_Name & Chr(-24143) & "重复！');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+                Errstr = "<script>alert('分类名" & Chr(-24144) & T_Name & Chr(-24143) & "重复！');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
                 Exit Sub
             End If
             searchRows = (Nothing)
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ComCategory] Set T_Name='" & T_Name & "',T_OrderID=" & OrderID & " Where T_ID=" & ThisID)
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
 
 End Class
