@@ -79,7 +79,7 @@ Partial Class _UserCenter_ComNewsList
     End Sub
 
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        ComNews_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
+        Dim sdr As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", _
                     New System.Data.SqlClient.SqlParameter("@Fieldstr", "N_ID,N_Title"),
                     New System.Data.SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComNews]"),
                     New System.Data.SqlClient.SqlParameter("@Where", Where),
@@ -87,7 +87,12 @@ Partial Class _UserCenter_ComNewsList
                     New System.Data.SqlClient.SqlParameter("@pageSize", YTPage.PageSize),
                     New System.Data.SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex),
                     New System.Data.SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        ComNews_Repeater.DataBind()
+        Try
+            ComNews_Repeater.DataSource = sdr
+            ComNews_Repeater.DataBind()
+        Finally
+            sdr.Close()
+        End Try
     End Sub
 
     Sub Del()
