@@ -97,7 +97,7 @@ Public Class _UserCenter_ComPhotosCategory
                 If TPID = 0 Then DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComCategory] Set T_Path='" & TPath & ThisID & ",' Where T_ID=" & ThisID)
             End If
         End If
-        Errstr = "<script>location='" & System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Public Sub Edit()
 
@@ -124,14 +124,14 @@ Public Class _UserCenter_ComPhotosCategory
 
             searchRows = Dt.Select("t_id<>" & ThisID & " And t_pid=" & TPID & " And t_name='" & QuoteText(T_Name) & "'")
             If searchRows.Length > 0 Then
-                Errstr = "<script>alert('分类名" & Chr(-24144) & T_Name & Chr(-24143) & "重复！');location='" & System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+                Errstr = "<script>alert('分类名" & Chr(-24144) & T_Name & Chr(-24143) & "重复！');location='" & HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
                 Exit Sub
             Else
                 searchRows = Nothing
             End If
             DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComCategory] Set T_Name='" & QuoteText(T_Name) & "',T_OrderID=" & T_OrderID & " Where T_ID=" & ThisID)
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & HttpUtility.JavaScriptStringEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
 
     Private Shared Function QuoteText(ByVal value As String) As String
