@@ -51,8 +51,10 @@ Public Class _UserCenter_ComPhotosList
         End If
     End Sub
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        ComPhotos_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "P_ID,P_Title,P_Pic"), New SqlClient.SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComPhotos]"), New SqlClient.SqlParameter("@Where", Where), New SqlClient.SqlParameter("@Orderby", " Order By P_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        ComPhotos_Repeater.DataBind()
+        Using reader As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "P_ID,P_Title,P_Pic"), New SqlClient.SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComPhotos]"), New SqlClient.SqlParameter("@Where", Where), New SqlClient.SqlParameter("@Orderby", " Order By P_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+            ComPhotos_Repeater.DataSource = reader
+            ComPhotos_Repeater.DataBind()
+        End Using
     End Sub
 
     Sub Del()
