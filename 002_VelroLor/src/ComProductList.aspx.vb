@@ -53,6 +53,7 @@ Partial Class _UserCenter_ComProductList
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         ComProduct_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "P_ID,P_Name"), New SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct]"), New SqlParameter("@Where", Where), New SqlParameter("@Orderby", " Order By P_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         ComProduct_Repeater.DataBind()
+        CType(ComProduct_Repeater.DataSource, SqlDataReader).Close()
     End Sub
 
     Sub Del()
