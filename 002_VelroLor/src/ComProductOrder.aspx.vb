@@ -26,6 +26,10 @@ Partial Class _ComProductOrder
 
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         ComProduct_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "O_ID,P_Name,O_StartDate,O_Quantity,U_UserName,U_ID,O_TradeStatus,O_trade_no"), New SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", Where & " And P_ID=O_PID And U_ID=O_UserID"), New SqlParameter("@Orderby", " Order By O_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        ComProduct_Repeater.DataBind()
+        Try
+            ComProduct_Repeater.DataBind()
+        Finally
+            CType(ComProduct_Repeater.DataSource, IDataReader).Close()
+        End Try
     End Sub
 End Class
