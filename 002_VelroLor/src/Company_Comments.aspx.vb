@@ -108,7 +108,9 @@ Public Class _Company_Comments
 				p = p + 1
 			End If
 			ComInfo.Clear
-			Score = Int((Comments(0) + Comments(1) + Comments(2) + Comments(3)) / p)
+			If p > 0 Then
+				Score = Int((Comments(0) + Comments(1) + Comments(2) + Comments(3)) / p)
+			End If
 			If Score<1 Then
 				Score=1
 			ElseIf Score>5 Then
