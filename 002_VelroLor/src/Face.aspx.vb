@@ -25,8 +25,13 @@ Public Class Admin_UserFaceList
                 Call Edit()
         End Select
         '列表
-        Admin_UserFaceList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.Text, "Select F_ID,F_Name,F_Pic,F_RanNum,F_OrderID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Order By F_OrderID,F_ID")
-        Admin_UserFaceList_Repeater.DataBind()
+        Dim listRs As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select F_ID,F_Name,F_Pic,F_RanNum,F_OrderID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Order By F_OrderID,F_ID")
+        Try
+            Admin_UserFaceList_Repeater.DataSource = listRs
+            Admin_UserFaceList_Repeater.DataBind()
+        Finally
+            listRs.Close()
+        End Try
     End Sub
 
     Sub Del()
@@ -121,7 +126,7 @@ Public Class Admin_UserFaceList
             End If
         Next
         desArr = Nothing
-        Response.Write("<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>")
+        Response.Write("<script>alert('恭喜您！修改成功!');location='" & System.Web.HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>")
     End Sub
 
 
