@@ -24,7 +24,7 @@ Public Class _INFOSEARCH
 
         Dim SearchKey As String = ""
         If IsNothing(Request.QueryString("Key")) = False Then
-            SearchKey = ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            SearchKey = ReplaceTitle(Request.QueryString("Key"))
         End If
 
         Dim SearchTel As String = ""
@@ -189,7 +189,7 @@ Public Class _INFOSEARCH
             If ArticleList = "" Then
                 ListStr = Chr(-24144) & ArticleList & Chr(-24143) & "标签不存在或非法!"
             Else
-                Dim Rs As System.Data.SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New System.Data.Common.DbParameter() {New System.Data.SqlClient.SqlParameter("@Fieldstr", ReturnFields), New System.Data.SqlClient.SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Info"), New System.Data.SqlClient.SqlParameter("@Where", WhereStr), New System.Data.SqlClient.SqlParameter("@Orderby", OrderStr), New System.Data.SqlClient.SqlParameter("@pageSize", PageSize), New System.Data.SqlClient.SqlParameter("@page", CurrentPageIndex), New System.Data.SqlClient.SqlParameter("@Counts", RecordCount)})
+                Using Rs As System.Data.SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New System.Data.Common.DbParameter() {New System.Data.SqlClient.SqlParameter("@Fieldstr", ReturnFields), New System.Data.SqlClient.SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "Info"), New System.Data.SqlClient.SqlParameter("@Where", WhereStr), New System.Data.SqlClient.SqlParameter("@Orderby", OrderStr), New System.Data.SqlClient.SqlParameter("@pageSize", PageSize), New System.Data.SqlClient.SqlParameter("@page", CurrentPageIndex), New System.Data.SqlClient.SqlParameter("@Counts", RecordCount)})
                 If Rs.HasRows Then
                     Dim sb As New System.Text.StringBuilder
                     Dim tArticleList As String
@@ -207,6 +207,7 @@ Public Class _INFOSEARCH
                 Else
                     ListStr = returnStr
                 End If
+                End Using
             End If
             Return ListStr
         End Function
