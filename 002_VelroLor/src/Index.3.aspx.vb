@@ -92,8 +92,9 @@ Partial Public Class Index
         Dim Refe As String
         Refe = ReplaceTitle(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")).ToString.ToLower
         If Refe <> "" Then
-            Refe = Mid(Refe, 8, InStr(8, Refe, "/") - 8)
-            Dim xe As XmlNode = LoadCacheList("city").DocumentElement.SelectSingleNode("city[@c_domain!=" & XPathLiteral(Refe) & "]")
+            If InStr(Refe, "://") > 0 Then Refe = Mid(Refe, InStr(Refe, "://") + 3)
+            If InStr(Refe, "/") > 0 Then Refe = Left(Refe, InStr(Refe, "/") - 1)
+            Dim xe As XmlNode = LoadCacheList("city").DocumentElement.SelectSingleNode("city[@c_domain=" & XPathLiteral(Refe) & "]")
             If Not xe Is Nothing Then Exit Sub
         End If
 
