@@ -75,6 +75,7 @@ Partial Class Admin_InfoList : Inherits System.Web.UI.Page
                 SqlStr="Select I_Mark,I_StopDate,I_Bidding,I_BiddingStopDate From ["&appSettings("TablePrefix")&"Info] Where I_ID="&ID
                 If CID>0 Then SqlStr &=" And I_CityPath Like '" & CPath & "%'"
                 Dim SDR As SqlDataReader=ExecuteReader(CommandType.Text,SqlStr)
+                Try
                 While SDR.Read():Dim UpDateSql As String
                     Mark=Strint(Request.Form("Mark_"&ID)) : If Mark<> 0 Then Mark=1
                     UpDateSql="I_Mark="&Mark
@@ -89,7 +90,10 @@ Partial Class Admin_InfoList : Inherits System.Web.UI.Page
                         UpDateSql &=",I_StopDate='" & StopDate & "'"						
                     End If
                     ExecuteNonQuery("UpDate ["&appSettings("TablePrefix")&"Info] Set " & UpDateSql & " Where I_ID="&ID)
-                End While : SDR.close()
+                End While
+                Finally
+                    SDR.close()
+                End Try
             End If
         Next : IDList = Nothing
         Response.Write("<script>location='" & Url & "';</script>") : Response.End()
