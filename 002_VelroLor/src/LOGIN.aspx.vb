@@ -21,7 +21,7 @@ Public Class _LOGIN
                     Response.End()
                 End If
                 gotoUrl = LCase(Request.ServerVariables("HTTP_REFERER"))
-                If InStr(gotoUrl, "page") Then
+                If InStr(gotoUrl, "page=") Then
                     Dim target As String = Mid(gotoUrl, InStr(gotoUrl, "page=") + 5)
                     If HasNonWebScheme(target) Then
                         gotoUrl = "location='" & PageLink("UserCenter/Index.aspx") & "';"
