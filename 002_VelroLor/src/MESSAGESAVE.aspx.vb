@@ -21,8 +21,8 @@ Public Class _MESSAGESAVE
             Response.Write("您不能给自己发送留言。")
             Exit Sub
         End If
-        title = Server.UrlDecode(ReplaceTitle(Request.Form("Title")))
-        text = Server.UrlDecode(Replace(ReplaceText(Request.Form("Text")), "<br />", ""))
+        title = ReplaceTitle(Server.UrlDecode(Request.Form("Title")))
+        text = Replace(ReplaceText(Server.UrlDecode(Request.Form("Text"))), "<br />", "")
         If text = "" OrElse title = "" OrElse u_id <= 1 Then
             Response.Write("非法提交。")
             Exit Sub
