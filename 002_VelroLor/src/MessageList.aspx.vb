@@ -23,7 +23,7 @@ Partial Class Admin_MessageList
             Response.End()
         End If
         Dim S_Type As Integer, S_Key As String, R_ID As Integer, S_ID As Integer, Admin_ID2 As Integer
-        S_Key = VelroLor.Comm.YTGlobal.ReplaceTitle(Server.UrlDecode(Convert.ToString(Request.QueryString("Key"))))
+        S_Key = VelroLor.Comm.YTGlobal.ReplaceTitle(Convert.ToString(Request.QueryString("Key")))
         S_Type = VelroLor.Comm.YTGlobal.Strint(Request.QueryString("T"))
         R_ID = VelroLor.Comm.YTGlobal.Strint(Request.QueryString("R"))
         S_ID = VelroLor.Comm.YTGlobal.Strint(Request.QueryString("S"))
@@ -63,8 +63,10 @@ Partial Class Admin_MessageList
         YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(M_ID) From " & SqlTable & " Where " & SqlStr))
     End Sub
     Public Sub bindData(sender As Object, e As EventArgs)
-        Admin_MessageList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", ReturnStr), New SqlParameter("@tblName", SqlTable), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        Admin_MessageList_Repeater.DataBind()
+        Using reader As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", ReturnStr), New SqlParameter("@tblName", SqlTable), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
+            Admin_MessageList_Repeater.DataSource = reader
+            Admin_MessageList_Repeater.DataBind()
+        End Using
     End Sub
 
     Public Sub Del()
