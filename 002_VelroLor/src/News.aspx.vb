@@ -103,6 +103,7 @@ Partial Class Admin_News
         v_RanNum = RanNum.Value
         If v_RanNum.ToString.Length < 14 OrElse v_RanNum.ToString.Length > 18 Then
             Response.Write("<script>alert('随机码错误!');history.go(-1);</script>")
+            Response.End()
         Else
             Dim MyDate(4) As String
             MyDate(0) = Left(v_RanNum, 4)
@@ -112,6 +113,7 @@ Partial Class Admin_News
             MyDate(4) = [Mid](v_RanNum, 7, 2)
             If Not IsDate(String.Concat(MyDate)) Then
                 Response.Write("<script>alert('随机码错误!');history.go(-1);</script>")
+                Response.End()
             End If
         End If
         v_NRanNum = ""
@@ -169,7 +171,11 @@ Partial Class Admin_News
             DbHelper.ExecuteNonQuery("Insert into [" & ConfigurationManager.AppSettings("TablePrefix") & "News] (N_Title,N_CityID,N_CityPath,N_CategoryID,N_CategoryPath,N_Url,N_PreviewPic,N_Text,N_Source,N_Author,N_Popularity,N_Tj,N_Hdp,N_RanNum,N_Pic,N_Pics) values ('" & v_NTitle & "'," & v_NCityID & ",'" & v_CategoryPath & "'," & v_NCategoryID & ",'" & v_NCategoryPath & "','" & v_NUrl & "','" & v_NPreviewPic & "','" & v_NText & "','" & v_NSource & "','" & v_NAuthor & "'," & v_NPopularity & "," & v_NTj & "," & v_NHdp & ",'" & v_RanNum.Replace("'", "''") & "','" & v_NAddTime & "'," & v_Pics & ")")
             Response.Write("<script>alert('添加成功！');location='Admin_News.aspx';</script>")
         Else
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "News] Set N_Title='" & v_NTitle & "',N_CityID=" & v_NCityID & ",N_CityPath='" & v_CategoryPath & "',N_CategoryID=" & v_NCategoryID & ",N_CategoryPath='" & v_NCategoryPath & "',N_Url='" & v_NUrl & "',N_PreviewPic='" & v_NPreviewPic & "',N_Text='" & v_NText & "',N_Source='" & v_NSource & "',N_Author='" & v_NAuthor & "',N_Popularity=" & v_NPopularity & ",N_Tj=" & v_NTj & ",N_Hdp=" & v_NHdp & ",N_Pic='" & v_NAddTime & "',N_Pics='" & v_Pics & "' Where N_Mark=0 And N_ID=" & ThisID)
+            SqlStr = ""
+            If YTGlobal.Strint(System.Web.HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityID")) > 0 Then
+                SqlStr = " And N_CityPath Like '" & System.Web.HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%'"
+            End If
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "News] Set N_Title='" & v_NTitle & "',N_CityID=" & v_NCityID & ",N_CityPath='" & v_CategoryPath & "',N_CategoryID=" & v_NCategoryID & ",N_CategoryPath='" & v_NCategoryPath & "',N_Url='" & v_NUrl & "',N_PreviewPic='" & v_NPreviewPic & "',N_Text='" & v_NText & "',N_Source='" & v_NSource & "',N_Author='" & v_NAuthor & "',N_Popularity=" & v_NPopularity & ",N_Tj=" & v_NTj & ",N_Hdp=" & v_NHdp & ",N_Pic='" & v_NAddTime & "',N_Pics='" & v_Pics & "' Where N_Mark=0 And N_ID=" & ThisID & SqlStr)
             Response.Write("<script>alert('修改成功！');location='Admin_NewsList.aspx';</script>")
         End If
         Response.End()
