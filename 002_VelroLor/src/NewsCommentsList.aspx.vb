@@ -52,11 +52,16 @@ Public Class Admin_NewsCommentsList
         CommandType.Text, "Select Count(C_ID) From [" & ConfigurationManager.AppSettings("TablePrefix") & "Comments],[" & ConfigurationManager.AppSettings("TablePrefix") & "User],[" & ConfigurationManager.AppSettings("TablePrefix") & "News] Where " & SqlStr))
     End Sub
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
-        NewsCommentsList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "C_ID,C_UserID,C_Text,C_Date,C_IP,U_UserName,N_ID,N_Title,C_Mark"), _
+        Dim dr As SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "C_ID,C_UserID,C_Text,C_Date,C_IP,U_UserName,N_ID,N_Title,C_Mark"), _
         New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Comments],[" & ConfigurationManager.AppSettings("TablePrefix") & "User],[" & ConfigurationManager.AppSettings("TablePrefix") & "News]"), _
         New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), _
         New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        NewsCommentsList_Repeater.DataBind()
+        Try
+            NewsCommentsList_Repeater.DataSource = dr
+            NewsCommentsList_Repeater.DataBind()
+        Finally
+            dr.Close()
+        End Try
     End Sub
     Sub Del()
         If Admin.CheckPermissions("32") = False Then
