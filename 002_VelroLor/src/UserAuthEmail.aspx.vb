@@ -136,9 +136,13 @@ Partial Class _UserCenter_UserAuthEmail
 			Try
 				smtp.Send(sentmail)
 			Catch ex As SmtpException
+				sentmail.Dispose()
 				sentmail = Nothing
 				ShowErr(ex.Message)
 				Response.End()
+			Finally
+				If sentmail IsNot Nothing Then sentmail.Dispose()
+				smtp.Dispose()
 			End Try
 			sentmail = Nothing
 			Response.Write("<script>alert('邮件已发送，请注意查收！');location='" & PageLink("Index.aspx") & "';</script>")
