@@ -54,7 +54,12 @@ Public Class _UserCenter_UserComments
         YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(C_ID) From " & tblName & " Where " & SqlStr))
     End Sub
     Public Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
-        UserComments_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", ReturnField), New SqlClient.SqlParameter("@tblName", tblName), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        UserComments_Repeater.DataBind()
+        Dim Reader As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", ReturnField), New SqlClient.SqlParameter("@tblName", tblName), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+        Try
+            UserComments_Repeater.DataSource = Reader
+            UserComments_Repeater.DataBind()
+        Finally
+            Reader.Close()
+        End Try
     End Sub
 End Class
