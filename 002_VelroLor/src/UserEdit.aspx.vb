@@ -59,9 +59,11 @@ Partial Public Class _UserCenter_UserEdit
                         If YTGlobal.ReTest(TempTitle, "email") = False Then
                             Err.AppendLine("Email不合法!<br />")
                         Else
-                            If DbHelper.ExecuteReader(CommandType.Text, "Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_Email='" & TempTitle & "'").HasRows = True Then
-                                Err.AppendLine("Email已被占用!<br />")
-                            End If
+                            Using drEmail As System.Data.Common.DbDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_Email='" & TempTitle & "'")
+                                If drEmail.HasRows = True Then
+                                    Err.AppendLine("Email已被占用!<br />")
+                                End If
+                            End Using
                         End If
                     End If
                 Else
@@ -103,9 +105,11 @@ Partial Public Class _UserCenter_UserEdit
             If GetCache("userset")(10) = "1" Then
                 FaceTemp = LCase(YTGlobal.ReplaceTitle(Request.Form("UserFace")))
                 If FaceTemp <> "" And FaceTemp <> UserFace Then
-                    If DbHelper.ExecuteReader(CommandType.Text, "Select Top 1 F_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Where F_Pic='" & FaceTemp & "'").HasRows = False Then
-                        FaceTemp = YTGlobal.ExtractionPic(PicUrlOld, FaceTemp)
-                    End If
+                    Using drFace As System.Data.Common.DbDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select Top 1 F_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "UserFace] Where F_Pic='" & FaceTemp & "'")
+                        If drFace.HasRows = False Then
+                            FaceTemp = YTGlobal.ExtractionPic(PicUrlOld, FaceTemp)
+                        End If
+                    End Using
                     If FaceTemp <> "" Then
                         strSql.Append(",U_UserFace='").Append(FaceTemp).Append("'")
                         UserFace = FaceTemp
