@@ -93,7 +93,9 @@ Partial Class _UserCenter_UserInfo
                 Where &= " And I_Title Like '%" & SafeKey & "%'"
             End If
         End If
-        ShowUrl = PageLink(ConfigurationManager.AppSettings("WebPath") & "info.aspx?id=0").Replace("0", "{0}")
+        ShowUrl = PageLink(ConfigurationManager.AppSettings("WebPath") & "info.aspx?id=0")
+        Dim IdPos As Integer = ShowUrl.LastIndexOf("0")
+        If IdPos >= 0 Then ShowUrl = ShowUrl.Substring(0, IdPos) & "{0}" & ShowUrl.Substring(IdPos + 1)
         DelUrl = PageLink("userinfo.aspx") & "?t=" & T & "&id={0}&act=del"
         EditUrl = PageLink("UserInfoEdit.aspx") & "?id={0}"
         UpDateUrl = PageLink("userinfo.aspx") & "?t=" & T & "&id={0}&act=update"
@@ -110,13 +112,18 @@ Partial Class _UserCenter_UserInfo
     ''' This depends on the Where field set in Page_Load.
     ''' </summary>
     Public Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
-        UserInfo_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "I_ID,I_Title,I_CategoryID,I_CityID,I_StartDate,I_Color,I_Pics,I_bidding,I_Top"), _
+        Dim PageRs As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "I_ID,I_Title,I_CategoryID,I_CityID,I_StartDate,I_Color,I_Pics,I_bidding,I_Top"), _
                                            New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Info]"), _
                                            New SqlClient.SqlParameter("@Where", Where), _
                                            New SqlClient.SqlParameter("@Orderby", " Order By I_ID Desc"), _
                                            New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), _
                                            New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), _
                                            New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        UserInfo_Repeater.DataBind()
+        Try
+            UserInfo_Repeater.DataSource = PageRs
+            UserInfo_Repeater.DataBind()
+        Finally
+            PageRs.Close()
+        End Try
     End Sub
 End Class
