@@ -175,7 +175,7 @@ Public Class _UserCenter_UserInfoEdit
 
             For N As Integer = 1 To 5
                 If Not IsNothing(Request.Form("numeric_" & CStr(N))) Then
-                    If Comm.YTGlobal.Strint(Request.Form("numeric_" & CStr(N))) > 0 Then
+                    If IsNumeric(Request.Form("numeric_" & CStr(N))) Then
                         Sqlstr.Append(",I_numeric_").Append(N).Append("=").Append(FormatNumber(Request.Form("numeric_" & CStr(N)), 2, vbTrue, vbFalse, vbFalse))
                     Else
                         Sqlstr.Append(",I_numeric_").Append(N).Append("=").Append(0)
