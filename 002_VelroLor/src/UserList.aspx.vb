@@ -56,8 +56,10 @@ Public Class Admin_UserList
     End Sub
 
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
-        Admin_UserList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "U_ID,U_UserName,U_Virtual,U_LoginDate,U_LoginIP,U_Mark,U_RegDate,U_RealName,U_AuthRealName,U_Infos"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", OrderStr), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
-        Admin_UserList_Repeater.DataBind()
+        Using Reader As System.Data.IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "U_ID,U_UserName,U_Virtual,U_LoginDate,U_LoginIP,U_Mark,U_RegDate,U_RealName,U_AuthRealName,U_Infos"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", SqlStr), New SqlClient.SqlParameter("@Orderby", OrderStr), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
+            Admin_UserList_Repeater.DataSource = Reader
+            Admin_UserList_Repeater.DataBind()
+        End Using
     End Sub
 
     Sub Del()
