@@ -42,7 +42,9 @@ Partial Class _UserCenter_UserMessageInBox
     Public Sub bindData(ByVal Sender As Object, ByVal e As EventArgs)
         ' Lower M_Type values come first, then M_RUserID ascending, then the newest M_ID within
         ' each group.
-        UserMessageInBox_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "M_ID,M_Title,M_Type,U_UserName,M_Date,M_Mark,M_RUserID"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Message],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "M_SUserID=U_ID And (M_RUserID=" & UserID & " Or M_RUserID=1)"), New SqlParameter("@Orderby", " Order By M_Type asc,M_RUserID asc,M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        UserMessageInBox_Repeater.DataBind()
+        Using rdr As System.Data.IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "M_ID,M_Title,M_Type,U_UserName,M_Date,M_Mark,M_RUserID"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Message],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "M_SUserID=U_ID And (M_RUserID=" & UserID & " Or M_RUserID=1)"), New SqlParameter("@Orderby", " Order By M_Type asc,M_RUserID asc,M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
+            UserMessageInBox_Repeater.DataSource = rdr
+            UserMessageInBox_Repeater.DataBind()
+        End Using
     End Sub
 End Class
