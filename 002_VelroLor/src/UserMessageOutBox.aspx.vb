@@ -15,7 +15,12 @@ Partial Class _UserCenter_UserMessageOutBox
     Public Sub bindData(ByVal Sender As Object, ByVal e As EventArgs)
         ' This condition must stay the same as the count in Page_Load, or the pager's page total
         ' will not match the rows.
-        UserMessageOutBox_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", " M_ID,M_Title,M_Text,U_UserName,M_Date,M_Type"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Message],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "M_SUserID=" & UserID & " And M_RUserID=U_ID"), New SqlParameter("@Orderby", " Order By M_Type asc,M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        UserMessageOutBox_Repeater.DataBind()
+        Dim dr As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", " M_ID,M_Title,M_Text,U_UserName,M_Date,M_Type"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Message],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "M_SUserID=" & UserID & " And M_RUserID=U_ID"), New SqlParameter("@Orderby", " Order By M_Type asc,M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
+        Try
+            UserMessageOutBox_Repeater.DataSource = dr
+            UserMessageOutBox_Repeater.DataBind()
+        Finally
+            dr.Close()
+        End Try
     End Sub
 End Class
