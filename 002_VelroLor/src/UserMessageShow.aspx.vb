@@ -25,13 +25,13 @@ Partial Class _UserCenter_UserMessageShow
         ' M_Mark lists reader IDs, with a comma before and after each one. For example, ",5," read
         ' by user 7 becomes ",5,7,".
         If InStr(rdoRead.Rows(0)("M_Mark").ToString(), "," & UserID & ",") = 0 Then
-            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Message] Set M_Mark = '" & rdoRead.Rows(0)("M_Mark").ToString() & UserID & ",' Where M_ID=" & ID)
+            DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Message] Set M_Mark = IsNull(M_Mark,'') + '" & UserID & ",' Where M_ID=" & ID & " And IsNull(M_Mark,'') Not Like '%," & UserID & ",%'")
         End If
         ' For type 1, a sender ID above 1 is looked up by name, and any other ID shows the guest
         ' label.
         If rdoRead.Rows(0)("M_Type") = 1 Then
             If rdoRead.Rows(0)("M_SUserID") > 1 Then
-                M_UserName = DbHelper.ExecuteScalar(CommandType.Text, "Select U_UserName From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ID=" & rdoRead.Rows(0)("M_SUserID")).ToString()
+                M_UserName = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select U_UserName From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ID=" & rdoRead.Rows(0)("M_SUserID")))
             Else
                 M_UserName = "游客"
             End If
