@@ -24,9 +24,9 @@ Partial Class _UserProductOrder
         ' other zero.
         ViewUrl = PageLink("UserViewProductOrder.aspx?id=0").Replace("0", "{0}")
         KeyUrl = PageLink("UserProductOrder.aspx?id=0").Replace("0", "{0}")
-        ' This counts orders alone, while bindData also requires a matching ComProduct row through
+        ' Like bindData, this counts only orders with a matching ComProduct row through
         ' P_ID=O_PID.
-        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(O_ID) From [" + ConfigurationManager.AppSettings("TablePrefix") + "ProductOrder] Where " & Where))
+        YTPage.RecordCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(O_ID) From [" + ConfigurationManager.AppSettings("TablePrefix") + "ProductOrder],[" + ConfigurationManager.AppSettings("TablePrefix") + "ComProduct] Where " & Where & " And P_ID=O_PID"))
     End Sub
     Public Sub bindData(ByVal Sender As Object, ByVal e As EventArgs)
         UserProduct_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "O_ID,P_Name,O_StartDate,O_Quantity,O_TradeStatus,O_trade_no"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder],[" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct]"), New SqlParameter("@Where", Where & " And P_ID=O_PID"), New SqlParameter("@Orderby", " Order By O_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
