@@ -21,8 +21,10 @@ Partial Class _UserCenter_UserRechargeList
     Public Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         ' This Where clause must match the count in Page_Load, or the pages and the total
         ' disagree. R_ID Desc puts the newest top-ups first.
-        UserRechargeList_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "R_ID,R_Amount,R_Virtual,R_RechargeDate"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Recharge]"), New SqlParameter("@Where", "R_Mark=1 And R_UserID=" & UserID), New SqlParameter("@Orderby", " Order By R_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
-        UserRechargeList_Repeater.DataBind()
+        Using reader As IDataReader = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "R_ID,R_Amount,R_Virtual,R_RechargeDate"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Recharge]"), New SqlParameter("@Where", "R_Mark=1 And R_UserID=" & UserID), New SqlParameter("@Orderby", " Order By R_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
+            UserRechargeList_Repeater.DataSource = reader
+            UserRechargeList_Repeater.DataBind()
+        End Using
     End Sub
 
 End Class
