@@ -32,7 +32,9 @@ Partial Public Class _UserCenter_UserReg
         If YTGlobal.Strint(YTGlobal.GetCache("userreg")(9)) > 0 Then
             sqlreg = "Select U_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where DateDiff(s,U_RegDate,GetDate())<" & YTGlobal.Strint(YTGlobal.GetCache("userreg")(9)) & " And U_LoginIP=@LoginIP"
             Dim dr As DbDataReader = DbHelper.ExecuteReader(CommandType.Text, sqlreg, New SqlParameter("@LoginIP", YTGlobal.getIP()))
-            If dr.HasRows = True Then
+            Dim regHasRows As Boolean = dr.HasRows
+            dr.Close()
+            If regHasRows = True Then
                 YTGlobal.ShowErr("同一IP " & YTGlobal.GetCache("userreg")(9) & " 秒内不能重复注册！")
                 ' Ends the response so the form is not rendered after the error.
                 Response.End()
