@@ -159,32 +159,32 @@ Partial Public Class Admin_Template
             TLevel = 0
             ScriptID = 0
             If Left(NameArr(NameID), 9) = "infolist_" Then
-                TID = CInt(Mid(NameArr(NameID), 10))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 10))
                 UPath = "_" & TID
                 NameArr(NameID) = "infolist"
                 ScriptID = 1
             ElseIf Left(NameArr(NameID), 5) = "info_" Then
-                TID = CInt(Mid(NameArr(NameID), 6))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 6))
                 UPath = "_" & TID
                 NameArr(NameID) = "info"
                 ScriptID = 1
             ElseIf Left(NameArr(NameID), 9) = "newslist_" Then
-                TID = CInt(Mid(NameArr(NameID), 10))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 10))
                 UPath = "_" & TID
                 NameArr(NameID) = "newslist"
                 ScriptID = 2
             ElseIf Left(NameArr(NameID), 8) = "infoadd_" Then
-                TID = CInt(Mid(NameArr(NameID), 9))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 9))
                 UPath = "_" & TID
                 NameArr(NameID) = "infoadd"
                 ScriptID = 1
             ElseIf Left(NameArr(NameID), 13) = "userinfoedit_" Then
-                TID = CInt(Mid(NameArr(NameID), 14))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 14))
                 UPath = "_" & TID
                 NameArr(NameID) = "userinfoedit"
                 ScriptID = 1
             ElseIf Left(NameArr(NameID), 15) = "admin_infoedit_" Then
-                TID = CInt(Mid(NameArr(NameID), 16))
+                TID = ParseTemplateID(Mid(NameArr(NameID), 16))
                 UPath = "_" & TID
                 NameArr(NameID) = "admin_infoedit"
                 ScriptID = 1
@@ -212,7 +212,7 @@ Partial Public Class Admin_Template
                         ScriptID = 1
                     End If
                 End If
-            Else
+            ElseIf TID = 0 Then
                 TempStr = ",0,"
                 TLevel = 0
                 ScriptID = 0
@@ -232,6 +232,15 @@ Partial Public Class Admin_Template
         newsCateXML = Nothing
         ErrStr = "<script>alert('更新成功!');location='Admin_Template.aspx?id=" & ThisID & "';</script>"
     End Sub
+    Private Function ParseTemplateID(ByVal Str As String) As Integer
+        Try
+            Return CInt(Str)
+        Catch ex As InvalidCastException
+            Return -1
+        Catch ex As OverflowException
+            Return -1
+        End Try
+    End Function
     Private Function TemplateFolderPath(ByVal Folder As String) As String
         Dim BasePath As String = Path.GetFullPath(Server.MapPath(System.Configuration.ConfigurationManager.AppSettings("WebPath") & "Resource/Template/")).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
         Dim FullPath As String = Path.GetFullPath(Path.Combine(BasePath, Folder)).TrimEnd(Path.DirectorySeparatorChar)
