@@ -44,7 +44,7 @@ Public Class _Ajax_CommentsJSON
             tmp = New System.Text.StringBuilder
             Do While dataReader.Read
                 tmp.Append(",{""c_id"":""" & dataReader(0) & """,""c_userid"":""" & dataReader(1) & """,""c_date"":""" & dataReader(2))
-                tmp.Append(""",c_ip:""" & dataReader(3) & """,u_username:""" & dataReader(4) & """,c_text:""" & dataReader(5) & """}")
+                tmp.Append(""",c_ip:""" & HttpUtility.JavaScriptStringEncode(Convert.ToString(dataReader(3))) & """,u_username:""" & HttpUtility.JavaScriptStringEncode(Convert.ToString(dataReader(4))) & """,c_text:""" & HttpUtility.JavaScriptStringEncode(Convert.ToString(dataReader(5))) & """}")
             Loop
             Response.Write(Mid(tmp.ToString, 2))
             dataReader.Close()
