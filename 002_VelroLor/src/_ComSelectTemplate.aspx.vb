@@ -138,5 +138,6 @@ Public Class _UserCenter_ComSelectTemplate
             New SqlParameter("@page", YTPage.CurrentPageIndex), _
             New SqlParameter("@Counts", YTPage.RecordCount))
         ComSelectTemplate_Repeater.DataBind()
+        CType(ComSelectTemplate_Repeater.DataSource, IDataReader).Close()
     End Sub
 End Class
