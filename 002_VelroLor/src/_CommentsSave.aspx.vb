@@ -35,7 +35,7 @@ Public Class _CommentsSave
 
         If Mark <> 0 Then Mark = 1
 
-        strSql = "Select Top 1 C_Date From [" & AppSettings("TablePrefix") & "Comments] Where C_Type=" & T & " And C_UserID=" & UserID & " And C_Adid=" & ID & " Order By C_Adid Desc"
+        strSql = "Select Top 1 C_Date From [" & AppSettings("TablePrefix") & "Comments] Where C_Type=" & T & " And C_UserID=" & UserID & " And C_Adid=" & ID & " Order By C_Date Desc"
         Dt = DbHelper.ExecuteDataset(strSql).Tables(0)
         If Dt.Rows.Count > 0 Then
             Dim t1 As Long = DateDiff("s", Dt.Rows(0).Item("C_Date"), Now)
