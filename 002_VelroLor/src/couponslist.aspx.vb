@@ -19,6 +19,7 @@ Public Class _Company_CouponsList
         End If
         PageID = YTGlobal.Strint(Request.QueryString("Page"))
         If PageID < 1 Then PageID = 1
+        Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         ComInfo.ComID = ComID
         ComInfo.LoadTemplate("CouponsList")
         If ComInfo.Errstr <> "" Then
