@@ -79,10 +79,10 @@ Public Class _NEWSLIST
         End If
 
         ' Page size is taken from query s, then from template section 4, then falls back to 10; a
-        ' zero at either step falls through to the next.
+        ' zero or negative value at either step falls through to the next.
         Dim PageSize As Integer = Comm.YTGlobal.Strint(Request.QueryString("s"))
-        If PageSize = 0 Then PageSize = Comm.YTGlobal.Strint(c(4))
-        If PageSize = 0 Then PageSize = 10
+        If PageSize <= 0 Then PageSize = Comm.YTGlobal.Strint(c(4))
+        If PageSize <= 0 Then PageSize = 10
 
         Dim head As String = c(0)
         Dim jsfile As String = c(1)
@@ -157,8 +157,10 @@ Public Class _NEWSLIST
                         Next
                         Sb.Append(s)
                     End While
+                    DR.Close()
                     Return Sb.ToString
                 Else
+                    DR.Close()
                     Return "暂无"
                 End If
             End If
