@@ -53,6 +53,7 @@ Partial Public Class Admin_ComComments
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
         Repeater.DataSource = Data.DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New DbParameter() {New SqlParameter("@Fieldstr", "C_ID,C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3,C_Text,C_StartDate,U_UserName,U_ID"), New SqlParameter("@tblName", "[" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComComments],[" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "User]"), New SqlParameter("@Where", " U_ID=C_UserID And " & Where), New SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount)})
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         Dim ID As String = YTGlobal.ReplaceTitle(Replace(Request.QueryString("ID"), " ", ""))

@@ -28,6 +28,7 @@ Partial Public Class Admin_ComMessage
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
         Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "M_ID,M_Message,M_MessageDate,M_Reply,M_ReplyDate,M_Contact"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComMessage]"), New SqlParameter("@Where", Where), New SqlParameter("@Orderby", " Order By M_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         Dim i As Integer, ID As String, Arr_ID() As String

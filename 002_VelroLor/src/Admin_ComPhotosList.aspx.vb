@@ -51,6 +51,7 @@ Public Class Admin_ComPhotosList
         ' YT_Page gets the page size, current index and the total count set in Page_Load.
         Repeater.DataSource = Data.DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "P_ID,P_Title,P_Pic"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ComPhotos],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "U_ID=P_ComID And " & Where), New SqlParameter("@Orderby", " Order By P_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Sub Del()

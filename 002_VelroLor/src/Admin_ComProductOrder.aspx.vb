@@ -79,5 +79,6 @@ Public Class Admin_ComProductOrder
         If Where <> "" Then Where = " And " & Mid(Where, 7)
         Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "O_ID,P_Name,O_StartDate,O_Quantity,O_PID,P_ID,O_TradeStatus"), New SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct],[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "P_ID=O_PID And P_ComID=U_ID And U_ComCityPath Like '" & CPath & "%'" & Where), New SqlParameter("@Orderby", " Order By O_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Repeater.DataBind()
+        CType(Repeater.DataSource, IDataReader).Close()
     End Sub
 End Class

@@ -35,6 +35,7 @@ Public Class Admin_ComRecycler
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         Admin_ComRecycler_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "U_ID,U_UserName,U_ComName,U_ComRegDate"), New SqlParameter("@tblName", "[" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By U_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Admin_ComRecycler_Repeater.DataBind()
+        CType(Admin_ComRecycler_Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Sub Del()

@@ -128,6 +128,7 @@ Public Class Admin_InfoRecycler
            New SqlParameter("@Counts", YTPage.RecordCount))
 
         Admin_InfoRecycler_Repeater.DataBind()
+        CType(Admin_InfoRecycler_Repeater.DataSource, IDataReader).Close()
 
     End Sub
 

@@ -83,6 +83,7 @@ Public Class Admin_Label
                                               New SqlParameter("@page", YTPage.CurrentPageIndex), _
                                               New SqlParameter("@Counts", YTPage.RecordCount)})
         Admin_Label_Repeater.DataBind()
+        CType(Admin_Label_Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Sub Edit()

@@ -53,6 +53,7 @@ Partial Public Class Admin_Piclink
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         PicLink_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "L_ID,L_Pic,L_Url,L_Name,L_CityID,L_RanNum,L_Type,L_OrderID"), New SqlParameter("@tblName", AppSettings("TablePrefix") & "Link"), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", "Order By L_OrderID asc,L_ID asc"), New SqlParameter("@PageSize", YTPage.PageSize), New SqlParameter("@Page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         PicLink_Repeater.DataBind()
+        CType(PicLink_Repeater.DataSource, IDataReader).Close()
     End Sub
 
     Sub Save()

@@ -45,6 +45,7 @@ Partial Class Admin_UserRechargeList
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
         RepeaterList.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "R_ID,R_Amount,R_Virtual,R_RechargeDate,R_Way,U_UserName"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Recharge],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", "R_Mark=1 And R_UserID=U_ID" & SqlStr), New SqlParameter("@Orderby", " Order By R_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         RepeaterList.DataBind()
+        CType(RepeaterList.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         Dim tempstr As String = YTGlobal.ReplaceTitle(Replace(Request.QueryString("ID"), " ", ""))

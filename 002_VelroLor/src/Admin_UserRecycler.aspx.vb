@@ -40,6 +40,7 @@ Partial Class Admin_UserRecycler
     Sub bindData(ByVal sender As Object, ByVal e As EventArgs)
         Admin_UserRecycler_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "U_ID,U_UserName,U_Virtual,U_LoginDate,U_LoginIP,U_RegDate"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By U_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Admin_UserRecycler_Repeater.DataBind()
+        CType(Admin_UserRecycler_Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         If Not Admin.CheckPermissions("38") Then

@@ -52,6 +52,7 @@ Partial Class Admin_InfoList : Inherits System.Web.UI.Page
 			New SqlParameter("@page",YTPage.CurrentPageIndex), _
 			New SqlParameter("@Counts",YTPage.RecordCount)) 
         Admin_InfoList_Repeater.DataBind()
+        CType(Admin_InfoList_Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         If Not VelroLor.Comm.Admin.CheckPermissions("29") Then Response.Write("您无权删除信息;"):Response.End()

@@ -65,6 +65,7 @@ Public Class Admin_NewsList
         New SqlParameter("@Where", SqlStr), New SqlParameter("@Orderby", " Order By N_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), _
         New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         Admin_NewsList_Repeater.DataBind()
+        CType(Admin_NewsList_Repeater.DataSource, IDataReader).Close()
     End Sub
     Sub Del()
         If Admin.CheckPermissions("3") = False Then

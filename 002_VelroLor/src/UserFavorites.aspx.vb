@@ -53,6 +53,7 @@ Partial Class _UserCenter_UserFavorites
                                            New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), _
                                            New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
         UserFavorites_Repeater.DataBind()
+        CType(UserFavorites_Repeater.DataSource, IDataReader).Close()
     End Sub
 
 

@@ -37,6 +37,7 @@ Public Class Admin_UserPointsRecord
     Sub bindData(ByVal sender As Object, ByVal e As System.EventArgs)
         Pointslist.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlClient.SqlParameter("@Fieldstr", "C_Cause,C_Virtual,C_Date,C_ID,U_UserName,C_Type"), New SqlClient.SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Consume],[" & ConfigurationManager.AppSettings("TablePrefix") & "User]"), New SqlClient.SqlParameter("@Where", "C_UserID=U_ID" & SqlStr), New SqlClient.SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlClient.SqlParameter("@pageSize", YTPage.PageSize), New SqlClient.SqlParameter("@page", YTPage.CurrentPageIndex), New SqlClient.SqlParameter("@Counts", YTPage.RecordCount))
         Pointslist.DataBind()
+        CType(Pointslist.DataSource, IDataReader).Close()
     End Sub
 
     Sub Del()

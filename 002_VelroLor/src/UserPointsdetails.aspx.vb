@@ -19,5 +19,6 @@ Partial Class _UserCenter_UserPointsdetails
         ' Newest entries are first by C_ID.
         UserPointsdetails_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "C_Cause,C_Virtual,C_Date,C_ID"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "Consume]"), New SqlParameter("@Where", "C_UserID=" & UserID & " And C_Type=" & T), New SqlParameter("@Orderby", " Order By C_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         UserPointsdetails_Repeater.DataBind()
+        CType(UserPointsdetails_Repeater.DataSource, IDataReader).Close()
     End Sub
 End Class

@@ -31,5 +31,6 @@ Partial Class _UserProductOrder
     Public Sub bindData(ByVal Sender As Object, ByVal e As EventArgs)
         UserProduct_Repeater.DataSource = DbHelper.ExecuteReader(CommandType.StoredProcedure, "YT_Page", New SqlParameter("@Fieldstr", "O_ID,P_Name,O_StartDate,O_Quantity,O_TradeStatus,O_trade_no"), New SqlParameter("@tblName", "[" & ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder],[" & ConfigurationManager.AppSettings("TablePrefix") & "ComProduct]"), New SqlParameter("@Where", Where & " And P_ID=O_PID"), New SqlParameter("@Orderby", " Order By O_ID Desc"), New SqlParameter("@pageSize", YTPage.PageSize), New SqlParameter("@page", YTPage.CurrentPageIndex), New SqlParameter("@Counts", YTPage.RecordCount))
         UserProduct_Repeater.DataBind()
+        CType(UserProduct_Repeater.DataSource, IDataReader).Close()
     End Sub
 End Class
