@@ -31,7 +31,7 @@ Partial Public Class Admin_ComList
         Dim IPath, IName, Key1 As String, ComDomainMarkValue, ComMarkValue, IPID, IRootID As Integer
 
         ComMarkValue = Strint(Request.QueryString("ComMark"))
-        Key1 = ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Key1 = ReplaceTitle(Request.QueryString("Key"))
         ComDomainMarkValue = Strint(Request.QueryString("ComDomainMark"))
 
         PageUrl = "?ComMark=" & ComMarkValue & "&ComDomainMark=" & ComDomainMarkValue & "&Key=" & System.Web.HttpUtility.UrlEncode(Key1, System.Text.Encoding.GetEncoding("GB2312"))

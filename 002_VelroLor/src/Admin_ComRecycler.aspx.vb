@@ -19,7 +19,7 @@ Public Class Admin_ComRecycler
             Response.Write("您无权管理会员回收站！")
             Response.End()
         End If
-        Dim Keyt As String = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Dim Keyt As String = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         ' PageUrl carries the GB2312-encoded search key so that after a delete or restore the
         ' redirect returns to the same filtered list.
         PageUrl = "?Key=" & HttpUtility.UrlEncode(Keyt, System.Text.Encoding.GetEncoding("GB2312"))

@@ -47,7 +47,7 @@ Public Class Admin_InfoRecycler
         Dim TRootID As Integer
         YTGlobal.CheckTID(TID, TPath, TPID, TName, TRootID)
 
-        Dim KeyWord As String = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Dim KeyWord As String = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         Dim BiddingValue, TopValue, IsUserValue As Object
 
         TopValue = YTGlobal.Strint(Request.QueryString("Top"))

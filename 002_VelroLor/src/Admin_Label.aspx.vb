@@ -38,7 +38,7 @@ Public Class Admin_Label
         Dim Doc As XmlDocument = Comm.YTGlobal.LoadCacheList("LabelCategory")
         Dim LCategoryID As Integer = Comm.YTGlobal.Strint(Request.QueryString("LCategoryID"))
         Dim LType As Integer = Comm.YTGlobal.Strint(Request.QueryString("LType"))
-        Dim Key As String = Comm.YTGlobal.ReplaceTitle(Server.UrlDecode(Convert.ToString(Request.QueryString("Key"))))
+        Dim Key As String = Comm.YTGlobal.ReplaceTitle(Convert.ToString(Request.QueryString("Key")))
         Dim LCategoryPath As String = ",0,"
         '导航样式
         If LCategoryID > 0 Then

@@ -34,7 +34,7 @@ Partial Class Admin_NewsRecycler
             Response.End()
         End If
         Dim Key, F_Tj, F_Hdp As String
-        Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Convert.ToString(Request.QueryString("Key"))))
+        Key = YTGlobal.ReplaceTitle(Convert.ToString(Request.QueryString("Key")))
         F_Tj = YTGlobal.Strint(Request.QueryString("Tj"))
         F_Hdp = YTGlobal.Strint(Request.QueryString("Hdp"))
         Url = "?Tj=" & F_Tj & "&Hdp=" & F_Hdp & "&CID=" & CID & "&NID=" & C_ID & "&Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))

@@ -18,7 +18,7 @@ Partial Class Admin_UserRechargeList
             Response.Write("您无权管理充值记录！")
             Return
         End If
-        Dim Key As String = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Dim Key As String = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         Dim Way As Int32 = YTGlobal.Strint(Request.QueryString("Way"))
         ' PageUrl carries the current filter so the redirect after a delete returns to the same
         ' filtered list.

@@ -21,7 +21,7 @@ Partial Class Admin_UserRecycler
             Response.Write("您无权管理会员回收站！")
             Response.End()
         End If
-        Dim Key As String = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Dim Key As String = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         PageUrl = "?Key=" & HttpUtility.UrlEncode(Key, System.Text.Encoding.GetEncoding("GB2312"))
         ' Each action ends the response, so at most one runs per request, and del is checked
         ' first.

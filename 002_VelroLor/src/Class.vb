@@ -24,7 +24,7 @@ Public Class _NEWSSEARCH
         Call YTGlobal.CheckNID(NID, NPath, NPID, NName, NRootID)
         Dim Key As String = ""
         If Not IsNothing(Request.QueryString("Key")) Then
-            Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         End If
         Dim Order As String
         Dim CurrentPageIndex As Integer = YTGlobal.Strint(Request.QueryString("Page"))

@@ -17,7 +17,7 @@ Partial Public Class _ComCouponsList
         Dim Key As String = ""
         GetCID(CID, CPath, CPID, CName, CRootID)
         '取自定义查询Key
-        If Not IsNothing(Request.QueryString("Key")) Then Key = ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        If Not IsNothing(Request.QueryString("Key")) Then Key = ReplaceTitle(Request.QueryString("Key"))
         '取页码
         Dim PageIndex As Integer = Strint(Request.QueryString("Page")) : If PageIndex < 1 Then PageIndex = 1
         '取列表模板

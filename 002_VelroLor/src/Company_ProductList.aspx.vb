@@ -15,7 +15,7 @@ Public Class _Company_ProductList
         TID = YTGlobal.Strint(Request.QueryString("TID"))
         YTGlobal.CheckPID(ComID, TID, TPath, TPID, TName, TRootID, 0)
         If IsNothing(Request.QueryString("Key")) = False Then
-            Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         End If
         PageID = YTGlobal.Strint(Request.QueryString("Page"))
         If PageID < 1 Then

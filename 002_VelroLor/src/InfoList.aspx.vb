@@ -12,7 +12,7 @@ Partial Class Admin_InfoList : Inherits System.Web.UI.Page
         Dim Name As String = ""
         Dim TPID,TRootID As Int32
         CheckTID(TID, TPath, TPID, Name, TRootID)
-        Key=ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Key=ReplaceTitle(Request.QueryString("Key"))
         Singer=Strint(Request.QueryString("Top")) : Mark=Strint(Request.QueryString("Mark")) : Dim Bidding As Object=Strint(Request.QueryString("Bidding"))
         isUser=Strint(Request.QueryString("IsUser")) : Dim UserID As Object=Strint(Request.QueryString("UserID"))
         CityID.Value = CID : TypeID.Value = TID

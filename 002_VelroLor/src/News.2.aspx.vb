@@ -157,7 +157,7 @@ Public Class _Company_NewsList
             ComID = YTGlobal.DomainToComID()
         End If
         If Not IsNothing(Request.QueryString("Key")) Then
-            Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         End If
         PageID = YTGlobal.Strint(Request.QueryString("Page"))
         If PageID < 1 Then

@@ -17,7 +17,7 @@ Public Class Admin_NewsList
     Dim CRootID As Integer
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim N_Tj, N_Hdp, TID, NID As Integer
-        Dim Key As String = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Dim Key As String = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         TID = YTGlobal.Strint(Request.QueryString("TID"))
         Dim NPath As String = ""
         Dim NPID As Integer

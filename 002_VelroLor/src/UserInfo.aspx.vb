@@ -16,7 +16,7 @@ Partial Class _UserCenter_UserInfo
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         CheckLogin("<script>location='" & ConfigurationManager.AppSettings("WebPath") & "login.aspx?Page=UserCenter/UserInfo.aspx'</script>")
         Dim UserID As Integer = Strint(Session(ConfigurationManager.AppSettings("CacheName") & "_UserID"))
-        Key = ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        Key = ReplaceTitle(Request.QueryString("Key"))
         T = Strint(Request.QueryString("T"))
         ' Spaces are removed before the ID list is split on commas.
         Dim Id As String = ReplaceTitle(Replace(Request.QueryString("ID"), " ", "")), a() As String, act As String = LCase(ReplaceTitle(Request.QueryString("act")))

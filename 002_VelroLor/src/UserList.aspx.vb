@@ -18,7 +18,7 @@ Public Class Admin_UserList
         End If
 
         MarkValue = Val(Request.QueryString("Mark"))
-        KeyWord = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        KeyWord = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         O = Val(Server.UrlDecode(Request.QueryString("o")))
         AuthValue = Val(Request.QueryString("AuthRealName"))
         PageUrl = "?Mark=" & MarkValue & "&O=" & O & "&AuthRealName=" & AuthValue & "&Key=" & HttpUtility.UrlEncode(KeyWord, System.Text.Encoding.GetEncoding("GB2312"))

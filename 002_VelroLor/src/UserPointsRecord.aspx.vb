@@ -15,7 +15,7 @@ Public Class Admin_UserPointsRecord
             Response.Write("您无权管理消费记录！")
             Exit Sub
         End If
-        KeyWord = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        KeyWord = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         WayValue = YTGlobal.Strint(Request.QueryString("Way"))
 
         PageUrl = "?Way=" & WayValue & "&Key=" & HttpUtility.UrlEncode(KeyWord, System.Text.Encoding.GetEncoding("GB2312"))

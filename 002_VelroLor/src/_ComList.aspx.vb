@@ -19,7 +19,7 @@ Public Class _ComList
         IID = YTGlobal.Strint(Request.QueryString("IID"))
         YTGlobal.GetCID(CID, CPath, CPID, CName, CRootID)
         YTGlobal.CheckIID(IID, IPath, IPID, IName, IRootID)
-        If Not IsNothing(Request.QueryString("Key")) Then KW_S = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        If Not IsNothing(Request.QueryString("Key")) Then KW_S = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         CurrentPageNum = YTGlobal.Strint(Request.QueryString("Page"))
         If CurrentPageNum < 1 Then CurrentPageNum = 1
 

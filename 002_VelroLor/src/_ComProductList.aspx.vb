@@ -24,7 +24,7 @@ Public Class _ComProductList
         TID = YTGlobal.Strint(Request.QueryString("TID"))
         Call YTGlobal.CheckPID(TID, TPath, TPID, TName, TRootID)
         If Not IsNothing(Request.QueryString("Key")) Then
-            Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         End If
         Page = YTGlobal.Strint(Request.QueryString("Page"))
         If Page < 1 Then Page = 1

@@ -93,7 +93,7 @@ Public Class _INFOLIST
         TName = "" : TPath = ""
         TID = YTGlobal.Strint(Request.QueryString("TID"))
         YTGlobal.CheckTID(TID, TPath, TPID, TName, TRootID)
-        If Not IsNothing(Request.QueryString("Key")) Then Key = YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+        If Not IsNothing(Request.QueryString("Key")) Then Key = YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         Page = YTGlobal.Strint(Request.QueryString("Page"))
         If Page < 1 Then Page = 1
         Dim t As New VelroLor.Comm.Template

@@ -21,7 +21,7 @@ Public Class _NEWSLIST
         Comm.YTGlobal.CheckNID(NID, NPath, NPID, NName, NRootID)
 
         If Not IsNothing(Request.QueryString("Key")) Then
-            TitleStr = Comm.YTGlobal.ReplaceTitle(Server.UrlDecode(Request.QueryString("Key")))
+            TitleStr = Comm.YTGlobal.ReplaceTitle(Request.QueryString("Key"))
         End If
 
         Dim page As Integer = Comm.YTGlobal.Strint(Request.QueryString("Page"))
