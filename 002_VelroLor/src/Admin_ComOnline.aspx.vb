@@ -68,7 +68,7 @@ Partial Public Class Admin_ComOnline
         If Title <> "" And Uin <> "" Then
             DbHelper.ExecuteNonQuery("Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "ComOnline] (O_Name,O_Uin,O_ComID,O_Type) values ('" & Title.Replace("'", "''") & "','" & Uin.Replace("'", "''") & "'," & ComID & "," & T & ")")
         End If
-        Errstr = "<script>location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
     Sub Edit()
         Dim Title, Uin As String
@@ -91,6 +91,6 @@ Partial Public Class Admin_ComOnline
             End If
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ComOnline] Set O_Name='" & Title.Replace("'", "''") & "',O_Uin='" & Uin.Replace("'", "''") & "',O_Type=" & T & " Where O_ID=" & ThisID)
         Next
-        Errstr = "<script>alert('恭喜您！修改成功!');location='" & Request.ServerVariables("HTTP_REFERER") & "';</script>"
+        Errstr = "<script>alert('恭喜您！修改成功!');location='" & HttpUtility.JavaScriptStringEncode(Request.ServerVariables("HTTP_REFERER")) & "';</script>"
     End Sub
 End Class

@@ -106,7 +106,7 @@ Public Class Admin_Label
             Data.DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Label] Set L_Name='" & LName & "',L_Remark='" & LRemark & "' Where L_ID=" & Comm.YTGlobal.Strint(Array(i)))
         Next
         Doc = Nothing : Array = Nothing
-        If ErrStr = "" Then ErrStr = "<script>alert('修改成功!');location='" + Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>"
+        If ErrStr = "" Then ErrStr = "<script>alert('修改成功!');location='" + HttpUtility.JavaScriptStringEncode(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>"
     End Sub
 
     Sub Del()

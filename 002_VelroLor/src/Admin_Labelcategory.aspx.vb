@@ -89,7 +89,7 @@ Public Class Admin_LabelCategory
         If XMLDoc.DocumentElement.SelectSingleNode("labelcategory[@t_pid='" & ThisID & "'][@t_name='" & TName & "']") IsNot Nothing Then Errstr = "<script>alert('分类名重复!');history.go(-1);</script>" : Exit Sub
         Data.DbHelper.ExecuteNonQuery(NewID, "Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] (T_Pid,T_Path,T_Name,T_OrderID) values (" & ThisID & ",'" & Path & "','" & TName & "'," & TOrderID & ")")
         Data.DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] Set T_Path='" & Path & "" & NewID & ",' Where T_ID=" & NewID)
-        Errstr = "<script>location='" + Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>"
+        Errstr = "<script>location='" + HttpUtility.JavaScriptStringEncode(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>"
     End Sub
 
     Sub Edit()
@@ -104,10 +104,10 @@ Public Class Admin_LabelCategory
             If Node Is Nothing Then Errstr = "<script>alert('非法提交');history.go(-1);</script>" : Exit For
             OldPID = Comm.YTGlobal.Strint(Node.Attributes("t_pid").Value)
             Node = Nothing
-            If XMLDoc.DocumentElement.SelectSingleNode("labelcategory[@t_pid='" & OldPID & "'][@t_id!='" & Array(i) & "'][@t_name='" & TName & "']") IsNot Nothing Then Errstr = "<script>alert('分类名" & Chr(-24144) & TName & Chr(-24143) & "重复！');location='" + Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>" : Exit For
+            If XMLDoc.DocumentElement.SelectSingleNode("labelcategory[@t_pid='" & OldPID & "'][@t_id!='" & Array(i) & "'][@t_name='" & TName & "']") IsNot Nothing Then Errstr = "<script>alert('分类名" & Chr(-24144) & TName & Chr(-24143) & "重复！');location='" + HttpUtility.JavaScriptStringEncode(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>" : Exit For
             Data.DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "LabelCategory] Set T_Name='" & TName & "',T_OrderID=" & TOrderID & " Where T_ID=" & Comm.YTGlobal.Strint(Array(i)))
         Next
         Array = Nothing
-        If Errstr = "" Then Errstr = "<script>alert('修改成功!');location='" + Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER") + "';</script>"
+        If Errstr = "" Then Errstr = "<script>alert('修改成功!');location='" + HttpUtility.JavaScriptStringEncode(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")) + "';</script>"
     End Sub
 End Class
