@@ -83,7 +83,7 @@ Partial Public Class Admin_ComComments
         Reader = Data.DbHelper.ExecuteReader(CommandType.Text, "Select C_Comments_0,C_Comments_1,C_Comments_2,C_Comments_3 From [" + System.Configuration.ConfigurationManager.AppSettings("TablePrefix") + "ComComments] Where C_ID in (" & ID & ") And C_ComID=" & ComID)
         Try
         While Reader.Read()
-            Comm = Int((Reader("C_Comments_0") + Reader("C_Comments_1") + Reader("C_Comments_2") + Reader("C_Comments_3")) / CProject_Count)
+            If CProject_Count > 0 Then Comm = Int((Reader("C_Comments_0") + Reader("C_Comments_1") + Reader("C_Comments_2") + Reader("C_Comments_3")) / CProject_Count)
             If Comm < 1 Then
                 Comm = 1
             ElseIf Comm > 5 Then

@@ -356,11 +356,11 @@ Public Class Admin_DmAd
             Dim A_StopDate As String = Request.Form.GetValues("A_StopDate")(i - 1)
             If A_Text <> "" AndAlso A_Ads >= 1 AndAlso A_Ads <= YTGlobal.Strint(YTGlobal.GetCache("webset")(26)) AndAlso IsDate(A_StopDate) Then
             Else
-                Response.Write("<script>alert('非法提交');history.go(-1);</script>") : Exit Sub
+                Response.Write("<script>alert('非法提交');history.go(-1);</script>") : Ad.ClearCache() : Exit Sub
             End If
             Dim SqlStr As String = "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Where A_Cityid=" & CID & " And A_StopDate='" & A_StopDate & "' And A_ID<>" & A_ID & " And A_Type=2 And A_Ads=" & A_Ads
             If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, SqlStr)) > 0 Then
-                Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>") : Exit Sub
+                Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>") : Ad.ClearCache() : Exit Sub
             End If
             SqlStr = "UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Set A_Ads=" & A_Ads & ",A_Text='" & A_Text & "',A_StopDate='" & A_StopDate & "',A_Description='" & A_Description & "' Where A_Cityid=" & CID & " And A_Type=2 And A_ID=" & A_ID
             DbHelper.ExecuteNonQuery(SqlStr)

@@ -440,8 +440,8 @@ Public Class Admin_PicAd
             AText = YTGlobal.ReplaceTitle(Request.Form.GetValues("A_Text")(i - 1))
             AUrl = YTGlobal.ReplaceTitle(Request.Form.GetValues("A_Url")(i - 1))
             AStopDate = Request.Form.GetValues("A_StopDate")(i - 1)
-            If AText = "" OrElse AUrl = "" OrElse RanNum = "" OrElse A_Ads < 1 OrElse A_Ads > YTGlobal.Strint(YTGlobal.GetCache("webset")(24)) OrElse IsDate(AStopDate) = False Then Response.Write("<script>alert('非法提交');history.go(-1);</script>") : Exit Sub
-            If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Where A_Cityid=" & CID & " And A_StopDate='" & AStopDate & "' And A_ID<>" & AID & " And A_Type=0 And A_Ads=" & A_Ads)) > 0 Then Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>") : Exit Sub
+            If AText = "" OrElse AUrl = "" OrElse RanNum = "" OrElse A_Ads < 1 OrElse A_Ads > YTGlobal.Strint(YTGlobal.GetCache("webset")(24)) OrElse IsDate(AStopDate) = False Then Response.Write("<script>alert('非法提交');history.go(-1);</script>") : Ad.ClearCache() : Exit Sub
+            If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Where A_Cityid=" & CID & " And A_StopDate='" & AStopDate & "' And A_ID<>" & AID & " And A_Type=0 And A_Ads=" & A_Ads)) > 0 Then Response.Write("<script>alert('到期时间重复!');history.go(-1);</script>") : Ad.ClearCache() : Exit Sub
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "UpFile] Set F_DY=0 Where F_RanNum = '" & RanNum & "'")
             YTGlobal.UpDateFile(AText, "")
             DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Ad] Set A_Ads=" & A_Ads & ",A_Text='" & AText & "',A_Url='" & AUrl & "',A_StopDate='" & AStopDate & "',A_Description='" & ADescription & "' Where A_Cityid=" & CID & " And A_ID=" & AID)

@@ -229,16 +229,16 @@ Public Class _Company_Comments
                 Exit Function
             End If
             Dim Template As String
-            If Left(Argument, 3) = "my_" Then
+            If Left(A(1), 3) = "my_" Then
                 Template = YTGlobal.LoadLabel(A(1))
             Else
                 Template = A(1)
             End If
-            A = Nothing
             If Template = "" Then
-                ProductList = Chr(-24144) & Template & Chr(-24143) & "标签不存在或非法!"
+                ProductList = Chr(-24144) & A(1) & Chr(-24143) & "标签不存在或非法!"
                 Exit Function
             End If
+            A = Nothing
             Dim db As SqlDataReader, fcount As Integer
             Dim Tempstr As String
             Dim Params() As SqlParameter = {New SqlParameter("@Fieldstr", ReturnFields), New SqlParameter("@tblName", ConfigurationManager.AppSettings("TablePrefix") & "ComComments," & ConfigurationManager.AppSettings("TablePrefix") & "User"), New SqlParameter("@Where", WhereStr), New SqlParameter("@Orderby", "Order By C_ID Desc"), New SqlParameter("@pageSize", PageSize), New SqlParameter("@page", CurrentPageIndex), New SqlParameter("@Counts", RecordCount)}
