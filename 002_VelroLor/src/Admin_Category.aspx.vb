@@ -102,14 +102,15 @@ Partial Class Admin_Category
     End Sub
     Sub Add()
         Dim CountRows As Integer = YTGlobal.Strint(Request.Form("CountRows"))
-        Dim Name As String, OrderID As Integer, Money As Integer, Color As String
+        Dim Name As String, OrderID As Integer, Money As Integer, Color As String, AddedNames As New List(Of String)
         For i As Integer = 0 To CountRows
             Name = YTGlobal.ReplaceTitle(Request.Form("Name_" & i)).Replace("&nbsp;", "")
             OrderID = YTGlobal.Strint(Request.Form("OrderID_" & i))
             Money = YTGlobal.Strint(Request.Form("Money_" & i))
             Color = YTGlobal.ReplaceTitle(Request.Form("Color_" & i))
             If Not Name = "" Then
-                If XMLDoc.DocumentElement.SelectSingleNode("category[@t_pid='" & TID & "'][@t_name='" & Name & "']") Is Nothing Then
+                If XMLDoc.DocumentElement.SelectSingleNode("category[@t_pid='" & TID & "'][@t_name='" & Name & "']") Is Nothing AndAlso Not AddedNames.Contains(Name) Then
+                    AddedNames.Add(Name)
                     DbHelper.ExecuteNonQuery(ThisID, "Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "Category] (T_Pid,T_Path,T_Name,T_OrderID,T_Money,T_Color,T_RootID) values (" & TID & ",'" & TPath & "','" & Name.Replace("'", "''") & "'," & OrderID & "," & Money & ",'" & Color.Replace("'", "''") & "'," & TRootID & ")")
                     DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "Category] Set T_Path='" & TPath & ThisID & ",' Where T_ID=" & ThisID)
                     If TID = 0 Then

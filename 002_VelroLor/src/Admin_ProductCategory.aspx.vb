@@ -98,12 +98,13 @@ Partial Class Admin_ProductCategory
 	End Sub
 
     Sub Add()
-		dim CountRows As Integer = Strint(Request.Form("CountRows"))
+		dim CountRows As Integer = Strint(Request.Form("CountRows")), AddedNames As New List(Of String)
         for i As Integer=0 to CountRows
             dim Name as String=ReplaceTitle(Request.Form("Name_"& i)).Replace("&nbsp;","")
             dim OrderID as integer=Strint(Request.Form("OrderID_"& i))
             If Name <> "" Then
-                If Xmldoc.DocumentElement.SelectSingleNode("productcategory[@t_pid='" & TID & "'][@t_name='" & Name &"']") Is Nothing Then
+                If Xmldoc.DocumentElement.SelectSingleNode("productcategory[@t_pid='" & TID & "'][@t_name='" & Name &"']") Is Nothing AndAlso Not AddedNames.Contains(Name) Then
+                    AddedNames.Add(Name)
                  ExecuteNonQuery(ThisID,"Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "ProductCategory] (T_Pid,T_Path,T_Name,T_OrderID,T_RootID) values (" & TID & ",'" & TPath & "','" & Replace(Name, "'", "''") & "'," & OrderID & "," & TRootID & ")")
                     ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "ProductCategory] Set T_Path='" & TPath & ThisID & ",' Where T_ID=" & ThisID)
                     If TID = 0 Then
