@@ -46,7 +46,7 @@ Public Class Admin_Virtual
             dr = DbHelper.ExecuteReader(CommandType.Text, "Select U_ID,U_UserName From [" & ConfigurationManager.AppSettings("TablePrefix") & "User] Where U_ID<>1 And U_Mark<2 And U_UserName in ('" & Replace(Replace(UserNames, "'", "''"), ",", "','") & "')")
             UserNames = "," & UserNames & ","
             Do While dr.Read
-                UserNames = Replace(UserNames, "," & dr("U_UserName") & ",", ",")
+                UserNames = Replace(UserNames, "," & dr("U_UserName") & ",", ",", 1, -1, CompareMethod.Text)
                 YTGlobal.VirtualConsume(CUShort(VirtualTypeNum), VirtualNum, CUInt(dr("U_ID")), CauseText)
             Loop
             dr.Close()
