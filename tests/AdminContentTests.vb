@@ -197,6 +197,7 @@ Public Class AdminContentTests
         Dim A As Browser = Admin(), Name As String = NewMember(New Browser), T As String = Browser.Unique("Msg")
         Assert.Contains("非法提交", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", Name, "m_title", "", "m_text", "Hi"))
         Assert.Matches("用户.nobody_x.发送失败", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", Name & ",nobody_x", "m_title", T, "m_text", "Hello & welcome, 5<6"))
+        Assert.DoesNotContain("发送失败", Send(A, "Admin/Admin_SendMessage.aspx", "usertype", "1", "username", UCase(Name), "m_title", T, "m_text", "Hello & welcome, 5<6"))
         Dim List As String = A.GetPage("Admin/Admin_MessageList.aspx?R=" & MemberID(A, Name))
         Assert.Contains(">" & T & "<", List)
         Dim Id As String = Regex.Match(List, "Admin_EditMessage\.aspx\?ID=(\d+)").Groups(1).Value

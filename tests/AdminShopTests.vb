@@ -234,6 +234,7 @@ Public Class AdminShopTests
     Public Sub CouponsFilterEditDelete()
         Dim M As Browser = Nothing, ID As Integer = Shop(M), A As Browser = Admin(), List As String = "Admin/Admin_ComCouponsList.aspx?ComID=" & ID
         Dim C() As String = Items(M, A, "UserCenter/ComCoupons.aspx", List, "Admin_ComCoupons.aspx", "C_Title", "C_Text", "At the till.", "C_StopDate", "2030-1-1", "C_PreviewPic", "{pic}", "C_Pic", "{pic}")
+        Assert.Contains("value=""2030-01-01""", A.GetPage("Admin/Admin_ComCoupons.aspx?ID=" & C(0)))
         EditAndDelete(A, List, "Admin_ComCoupons.aspx", C, "C_Title", "C_StopDate", "soon", "请选择有效期", "C_Tj")
         Assert.Contains("Gamma", A.GetPage(List & "&Tj=1"))
     End Sub

@@ -72,13 +72,13 @@ Public Class AdminTests
         Assert.Contains("参数错误", B.GetPage("Admin/Admin_Options1.aspx?OID=" & ID))
     End Sub
 
-    ' Adds two nodes under a new top node of a tree page and returns the page of the top node's children.
+    ' Adds two nodes under a new top node of a tree page (the first one named twice in the form) and returns the page of the top node's children.
     Private Shared Function AddTree(ByVal B As Browser, ByVal Page As String, ByVal Key As String, ByVal Field As String, ByVal Top As String) As String
         B.GetPage(Page)
         B.Post(Page & "?Act=add", "CountRows", "0", "Name_0", Top)
         Dim ID As String = RowID(B.GetPage(Page), Field, Top)
         B.GetPage(Page & "?" & Key & "=" & ID)
-        B.Post(Page & "?Act=add&" & Key & "=" & ID, "CountRows", "2", "Name_0", Top & "a", "Name_1", Top & "b", "Name_2", "")
+        B.Post(Page & "?Act=add&" & Key & "=" & ID, "CountRows", "3", "Name_0", Top & "a", "Name_1", Top & "b", "Name_2", "", "Name_3", Top & "a")
         Return ID
     End Function
 
@@ -87,7 +87,7 @@ Public Class AdminTests
         Dim B As Browser = Admin(), Top As String = Browser.Unique("c")
         Dim ID As String = AddTree(B, "Admin/Admin_Category.aspx", "TID", "T_Name", Top)
         Dim Html As String = B.GetPage("Ajax/Category.aspx?ID=" & ID)
-        Assert.Contains(">" & Top & "a<", Html)
+        Assert.Single(Regex.Matches(Html, ">" & Top & "a<"))
         Assert.Contains(">" & Top & "b<", Html)
         Assert.Contains("非法提交", B.Post("Admin/Admin_Category.aspx?Act=edit", "T_ID", ID, "T_Name_" & ID, ""))
         Assert.Contains("删除成功", B.GetPage("Admin/Admin_Category.aspx?Act=del&T_ID=" & ID))
@@ -98,9 +98,11 @@ Public Class AdminTests
     Public Sub IndustryProductAndWebCategoryTrees()
         Dim B As Browser = Admin(), Top As String = Browser.Unique("i")
         Dim ID As String = AddTree(B, "Admin/Admin_Industry.aspx", "IID", "I_Name", Top)
+        Assert.Single(Regex.Matches(B.GetPage("Ajax/Industry.aspx?ID=" & ID), ">" & Top & "a<"))
         Assert.Contains(">" & Top & "b<", B.GetPage("Ajax/Industry.aspx?ID=" & ID))
         B.GetPage("Admin/Admin_Industry.aspx?Act=del&I_ID=" & ID)
         ID = AddTree(B, "Admin/Admin_ProductCategory.aspx", "TID", "T_Name", Top)
+        Assert.Single(Regex.Matches(B.GetPage("Ajax/AjaxProductcategory.aspx?ID=" & ID), ">" & Top & "a<"))
         Assert.Contains(">" & Top & "b<", B.GetPage("Ajax/AjaxProductcategory.aspx?ID=" & ID))
         B.GetPage("Admin/Admin_ProductCategory.aspx?Act=del&T_ID=" & ID)
         ID = AddTree(B, "Admin/Admin_WebCategory.aspx", "WID", "T_Name", Top)
@@ -219,8 +221,11 @@ Public Class AdminTests
         Assert.Contains("添加成功", B.Submit("Admin/Admin_Help.aspx", Html, "H_CategoryID", CatID, "H_Title", Title, "H_Text", "先注册，再发布。", "Submit", "保存"))
         Dim ID As String = Regex.Match(B.GetPage("Admin/Admin_HelpList.aspx?HID=" & CatID), "Admin_Help.aspx\?ID=(\d+)"">编辑</a>").Groups(1).Value
         Assert.Contains(Title, B.GetPage("Admin/Admin_HelpList.aspx?HID=" & CatID))
+        ' With its category deleted, the article still opens for editing and a link to the category still lists it.
+        Assert.Contains("删除成功", B.GetPage("Admin/Admin_HelpCategory.aspx?Act=del&T_ID=" & CatID))
+        Assert.Contains(Title, B.GetPage("Admin/Admin_Help.aspx?ID=" & ID))
+        Assert.Contains(Title, B.GetPage("Admin/Admin_HelpList.aspx?HID=" & CatID))
         B.GetPage("Admin/Admin_HelpList.aspx?act=del&ID=" & ID)
         Assert.DoesNotContain(Title, B.GetPage("Admin/Admin_HelpList.aspx?HID=" & CatID))
-        Assert.Contains("删除成功", B.GetPage("Admin/Admin_HelpCategory.aspx?Act=del&T_ID=" & CatID))
     End Sub
 End Class

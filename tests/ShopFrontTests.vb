@@ -161,6 +161,7 @@ Public Class ShopFrontTests
         Dim Html As String = Owner.GetPage("UserCenter/ComCoupons.aspx")
         Save("ComCoupons.aspx", Html, "C_Title", Title, "C_Text", "凭券九折", "C_PreviewPic", Pic(Html), "C_Pic", Pic(Html), "C_StopDate", Today.AddYears(1).ToString("yyyy-MM-dd"))
         Dim B As New Browser
+        Assert.DoesNotContain(Title, B.GetPage("Company/CouponsList.aspx?ComID=" & ComID & "&Key=" & Title & "x"))
         Html = B.GetPage("Company/CouponsList.aspx?ComID=" & ComID)
         Html = B.GetPage("Company/Coupons.aspx?ID=" & Regex.Match(Html, "Coupons.aspx\?ID=(\d+)"">" & Title).Groups(1).Value)
         Assert.Contains("凭券九折", Html)
