@@ -140,7 +140,7 @@ Public Class Admin_AdSize
 		' Slots are numbered from 1, so page 2 shows slots 21 to 40 and entry 0 is never listed.
 		BeginNum=(Page-1)*GV_Page+1
 		EndNum=Page*GV_Page
-		If EndNum>UBound(TempArray) Then EndNum=CShort(UBound(TempArray))
+		If EndNum>UBound(TempArray) Then EndNum=UBound(TempArray)
 		For i=BeginNum To Val(EndNum)
 			SubArray=split(TempArray(i), "|")
 			' The listing stops at the first entry that is not exactly "width|height", which hides

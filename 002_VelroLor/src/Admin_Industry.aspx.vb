@@ -111,7 +111,7 @@ Partial Class Admin_Industry
     Sub Add()
         Dim CountRows As Integer = Strint(Request.Form("CountRows"))
         Dim I_Name As String, I_OrderID As Integer, I_Comments As String
-        Dim i As Integer, AddedNames As New System.Collections.Generic.List(Of String)
+        Dim i As Integer, AddedNames As New List(Of String)
 
         For i = 0 To CountRows
             I_Name = ReplaceTitle(Request.Form("Name_" & i)).Replace("&nbsp;", "")
