@@ -31,7 +31,7 @@ Public Class _Ajax_ProductOrderSave
         '更新订购数量
         Call Data.DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ComProduct] Set P_CountOrder=P_CountOrder+" & Quantity & " Where P_ID=" & ProductID)
         Call Data.DbHelper.ExecuteNonQuery(ProductID, "Insert Into [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "ProductOrder] (O_UserID,O_PID,O_ComID,O_Quantity,O_RealName,O_Tel,O_Mobile,O_Text,O_Add) values (" & UserID & "," & ProductID & "," & ComID & "," & Quantity & ",'" & SqlLiteral(RealName) & "','" & SqlLiteral(Tel) & "','" & SqlLiteral(Mobile) & "','" & SqlLiteral(OText) & "','" & SqlLiteral(Add) & "')")
-        ' The number shown is the product id padded to nine digits, so 42 becomes "000000042".
+        ' The insert puts the new order's id into ProductID, and the number shown is that id padded to nine digits, so 42 becomes "000000042".
         Response.Write("恭喜您，订单提交成功！请与卖方联系相关细节！您也可以登陆会员中心，查看管理您的订单！订单编号为：" & Format(ProductID, "000000000"))
     End Sub
 
