@@ -65,6 +65,7 @@ Public Class AdminContentTests
     Public Sub BiddingIsSwitchedOnOnlyWithADateAhead()
         Dim A As Browser = Admin(), T As String = Browser.Unique("Car"), Id As String = PostListing(T)
         Dim Page As String = "Admin/Admin_InfoCharges.aspx?ID=" & Id
+        Assert.Contains("Admin_Login.aspx", New Browser().GetPage(Page))
         Assert.Contains("提交成功", Send(A, Page, "Bidding", "5", "BiddingStopDate", "2001-01-01"))
         Assert.Equal("", RowID(A.GetPage("Admin/Admin_InfoList.aspx?Bidding=1&Key=" & T)))
         Assert.Contains("提交成功", Send(A, Page, "Bidding", "5", "BiddingStopDate", DateTime.Today.AddDays(9).ToString("yyyy-MM-dd")))

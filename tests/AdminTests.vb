@@ -153,6 +153,7 @@ Public Class AdminTests
     <Fact>
     Public Sub UploadSettings()
         Dim B As Browser = Admin()
+        Assert.Contains("Admin_Login.aspx", New Browser().GetPage("Admin/Admin_UpSet.aspx"))
         Dim Html As String = B.Submit("Admin/Admin_UpSet.aspx", B.GetPage("Admin/Admin_UpSet.aspx"), "UpSet_3", "1", "__EVENTTARGET", "UpSet_3")
         Assert.Contains("距左", Html)
         Html = B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_4", "11", "Button1", "保存")

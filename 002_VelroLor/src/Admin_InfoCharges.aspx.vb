@@ -17,6 +17,8 @@ Partial Public Class Admin_InfoCharges
     Dim ThisID As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        VelroLor.Comm.Admin.CheckLogin()
+        If Not VelroLor.Comm.Admin.CheckPermissions("28") Then Response.Write("您无权编辑信息！") : Response.End()
         DName = GetCache("VirSet")(1) & GetCache("VirSet")(0)
 
         ThisID = Strint(Request.QueryString("ID"))

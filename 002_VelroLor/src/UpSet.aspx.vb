@@ -6,6 +6,8 @@ Partial Class Admin_UpSet
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Admin.CheckLogin()
+        If Admin.CheckPermissions("") = False Then Response.Write("您无权管理系统设置！") : Response.End()
         If Not IsPostBack Then
             UpSet_0.Text = YTGlobal.GetCache("upset")(0)
             UpSet_1.Text = YTGlobal.GetCache("upset")(1)
