@@ -207,6 +207,9 @@ Public Class AdminTests
         Assert.Contains("value="",21,22,""", Html)
         Assert.Contains("编辑成功", B.Submit("Admin/Admin_Admin.aspx?ID=" & ID, Html, "Permissions", "21,22,23", "Submit", "保存"))
         Assert.Contains("value="",21,22,23,""", B.GetPage("Admin/Admin_Admin.aspx?ID=" & ID))
+        ' An admin who may delete admins deletes only those under him: a peer stays.
+        SignedIn(NewAdmin("7,8")).GetPage("Admin/Admin_AdminList.aspx?act=del&ID=" & ID)
+        Assert.Contains("<td>" & Name & "</td>", B.GetPage("Admin/Admin_AdminList.aspx?Key=" & Name))
         Assert.Contains("删除成功", B.GetPage("Admin/Admin_AdminList.aspx?act=del&ID=" & ID))
         Assert.DoesNotContain("<td>" & Name & "</td>", B.GetPage("Admin/Admin_AdminList.aspx?Key=" & Name))
     End Sub

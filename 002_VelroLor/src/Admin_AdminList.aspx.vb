@@ -46,11 +46,11 @@ Partial Class Admin_AdminList
         If ThisID = "" Then Exit Sub
         Dim MyStr As String() = Split(ThisID, ",") : For i = 0 To UBound(MyStr) : If Strint(MyStr(i)) = 0 Then MyStr = Nothing : Exit Sub
         Next : MyStr = Nothing
-        Dim SqlObj As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Admin] Where A_ID in (" & ThisID & ") And A_CityPath Like '" & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%'")
+        Dim SqlObj As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select A_ID From [" & ConfigurationManager.AppSettings("TablePrefix") & "Admin] Where A_ID in (" & ThisID & ") And A_CityPath Like '" & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%' And A_Path Like '%," & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_ID") & ",%'")
         While SqlObj.Read
             DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "Message] Where M_AdminID=" & SqlObj("A_ID"))
         End While : SqlObj.Close()
-        DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "Admin] Where A_ID in (" & ThisID & ") And A_CityPath Like '" & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%'")
+        DbHelper.ExecuteNonQuery("Delete From [" & ConfigurationManager.AppSettings("TablePrefix") & "Admin] Where A_ID in (" & ThisID & ") And A_CityPath Like '" & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_CityPath") & "%' And A_Path Like '%," & HttpContext.Current.Session(ConfigurationManager.AppSettings("CacheName") & "Admin_ID") & ",%'")
         Response.Write("<script>alert('删除成功！');location='Admin_AdminList.aspx';</script>")
         Response.End()
     End Sub
