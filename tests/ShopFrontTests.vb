@@ -85,6 +85,14 @@ Public Class ShopFrontTests
         Assert.Contains("We sell things.", Html)
         Assert.Contains("/Company/comments.aspx?ComID=" & ComID, Html)
         Assert.Contains(Name, Html)
+        ' Visitors of two shops at once each see their own shop.
+        Dim Other As New Browser
+        NewMember(Other)
+        Dim Names As String() = {Shop.Value, NewShop(Other)}, IDs As Integer() = {ComID, MemberID(Other)}
+        Dim Fronts As String() = Task.WhenAll(Enumerable.Range(0, 20).Select(Function(i) Task.Run(Function() New Browser().GetPage("Company/?ComID=" & IDs(i Mod 2))))).Result
+        For i As Integer = 0 To 19
+            Assert.Contains(">" & Names(i Mod 2) & "</h1>", Fronts(i))
+        Next
     End Sub
 
     <Fact>

@@ -7,14 +7,15 @@ Imports System.Xml
 Imports System.Web
 
 Public Class ComInfo
-    Public Shared ComID As Integer
-    Public Shared Errstr As String
-    Public Shared TemplateText As String
-    Public Shared TemplateFolder As String
-    Public Shared ComInfoDt As DataTable
-    Public Shared ComInfoCategory As DataTable
-    Public Shared ComOnlineDt As DataTable
-    Private Shared CommentsArray = New String(3) {"", "", "", ""}
+    ' Each request thread keeps its own shop, so two shops shown at once do not mix.
+    <ThreadStatic()> Public Shared ComID As Integer
+    <ThreadStatic()> Public Shared Errstr As String
+    <ThreadStatic()> Public Shared TemplateText As String
+    <ThreadStatic()> Public Shared TemplateFolder As String
+    <ThreadStatic()> Public Shared ComInfoDt As DataTable
+    <ThreadStatic()> Public Shared ComInfoCategory As DataTable
+    <ThreadStatic()> Public Shared ComOnlineDt As DataTable
+    <ThreadStatic()> Private Shared CommentsArray = New String(3) {"", "", "", ""}
 
     '清空信息
     Public Shared Sub Clear()
@@ -375,6 +376,7 @@ Public Class ComInfo
     End Function
     Public Shared Function ShowCommentsProject(ByVal Argument As String) As String
         Dim CommentsStr As String = ""
+        If CommentsArray Is Nothing Then CommentsArray = New String(3) {"", "", "", ""}
         If CommentsArray(0) = "" Then
             GetComInfo()
             Dim IndustryPath As String() = Split(ComInfoDt.Rows(0)("U_ComIndustryPath"), ",")
