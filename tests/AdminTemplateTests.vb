@@ -27,6 +27,16 @@ Public Class AdminTemplateTests
         Assert.Contains("location='Admin_", B.Submit(Editor, Html, "Template_3", Body.Replace("</body>", Mark & "</body>"), "Submit", "提交"))
     End Sub
 
+    ' Saves a mark as the database copy of an editor's page, then restores the cache from that copy twice
+    ' with the page's old text in the form: the copy, and so the cache, keeps the mark.
+    Private Shared Sub SaveAndRestore(ByVal B As Browser, ByVal Editor As String)
+        Dim Html As String = B.GetPage(Editor), Mark As String = Browser.Unique("Saved")
+        For Each Fields As String() In {({"UP", "1", "Template_3", Mark}), ({"UP", "2"}), ({"UP", "2"})}
+            Assert.Contains("location='Admin_", B.Submit(Editor, Html, Fields.Concat({"Submit", "提交"}).ToArray))
+        Next
+        Assert.Contains(Mark, B.GetPage(Editor))
+    End Sub
+
     ' Adds a style through Page (Admin_Template or Admin_ComStyle) as a copy of the Default folder
     ' under Folder, and returns its id.
     Private Shared Function NewStyle(ByVal B As Browser, ByVal Page As String, ByVal Folder As String) As String
@@ -139,11 +149,13 @@ Public Class AdminTemplateTests
         Dim ID As String = NewStyle(B, "Admin_Template.aspx", "Template")
         Try
             Assert.Matches("数据库更新时间：</td>", B.GetPage("Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city"))
+            SaveAndRestore(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city")
             Assert.Contains("更新成功", B.GetPage("Admin/Admin_Template.aspx?act=update&ID=" & ID))
             Assert.Matches("数据库更新时间：\d{4}", B.GetPage("Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city"))
-            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>It's " & Mark & "</p>")
+            ' the city label in its default mode with an index shows that child of the city given
+            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>It's " & Mark & "</p>{$ShowCity(0,0,1,,<i>{@name@}</i>)$}")
             Dim Home As String = AsDefault(B, "Admin_Template.aspx", ID, "Index.aspx")
-            Assert.Contains("<p>It's " & Mark & "</p>", Home)
+            Assert.Contains("<p>It's " & Mark & "</p><i>北京</i>", Home)
             Assert.Contains("信息分类", Home)
             Assert.DoesNotContain(Mark, New Browser().GetPage("Index.aspx"))
             Assert.Contains("参数错误", B.GetPage("Admin/Admin_Template.aspx?ID=" & Regex.Match(B.GetPage("Admin/Admin_ComStyle.aspx"), "value='(\d+)'").Groups(1).Value))
@@ -163,6 +175,7 @@ Public Class AdminTemplateTests
             Assert.Contains("<p>" & Mark & "</p>", AsDefault(B, "Admin_ComStyle.aspx", ID, "Company.aspx"))
             Assert.Contains("（默认模板）", B.GetPage("Admin/Admin_Template.aspx"))
             Assert.DoesNotContain(Mark, New Browser().GetPage("Company.aspx"))
+            SaveAndRestore(B, Editor)
         Finally
             Assert.Contains("删除成功", B.GetPage("Admin/Admin_ComStyle.aspx?act=del&ID=" & ID))
         End Try
@@ -194,6 +207,7 @@ Public Class AdminTemplateTests
                 B.Submit("Admin/Admin_ComTemplate.aspx?ID=" & Old, Page, "SetDefaultTemplate", "设为默认")
             End Try
             Assert.DoesNotContain(Mark, New Browser().GetPage(Front))
+            SaveAndRestore(B, "Admin/Admin_ComTemplateEdit.aspx?ID=" & ID & "&P=index")
         Finally
             Dim Page As String = B.GetPage("Admin/Admin_ComTemplate.aspx?ID=" & ID)
             Assert.Contains("删除成功", B.Submit("Admin/Admin_ComTemplate.aspx?ID=" & ID, Page, "DelTemplate", "删除"))

@@ -851,7 +851,7 @@ Lab_End:
                     CNode = Nothing
                 End If
             Else
-                CList = CDoc.DocumentElement.SelectNodes("category[@t_pid='" & sArr(1 ) & "']")
+                CList = CDoc.DocumentElement.SelectNodes("city[@c_mark='1'][@c_pid='" & sArr(1 ) & "']")
                 If CList.Count > 0 AndAlso iI <= CList.Count Then SBShowCity.Append(ReplaceShowCity(CList.Item(iI - 1), Str))
                 CList = Nothing
             End If

@@ -230,12 +230,12 @@ Partial Public Class Admin_ComStyle
             If UpdateType = 0 Then
                 ' The scalar is the stored D_TID. A missing row converts to 0, so 0 means this
                 ' page is not stored yet for this template.
-                If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select D_TID From [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Where D_Type=1 And D_TID=" & ThisID & " And D_PageName='" & FileArr(i).Replace("'", "''") & "'")) = 0 Then
+                If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select D_TID From [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Where D_Type=1 And D_CategoryID=" & P_Num & " And D_TID=" & ThisID & " And D_PageName='" & FileArr(i).Replace("'", "''") & "'")) = 0 Then
                     ' Tempkey is appended again so the original file, such as "infolist_12.html",
                     ' is read.
-                    DbHelper.ExecuteNonQuery("Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] (D_TID,D_PageName,D_DataUpDate,D_Text,D_Type) values (" & ThisID & ",'" & FileArr(i).Replace("'", "''") & "',Getdate(),'" & YTGlobal.ReadFile("Resource/ComStyle/" & P_Folder & "/" & FileArr(i) & Tempkey & ".html").Replace("'", "''") & "',1)")
+                    DbHelper.ExecuteNonQuery("Insert Into [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] (D_CategoryID,D_CategoryPID,D_CategoryPath,D_TID,D_PageName,D_DataUpDate,D_Text,D_Type) values (" & P_Num & "," & Temp_pid & ",'" & Temp_Path & "'," & ThisID & ",'" & FileArr(i).Replace("'", "''") & "',Getdate(),'" & YTGlobal.ReadFile("Resource/ComStyle/" & P_Folder & "/" & FileArr(i) & Tempkey & ".html").Replace("'", "''") & "',1)")
                 Else
-                    DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Set D_DataUpDate=getDate(),D_Text='" & YTGlobal.ReadFile("Resource/ComStyle/" & P_Folder & "/" & FileArr(i) & Tempkey & ".html").Replace("'", "''") & "' Where D_Type=1 And D_TID=" & ThisID & " And D_PageName='" & FileArr(i).Replace("'", "''") & "'")
+                    DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Set D_CategoryPID=" & Temp_pid & ",D_CategoryPath='" & Temp_Path & "',D_DataUpDate=getDate(),D_Text='" & YTGlobal.ReadFile("Resource/ComStyle/" & P_Folder & "/" & FileArr(i) & Tempkey & ".html").Replace("'", "''") & "' Where D_Type=1 And D_CategoryID=" & P_Num & " And D_TID=" & ThisID & " And D_PageName='" & FileArr(i).Replace("'", "''") & "'")
                 End If
             End If
         Next

@@ -66,7 +66,7 @@ Partial Public Class Admin_ComStyleEdit
 
                 If Dt.Rows.Count > 0 Then '存在
                     Dim dataText As String = Dt.Rows(0)("D_Text").ToString
-                    dataUpDate = Dt.Rows(0)("D_DataUpDate")
+                    dataUpDate = Dt.Rows(0)("D_DataUpDate").ToString
                     Dt.Clear()
                     Dt = Nothing
                     Select Case upDateValue
@@ -76,7 +76,7 @@ Partial Public Class Admin_ComStyleEdit
                         Case 1
                             VelroLor.Data.DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Set D_DataUpDate=getdate(),D_Text='" & ThisText & "' Where D_Type=1 And D_TID=" & TID & " And D_PageName='" & ThisPageName & "'")
                         Case Else
-                            VelroLor.Data.DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Set D_HtmlUpDate='" & dataUpDate & "',D_Text='" & ThisText & "' Where D_Type=1 And D_TID=" & TID & " And D_PageName='" & ThisPageName & "'")
+                            VelroLor.Data.DbHelper.ExecuteNonQuery("UpDate [" & System.Configuration.ConfigurationManager.AppSettings("TablePrefix") & "TemplateData] Set D_HtmlUpDate='" & dataUpDate & "' Where D_Type=1 And D_TID=" & TID & " And D_PageName='" & ThisPageName & "'")
                             VelroLor.Comm.YTGlobal.WriteFile("Resource/ComStyle/" & ThisFolder & "/" & ThisPageName & ".html", dataText)
                     End Select
                 Else

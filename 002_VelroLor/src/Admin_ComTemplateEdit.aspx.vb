@@ -91,7 +91,7 @@ Public Class Admin_ComTemplateEdit
             Dt = ExecuteDataset("Select D_Text,D_DataUpDate From [" & AppSettings("TablePrefix") & "TemplateData] Where D_Type=2 And D_TID=" & id & " And D_PageName='" & pn & "'").Tables(0)
             If Dt.Rows.Count > 0 Then
                 i = Dt.Rows(0)("D_Text").ToString
-                DataUpDate = Dt.Rows(0)("D_DataUpDate")
+                DataUpDate = Dt.Rows(0)("D_DataUpDate").ToString
                 Dt.Clear()
                 Select Case Up
                     Case 0
@@ -100,7 +100,7 @@ Public Class Admin_ComTemplateEdit
                     Case 1
                         ExecuteNonQuery("UpDate [" & AppSettings("TablePrefix") & "TemplateData] Set D_DataUpDate=getdate(),D_Text='" & sFormValue & "' Where D_Type=2 And D_TID=" & id & " And D_PageName='" & pn & "'")
                     Case Else
-                        ExecuteNonQuery("UpDate [" & AppSettings("TablePrefix") & "TemplateData] Set D_HtmlUpDate='" & DataUpDate & "',D_Text='" & sFormValue & "' Where D_Type=2 And D_TID=" & id & " And D_PageName='" & pn & "'")
+                        ExecuteNonQuery("UpDate [" & AppSettings("TablePrefix") & "TemplateData] Set D_HtmlUpDate='" & DataUpDate & "' Where D_Type=2 And D_TID=" & id & " And D_PageName='" & pn & "'")
                         Comm.YTGlobal.WriteFile("Resource/ComTemplate/" & f & "/" & pn & ".html", i)
                 End Select
             Else

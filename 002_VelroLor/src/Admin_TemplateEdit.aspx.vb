@@ -219,7 +219,7 @@ Public Class Admin_TemplateEdit
                     CategoryID & " And D_TID=" & ID & " And D_PageName='" & P_ & "'").Tables(0)
                     If Dt.Rows.Count > 0 Then
                         TemplateHtmlNow = Dt.Rows(0)("D_Text").ToString
-                        TemplateDataUpDate = CStr(Dt.Rows(0)("D_DataUpDate"))
+                        TemplateDataUpDate = Dt.Rows(0)("D_DataUpDate").ToString
                         Dt.Clear() : Dt = Nothing
                         Select Case Update
                             Case 0
@@ -234,8 +234,7 @@ Public Class Admin_TemplateEdit
                                 CategoryID & " And D_TID=" & ID & " And D_PageName='" & P_ & "'")
                             Case Else
                                 DbHelper.ExecuteNonQuery("UpDate [" & ConfigurationManager.AppSettings("TablePrefix") & _
-                                "TemplateData] Set D_HtmlUpDate='" & TemplateDataUpDate & "',D_Text='" & _
-                                text2 & "' Where D_Type=0 And D_CategoryID=" & _
+                                "TemplateData] Set D_HtmlUpDate='" & TemplateDataUpDate & "' Where D_Type=0 And D_CategoryID=" & _
                                 CategoryID & " And D_TID=" & ID & " And D_PageName='" & P_ & "'")
                                 YTComm.YTGlobal.WriteFile("Resource/Template/" & Temp & "/" & P_ & PreName & ".html", TemplateHtmlNow)
                         End Select
