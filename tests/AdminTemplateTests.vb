@@ -152,10 +152,11 @@ Public Class AdminTemplateTests
             SaveAndRestore(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city")
             Assert.Contains("更新成功", B.GetPage("Admin/Admin_Template.aspx?act=update&ID=" & ID))
             Assert.Matches("数据库更新时间：\d{4}", B.GetPage("Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=city"))
-            ' the city label in its default mode with an index shows that child of the city given
-            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>It's " & Mark & "</p>{$ShowCity(0,0,1,,<i>{@name@}</i>)$}")
+            ' the city label in its default mode with an index shows that child of the city given; the news
+            ' list with an empty count shows one item at most
+            EditPage(B, "Admin/Admin_TemplateEdit.aspx?ID=" & ID & "&P=index", "<p>It's " & Mark & "</p>{$ShowCity(0,0,1,,<i>{@name@}</i>)$}|{$NewsList(0,0,,,<b>{@title@}</b>)$}|")
             Dim Home As String = AsDefault(B, "Admin_Template.aspx", ID, "Index.aspx")
-            Assert.Contains("<p>It's " & Mark & "</p><i>北京</i>", Home)
+            Assert.Matches("<p>It's " & Mark & "</p><i>北京</i>\|(暂无|<b>[^<]*</b>)\|", Home)
             Assert.Contains("信息分类", Home)
             Assert.DoesNotContain(Mark, New Browser().GetPage("Index.aspx"))
             Assert.Contains("参数错误", B.GetPage("Admin/Admin_Template.aspx?ID=" & Regex.Match(B.GetPage("Admin/Admin_ComStyle.aspx"), "value='(\d+)'").Groups(1).Value))

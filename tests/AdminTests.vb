@@ -158,12 +158,19 @@ Public Class AdminTests
         Assert.Contains("距左", Html)
         Html = B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_4", "11", "Button1", "保存")
         Assert.Contains("value=""11""", Html)
-        ' a watermark is drawn on pictures sent as image/bmp
-        Dim Mark As String = Regex.Match(B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "w.gif", Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==")), "UpFile/[^']+").Value
+        ' a watermark is drawn on pictures sent as image/bmp or image/jpeg; an upload sent without a referrer gets its answer
+        Dim Plain As New Browser With {.LastUrl = ""}, Bmp As Byte() = Convert.FromBase64String("Qk06AAAAAAAAADYAAAAoAAAAAQAAAAEAAAABABgAAAAAAAQAAAATCwAAEwsAAAAAAAAAAAAAAAD/AA==")
+        Dim Mark As String = Regex.Match(Plain.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "w.bmp", Bmp), "^\{'err':'','msg':'/(UpFile/[^']+)").Groups(1).Value
+        Assert.NotEqual("", Mark)
         Try
             B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_0", "1", "UpSet_1", "1", "UpSet_2", Mark, "UpSet_3", "3", "UpSet_4", "0", "UpSet_5", "0", "Button1", "保存")
             B.UploadType = "image/bmp"
-            Assert.Matches("^\{'err':'','msg':'/UpFile/", B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "a.bmp", Convert.FromBase64String("Qk06AAAAAAAAADYAAAAoAAAAAQAAAAEAAAABABgAAAAAAAQAAAATCwAAEwsAAAAAAAAAAAAAAAD/AA==")))
+            Assert.Matches("^\{'err':'','msg':'/UpFile/", B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "a.bmp", Bmp))
+            B.UploadType = "image/jpeg"
+            Dim Jpeg As Byte() = Convert.FromBase64String("/9j/4AAQSkZJRgABAQAAAQABAAD/2wBDAAgGBgcGBQgHBwcJCQgKDBQNDAsLDBkSEw8UHRofHh0aHBwgJC4nICIsIxwcKDcpLDAxNDQ0Hyc5PTgyPC4zNDL/2wBDAQkJCQwLDBgNDRgyIRwhMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjIyMjL/wAARCAACAAIDASIAAhEBAxEB/8QAHwAAAQUBAQEBAQEAAAAAAAAAAAECAwQFBgcICQoL/8QAtRAAAgEDAwIEAwUFBAQAAAF9AQIDAAQRBRIhMUEGE1FhByJxFDKBkaEII0KxwRVS0fAkM2JyggkKFhcYGRolJicoKSo0NTY3ODk6Q0RFRkdISUpTVFVWV1hZWmNkZWZnaGlqc3R1dnd4eXqDhIWGh4iJipKTlJWWl5iZmqKjpKWmp6ipqrKztLW2t7i5usLDxMXGx8jJytLT1NXW19jZ2uHi4+Tl5ufo6erx8vP09fb3+Pn6/8QAHwEAAwEBAQEBAQEBAQAAAAAAAAECAwQFBgcICQoL/8QAtREAAgECBAQDBAcFBAQAAQJ3AAECAxEEBSExBhJBUQdhcRMiMoEIFEKRobHBCSMzUvAVYnLRChYkNOEl8RcYGRomJygpKjU2Nzg5OkNERUZHSElKU1RVVldYWVpjZGVmZ2hpanN0dXZ3eHl6goOEhYaHiImKkpOUlZaXmJmaoqOkpaanqKmqsrO0tba3uLm6wsPExcbHyMnK0tPU1dbX2Nna4uPk5ebn6Onq8vP09fb3+Pn6/9oADAMBAAIRAxEAPwDnKKKK948Q/9k=")
+            Dim Stored As Byte() = B.GetBytes(Regex.Match(B.Upload("upload.aspx?r=" & DateTime.Now.ToString("yyyyMMddHHmmss") & "1", "upload", "a.jpg", Jpeg), "UpFile/[^']+\.jpg").Value)
+            Assert.Equal(Jpeg.Take(2), Stored.Take(2))
+            Assert.NotEqual(Jpeg, Stored)
         Finally
             B.Submit("Admin/Admin_UpSet.aspx", Html, "UpSet_0", "0", "UpSet_3", "3", "UpSet_4", "10", "Button1", "保存")
         End Try

@@ -124,7 +124,7 @@ Public Class Browser
     End Function
 
     Private Function Send(ByVal Req As HttpRequestMessage) As HttpResponseMessage
-        Req.Headers.Referrer = New Uri(LastUrl)
+        If LastUrl <> "" Then Req.Headers.Referrer = New Uri(LastUrl)
         Dim Res As HttpResponseMessage = Client.SendAsync(Req).Result
         LastUrl = Res.RequestMessage.RequestUri.ToString
         LastStatus = Res.StatusCode

@@ -1192,7 +1192,7 @@ Lab_End:
         iJ = Strint(sArr(1))
         iK = Strint(sArr(2))
         LX = Strint(sArr(3))
-        If sArr(2) < 1 Then sArr(2) = 1
+        If iK < 1 Then sArr(2) = 1
         TempArray = ",0,"
         SbReturn.Append("Select Top ").Append(sArr(2)).Append(" N_ID,N_Title,N_CityID,N_CityPath,N_CategoryID,N_CategoryPath,N_Url,N_Previewpic,N_Text,N_Source,N_Author,N_Popularity,N_Tj,N_Hdp,N_RanNum,N_StartDate From [").Append(ConfigurationManager.AppSettings("TablePrefix")).Append("News] Where N_Mark=0")
         If iI > 0 Then

@@ -27,7 +27,7 @@ Public Class Upload
             Response.End()
         End If
         Up()
-        If InStr(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER").ToLower(), "upload.aspx") > 0 Then
+        If InStr(LCase(Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")), "upload.aspx") > 0 Then
             Response.Write("<script>parent.UpReturn('" & sErr & "','" & sMsg & "'," & T & ",'" & JsString(ReturnID) & "');location='" & JsString(LinkQuery) & "';</script>")
         Else
             Response.Write("{'err':'" & sErr & "','msg':'" & System.Configuration.ConfigurationManager.AppSettings("WebPath") & sMsg & "'}")
@@ -67,7 +67,7 @@ Public Class Upload
             End If
             Try
                 Request.Files(0).SaveAs(FullFolder & "\" & sNewFilename)
-                If sFileType = "image/bmp" OrElse sFileType = "image/pjpeg" Then
+                If sFileType = "image/bmp" OrElse sFileType = "image/pjpeg" OrElse sFileType = "image/jpeg" Then
                     If Val(YTGlobal.GetCache("upset")(0)) > 0 AndAlso Val(YTGlobal.GetCache("upset")(1)) > 0 Then
                         Dim objImg As System.Drawing.Image = System.Drawing.Image.FromFile(Path.Combine(FullFolder, sNewFilename))
                         Dim objWat As System.Drawing.Image = System.Drawing.Image.FromFile(Server.MapPath(System.Configuration.ConfigurationManager.AppSettings("WebPath") & YTGlobal.GetCache("upset")(2)))
